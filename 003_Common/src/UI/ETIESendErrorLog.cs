@@ -1,0 +1,42 @@
+using System;
+using System.Collections;
+
+namespace Common.UI
+{
+    public class ETIESendErrorLog
+    {
+        private static ArrayList al;
+
+        public static void Init()
+        {
+            al = new ArrayList();
+        }
+
+        public static void Clear()
+        {
+            al.Clear();
+        }
+
+        public static void View()
+        {
+            frmSendReport f = new frmSendReport(al);
+            f.ShowDialog();
+        }
+
+        public static Int32 Count()
+        {
+            return al.Count;
+        }
+
+        public static void Add(String SSN, String ErrorCode, String ErrorText)
+        {
+            String[] array;
+            array = new String[3];
+            array[0] = SSN;
+            array[1] = ErrorCode;
+            array[2] = ErrorText;
+
+            al.Add(array);
+        }
+    }
+}

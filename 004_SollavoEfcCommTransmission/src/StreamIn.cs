@@ -1,0 +1,35 @@
+using System;
+using System.IO;
+using System.Runtime.InteropServices;
+namespace Sollavo.Efc.Comm.Transmission
+{
+
+	[ClassInterface(ClassInterfaceType.AutoDual)]
+	[ComVisible(true)]
+	[Guid("C544ACED-400C-4eed-A3DB-2F8EC72DC6B6")]
+	public class StreamIn : IInAdaptor
+	{
+
+		internal Stream IncomingStream { get; set; }
+
+			public StreamIn(Stream incomingStream)
+		{
+			IncomingStream= incomingStream;
+		}
+
+
+			#region IInAdaptor Members
+
+		public byte[] ReadFromAdaptor()
+		{
+			int count = (int)this.IncomingStream.Length;
+			byte [] buffer = new byte[count];
+			this.IncomingStream.Read( buffer, 0, count );
+			this.IncomingStream.Position = 0;
+			return buffer;
+		}
+
+		#endregion
+
+	}
+}

@@ -1,0 +1,48 @@
+using System;
+using System.IO;
+
+namespace Sollavo.Efc.Comm.Transmission
+{
+    internal class ZipArchiveExtractorWrapper : IArchiveExtractorWrapper
+    {
+        private ArchiveUtils.Zip.ArchiveEntryCollectionZip entryCollection;
+
+        internal ZipArchiveExtractorWrapper(Stream archiveStream)
+        {
+            entryCollection = new ArchiveUtils.Zip.ArchiveEntryCollectionZip();
+            entryCollection.Archive = archiveStream;
+        }
+
+        #region IArchiveExtractorWrapper Members
+
+        public byte[] GetFileBytes(string filename)
+        {
+            MemoryStream ms = (MemoryStream)GetFileStream(filename);
+            byte[] bytes = new byte[ms.Length];
+            ms.Read(bytes, 0, (int)ms.Length);
+            return bytes;
+        }
+
+        public ByteArrayIn GetByteArrayIn(string filename)
+        {
+            return InOutAdaptorFactory.CreateByteArrayIn(GetFileBytes(filename));
+        }
+
+        public System.IO.Stream GetFileStream(string filename)
+        {
+            foreach (ArchiveUtils.ArchiveEntry e in entryCollection)
+            {
+                if (String.Equals(e.Name, filename, StringComparison.CurrentCultureIgnoreCase))
+                {
+                    MemoryStream ms = new MemoryStream();
+                    e.Read(ms);
+                    ms.Position = 0;
+                    return ms;
+                }
+            }
+
+            throw new FileNotFoundException(String.Format("File not found in archive: {0}", filename));
+        }
+        #endregion
+    }
+}
