@@ -111,10 +111,15 @@
         End Try
     End Function
 
-    Private ReadOnly Property System_Collections_IList_Item(ByVal index As Integer) As Object Implements IList.Item
+    Private Property System_Collections_IList_Item(ByVal index As Integer) As Object Implements IList.Item
         Get
             Return Me.Item(index)
         End Get
+        Set(ByVal value As Object)
+            If ISValidType(value) Then
+                Me.Item(index) = GetStrongType(value)
+            End If
+        End Set
     End Property
     Private Sub IList_Clear() Implements IList.Clear
         Clear()
@@ -146,7 +151,10 @@
         End If
     End Sub
     Private Sub System_Collections_IList_RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
-        MyBase.BaseRemove(index)
+        Me._RemoveAt(index)
+    End Sub
+    Private Sub _RemoveAt(ByVal index As Integer)
+        MyBase.BaseRemoveAt(index)
     End Sub
     ''' <summary>
     ''' Parent is overwritten before the key check, so an attachment rejected here is still

@@ -331,9 +331,10 @@ Partial Public Class Schedules
     End Sub
     Private Sub IList_RemoveAt(ByVal index As Integer) _
      Implements IList.RemoveAt
-        ' Removes the entry whose key is the index as text, for example 3 removes key "3", not the
-        ' entry at position 3.
-        MyBase.BaseRemove(CStr(index))
+        _RemoveAt(index)
+    End Sub
+    Private Sub _RemoveAt(ByVal index As Integer)
+        MyBase.BaseRemoveAt(index)
     End Sub
 
     Public Overloads Function Add(ByVal value As Schedule) As Integer

@@ -117,7 +117,7 @@ End Class
 ''' Module members are Shared, so these fields exist once for the whole process. Being public
 ''' fields, any code in the assembly can reassign them.
 ''' </summary>
-Module EFAST
+Public Module EFAST
 
     Public _BLANK_TEMPLATE_INDEX As Integer
     Public _LG_BLANK_TEMPLATE_INDEX As Integer

@@ -11,84 +11,27 @@ Partial Public NotInheritable Class EFASTPrint2005
     'shared variables
     'the EFASTPrint2005 class should maintain a reference
     'to the EFAST data set
-    Shared myEFASTrm As System.Resources.ResourceManager
 
-    Private myRLECompress As RLECOMPRESSLib.Compress 'RLE Class Reference
-    Private myPD As System.Drawing.Printing.PrintDocument 'declares PageDocument part of System.Drawing.Printing Namespace
-    Private myPrintSeparatorPage As Boolean
-    Private myCompressImage As Boolean
-    Private myDisposed As Boolean
 
-    Private EFASTrm As EFAST.SpoolerResource
 
     'local variables to store Properties values
 
-    Private _Pages As Pages
-    Private _Attachments As Attachments
-    Private _Schedules As Schedules
 
-    Private PRINT_PAGEINDEX As Short    'Used to store local non-print page index 
-    Private myPrinter As String 'Used to store the information about the printer EFAST will be printing to
 
     'create an array of local variables to
     'store arrays of counts for the Print Form
-    Private Const mciFormCount As Integer = 15
-    Private Const CONST_DESIRED_LEFT_MARGIN As Integer = 25
-    Private PRINTER_TopMargin As Short
-    Private PRINTER_LeftMargin As Short
-    Private mintSchedule_Page_Count As Integer
-    Private mint5500_Page_Count As Integer
-    Private mintCount_5500 As Integer
-    Private mintCount_5500EZ As Integer
-    Private mintCount_SCHA As Integer
-    Private mintCount_SCHB As Integer
-    Private mintCount_SCHC As Integer
-    Private mintCount_SCHD As Integer
-    Private mintCount_SCHE As Integer
-    Private mintCount_SCHF As Integer
-    Private mintCount_SCHG As Integer
-    Private mintCount_SCHH As Integer
-    Private mintCount_SCHI As Integer
-    Private mintCount_SCHR As Integer
-    Private mintCount_SCHP As Integer
-    Private mintCount_SCHT As Integer
-    Private mintCount_SCHSSA As Integer
-    Private mintCount_UAT As Integer
-    Private mintCount_UAI As Integer
 
-    Private mstrEFIN As String
-    Private mstrEIN As String
-    Private mintRecordTypeIND As RecordType
-    Private mintTransType As TransType
 
 
     'add global variables needed for header
-    Private mintRecordCount As Integer
-    Private mint5500FilingCount As Integer
-    Private mint5500EZFilingCount As Integer
-    Private mint5500EZ_Page_Count As Integer
-    Private mintFilings_Count As Integer
 
     ' add post draft sign properties...
-    Private m_DraftAlignment As DraftAlignmentValues
 
     ' add global variable for printer properties - need to set defaults in Initialize block
-    Private m_PrinterName As String
-    Private m_PrinterTray As String
 
     'these are the names of the directories, set from within the host
-    Private m_ELFCreateLocation As String 'top level directory - start stop etc
-    Private m_ELFTempCreateLocation As String 'creation directory
 
     ' signature properties
-    Private m_strSignerID1 As String
-    Private m_strSignerID2 As String
-    Private m_strPin1 As String
-    Private m_strPin2 As String
-    Private m_strSDID As String
-    Private m_strEncryptionKey As String
-    Private m_bCreateDOL As Boolean
-    Private m_strImageLocation As String
 #Region "Setters/Getters"
     Public Property Pin2() As String
         Get

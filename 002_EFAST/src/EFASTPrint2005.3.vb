@@ -13,16 +13,9 @@ Imports System.Drawing.Drawing2D
 
 Partial Public NotInheritable Class EFASTPrint2005
 
-    Public Event Message As MessageEventHandler
 
-    Private maryFormLock() As Boolean
 
-    Private Const DC_BINNAMES As Integer = 12
-    Private Const m_def_DraftFontSize As Integer = 10
     
-    Private m_EnableLogging As Boolean
-    Private m_MsgNum As Integer
-    Private m_MsgDesc, m_strCustomField As String
 
     Private Function SysInfo() As String
         ' The fallback keeps the heading's multi-line pipe layout, because this routine feeds the

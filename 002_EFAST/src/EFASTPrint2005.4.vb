@@ -2,15 +2,10 @@ Imports System.Drawing
 Imports System.Drawing.Printing
 Imports System.Windows.Forms
 Partial Public NotInheritable Class EFASTPrint2005
-    Public Event PagePrinted As PagePrintedEventHandler
-    Private Shared myEFAST_DS As DataSet
-
-    Private gblnSaveImages As Boolean
-
-    Private myPrintJobNumber As Integer
 
 
-    Private m_strSysInfo As String
+
+
     ''' <summary>
     ''' Draws one page's non-empty, non-fixed field values, then the header and footer. Any
     ''' exception is logged and swallowed, so the caller never sees a failure from here.

@@ -10,25 +10,14 @@ Imports System.Runtime.InteropServices
 Partial Public NotInheritable Class EFASTPrint2005
 
 
-    Public Event ELFCreated As ELFCreatedEventHandler
 
 
-    Private gblnAppend As Boolean
-    Private myDOLEncrypt As Boolean
 
-    ''' <summary>
-    ''' The entries are compared with fixed positions in the existing file: one character for a
-    ''' transmission type and five characters for a record type.
-    ''' </summary>
-    Private msTransTypes() As String
     '******* Begin NEW SUMMARY CODE *******
-    Private msRecordTypes() As String
     '******* End NEW SUMMARY CODE *******
 
-    Private mstrELFFilingType As String
 
 
-    Private m_FilingName As String
 
 
     ''' <summary>

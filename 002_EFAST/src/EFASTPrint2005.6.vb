@@ -13,10 +13,6 @@ Partial Public NotInheritable Class EFASTPrint2005
 
 
 #Region "Variable & Class Instances"
-    ''' <summary>
-    ''' Holds pending special-field text. Each export clears it after writing or dropping it.
-    ''' </summary>
-    Private gstrSpecialFieldValue As String
 #End Region
 
 #Region "Export File Generation"

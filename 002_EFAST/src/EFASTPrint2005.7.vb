@@ -21,14 +21,9 @@ Partial Public NotInheritable Class EFASTPrint2005
     '****
     ' Constant for the form version year.
     '****
-    Private Const VALID_YEAR As Integer = 2005
 
     ' Constant for the number of forms handled by OCX
 
-    ''' <summary>
-    ''' ExportATT also uses this value as the 60-space gap in UAT headings.
-    ''' </summary>
-    Private Const CONST_DESIRED_TOP_MARGIN As Integer = 60
 
 #End Region
 
@@ -42,7 +37,6 @@ Partial Public NotInheritable Class EFASTPrint2005
     'This array holds Str equivalents of enumeration EFAST.Form_Types
     'These strings will populate the ELF file format
     '***
-    Private msForms() As String
 
     '***
     'This array holds Str equivalents of enumeration EFAST.TransType
@@ -53,13 +47,11 @@ Partial Public NotInheritable Class EFASTPrint2005
     'This array holds Str equivalents of enumeration EFAST.Att_Types
     'These strings will populate the ELF file format
     '***
-    Private msAtt_Types() As String
 
     '***
     'This array holds Str equivalents of enumeration EFAST.Att_Format
     'These strings will populate the ELF file format
     '***
-    Private msAtt_Formats() As String
 
     '***
     'This array holds Str equivalents of enumeration EFAST.Record_Types
@@ -887,7 +879,7 @@ Err_Export:
     '****
     Private Function GetField(ByVal strFieldID As String, ByVal lngPageIndex As Long) As Long
         ' lngPageIndex is the same index used with Pages in ExportATT. It must fit in an Integer.
-        Return (_Pages.Item(CType(lngPageIndex, Integer)).Fields(myEFAST_DS).Item(strFieldID).FieldELFNumber)
+        Return (_Pages.Item(CType(lngPageIndex, Integer)).Fields(myEFAST_DS).ItemByKey(strFieldID).FieldELFNumber)
     End Function
 
     '************************************************************

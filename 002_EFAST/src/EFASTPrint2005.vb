@@ -1,14 +1,12 @@
 Option Strict Off
 Option Explicit On
 
-Imports EFAST.Common
 Imports System.ComponentModel
 Imports System.Drawing
 Imports System.Drawing.Printing
 Imports System.Runtime.InteropServices
 Imports System.Windows.Forms
 Imports System.Resources
-Imports EFASTPrint.common
 
 <ComClass(EFASTPrint2005.ClassId, EFASTPrint2005.InterfaceId, EFASTPrint2005.EventsId)> _
 Partial Public NotInheritable Class EFASTPrint2005

@@ -184,6 +184,10 @@ Partial Public Class Fields
         Me.BaseRemoveAt(index)
     End Sub
 
+    Private Sub _RemoveAt(ByVal index As Integer)
+        Me.BaseRemoveAt(index)
+    End Sub
+
     Default Public _
     Property ItemByKey(ByVal key As String) _
         As Field
