@@ -1,8 +1,8 @@
 using System;
 using System.Runtime.InteropServices;
-using ArchiveUtils;
-using ArchiveUtils.Zip;
-using WebServiceComms;
+using Sollavo.Efc.ArchiveUtils;
+using Sollavo.Efc.ArchiveUtils.Zip;
+using Sollavo.Efc.WebServiceComms;
 
 namespace Sollavo.Efc.Comm.Transmission
 {

@@ -9,7 +9,7 @@ namespace Sollavo.Efc.Comm.Transmission
 	[Guid("51CBE3FD-71CA-4926-8A3C-03FAB0563F08")]
 	[ComVisible(true)]
 	[ClassInterface(ClassInterfaceType.AutoDual)]
-	public class Disclosures
+	public partial class Disclosures
 	{
 		private DisclosureFlags _disclosureFlags;
 		private bool _bankAccepted;

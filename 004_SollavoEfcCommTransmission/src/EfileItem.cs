@@ -2,9 +2,9 @@ using System;
 using System.Collections;
 using System.Collections.ObjectModel;
 using System.Runtime.InteropServices;
-using ArchiveUtils;
-using ArchiveUtils.Zip;
-using WebServiceComms;
+using Sollavo.Efc.ArchiveUtils;
+using Sollavo.Efc.ArchiveUtils.Zip;
+using Sollavo.Efc.WebServiceComms;
 
 namespace Sollavo.Efc.Comm.Transmission
 {

@@ -135,7 +135,7 @@ namespace Sollavo.Efc.Comm.Transmission
 			//create a memory stream to hold the zip file
 			MemoryStream packageData = new MemoryStream();
 
-			ReturnBundle manifest = GetReturnBundleManifest();
+			Sollavo.Efc.WebServiceComms.ReturnBundle manifest = GetReturnBundleManifest();
             manifest.FleEfileReportTaxPackageVersion = Defs.FeeCollectReportTaxPackageVersion;
             
 
@@ -150,7 +150,7 @@ namespace Sollavo.Efc.Comm.Transmission
 			//Archive Items
 			using (var builder = new ZipArchiveBuilderWrapper())
 			{
-				builder.Add("xmitbundlemanifest.xml", mfStream);
+				builder.Add(Transmission.Defs.ManifestFileName, mfStream);
 				
 					//loop through each item to add to the the manifest file
 				foreach (PackageItem item in ItemsInPackage )
@@ -169,9 +169,9 @@ namespace Sollavo.Efc.Comm.Transmission
 		/// Gets the return bundle manifest.
 		/// </summary>
 		/// <returns></returns>
-		public ReturnBundle GetReturnBundleManifest()
+		public Sollavo.Efc.WebServiceComms.ReturnBundle GetReturnBundleManifest()
 		{			
-			ReturnBundle manifest = new ReturnBundle();
+			Sollavo.Efc.WebServiceComms.ReturnBundle manifest = new Sollavo.Efc.WebServiceComms.ReturnBundle();
             manifest.ClientReturnId = int.Parse(((IReturnBundleParams)this.adaptorParams).ClientReturnId);
 			((IPackageParams)adaptorParams).Populate( manifest );
 			((IReturnBundleParams)this.adaptorParams).PopulateReturnDetail(manifest);

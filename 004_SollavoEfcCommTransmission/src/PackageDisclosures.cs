@@ -1,6 +1,6 @@
 using System;
 using System.Runtime.InteropServices;
-using WebServiceComms;
+using Sollavo.Efc.WebServiceComms;
 
 namespace Sollavo.Efc.Comm.Transmission
 {

@@ -8,42 +8,8 @@ namespace Sollavo.Efc.Comm.Transmission
 	/// <summary>
 	/// A transmission item which all items are composed of
 	/// </summary>
-	public abstract class PackageItem
+	public abstract partial class PackageItem
 	{
-		protected byte[] itemData;
-		protected string archiveFilename;
-
-
-		public byte[] ItemData
-		{
-			get
-			{
-				return itemData;
-			}
-		}
-
-
-		public string ArchiveFilename
-		{
-			get
-			{
-				return archiveFilename;
-			}
-		}
-
-		protected abstract string FilenamePrefix{get;}
-
-		protected PackageItem()
-		{
-		}
-
-		public PackageItem(IInAdaptor itemData)
-		{
-			this.itemData = itemData.ReadFromAdaptor();
-		}
-
-	
-
 		/// <summary>
 		/// assigns the archive filename irrespective of the package item
 		/// </summary>
@@ -52,13 +18,5 @@ namespace Sollavo.Efc.Comm.Transmission
 		{
 			this.archiveFilename = FilenamePrefix + index.ToString("00#", NumberFormatInfo.InvariantInfo);
 		}
-
-
-		/// <summary>
-		/// To be implemented in overrides.
-		/// Create the proper Manifest Class
-		/// </summary>
-		/// <returns></returns>
-		internal abstract object ToReturnBundleItemManifest();
 	}
 }

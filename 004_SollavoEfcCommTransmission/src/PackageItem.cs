@@ -9,7 +9,7 @@ namespace Sollavo.Efc.Comm.Transmission
     ComVisible(true),
     GuidAttribute("6ab56fad-cd01-4690-bc29-624ed02a0496")
     ]
-    public abstract class PackageItem
+    public abstract partial class PackageItem
     {
         protected string archiveFilename;
         protected byte[] itemData;

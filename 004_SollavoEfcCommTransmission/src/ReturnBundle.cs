@@ -1,6 +1,6 @@
 using System;
 using System.Text.RegularExpressions;
-using WebServiceComms;
+using Sollavo.Efc.WebServiceComms;
 using Sollavo.Efc.TransmissionUtils;
 using System.Runtime.InteropServices;
 

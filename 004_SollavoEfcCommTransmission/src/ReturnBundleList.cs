@@ -1,6 +1,6 @@
 using System;
 using System.Collections.Generic;
-using WebServiceComms;
+using Sollavo.Efc.WebServiceComms;
 
 namespace Sollavo.Efc.Comm.Transmission
 {

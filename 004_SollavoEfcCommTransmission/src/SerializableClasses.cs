@@ -24,7 +24,7 @@ namespace Sollavo.Efc.Comm.Transmission
 	}
 
 	[Serializable()]
-	public class Disclosures
+	public partial class Disclosures
 	{
 		[NonSerialized]
 		private bool test;

@@ -4,7 +4,7 @@ using System.IO;
 using System.Xml.Serialization;
 using System.Xml;
 using Sollavo.Efc.TransmissionUtils;
-using WebServiceComms;
+using Sollavo.Efc.WebServiceComms;
 using System.Runtime.InteropServices;
 
 namespace Sollavo.Efc.Comm.Transmission
@@ -105,6 +105,7 @@ namespace Sollavo.Efc.Comm.Transmission
             XmlSerializer serializer = new XmlSerializer(transmissionManifest.GetType());
             XmlTextWriter writer = new XmlTextWriter(manifestStream, System.Text.Encoding.UTF8);
             serializer.Serialize(writer, transmissionManifest);
+            manifestStream.Position = 0;
 
             // add the file to the beginning of the in-memory zip
             archive.Add(TransmissionPackage.MANIFEST_FILENAME, manifestStream);

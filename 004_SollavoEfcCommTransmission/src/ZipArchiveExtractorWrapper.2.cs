@@ -7,10 +7,8 @@ using Sollavo.Efc.ArchiveUtils.Zip;
  
 namespace Sollavo.Efc.Comm.Transmission
 {
-    internal class ZipArchiveExtractorWrapper : IArchiveExtractorWrapper, IDisposable
+    internal partial class ZipArchiveExtractorWrapper : IArchiveExtractorWrapper, IDisposable
     {
-        ArchiveExtractorZip _extractor;
-
         /// <summary>
         /// Initializes a new instance of the <see cref="ZipArchiveExtractorWrapper"/> class.
         /// </summary>
@@ -20,7 +18,7 @@ namespace Sollavo.Efc.Comm.Transmission
             MemoryStream zipFileStream = new MemoryStream();
            
             zipFileStream.Write(file, 0, file.Length);
-            _extractor=  new ArchiveExtractorZip( zipFileStream );           
+            entryCollection = new ArchiveExtractorZip( zipFileStream );           
         }
 
         /// <summary>
@@ -34,7 +32,7 @@ namespace Sollavo.Efc.Comm.Transmission
 
             zipFileStream.Write(byteArray, 0, byteArray.Length);
             zipFileStream.Flush();
-            _extractor = new ArchiveExtractorZip(zipFileStream);
+            entryCollection = new ArchiveExtractorZip(zipFileStream);
         }
 
         #region IArchiveExtractor Members
@@ -50,28 +48,13 @@ namespace Sollavo.Efc.Comm.Transmission
             return bytes;
         }
 
-		public Stream GetFileStream(string filename)
-		{
-			return _extractor.FindFile(filename);
-		}
-
-        /// <summary>
-        /// Get the file as a byte array
-        /// </summary>
-        /// <param name="filename">Name of the file to get</param>
-        /// <returns>the byte array</returns>
-        public ByteArrayIn GetByteArrayIn(string filename)
-        {
-			return new ByteArrayIn(GetFileBytes(filename));
-        }
-
 
         #endregion       
         #region IDisposable Members
 
         public void Dispose()
         {
-            this._extractor.Dispose();            
+            this.entryCollection.Dispose();            
         }
 
         #endregion

@@ -3,7 +3,7 @@ using System.IO;
 
 namespace Sollavo.Efc.Comm.Transmission
 {
-    internal class ZipArchiveExtractorWrapper : IArchiveExtractorWrapper
+    internal partial class ZipArchiveExtractorWrapper : IArchiveExtractorWrapper
     {
         private ArchiveUtils.Zip.ArchiveEntryCollectionZip entryCollection;
 
@@ -14,14 +14,6 @@ namespace Sollavo.Efc.Comm.Transmission
         }
 
         #region IArchiveExtractorWrapper Members
-
-        public byte[] GetFileBytes(string filename)
-        {
-            MemoryStream ms = (MemoryStream)GetFileStream(filename);
-            byte[] bytes = new byte[ms.Length];
-            ms.Read(bytes, 0, (int)ms.Length);
-            return bytes;
-        }
 
         public ByteArrayIn GetByteArrayIn(string filename)
         {
