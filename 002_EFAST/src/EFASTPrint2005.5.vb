@@ -383,8 +383,11 @@ Partial Public NotInheritable Class EFASTPrint2005
         oSchedules.Dispose()
         oSchedule = Nothing
 
+        ' A new filing without CreateDOL was written as a .FIL, every other as a .DOL.
+        Dim strELFExtension As String = IIf(Not gblnAppend And Not m_bCreateDOL, ".FIL", ".DOL")
+
         ' Raised once the file has been written, before the optional EncryptDOL pass.
-        RaiseEvent ELFCreated(m_ELFCreateLocation & m_FilingName & ".DOL", m_FilingName)
+        RaiseEvent ELFCreated(m_ELFCreateLocation & m_FilingName & strELFExtension, m_FilingName)
 
         ' A failure here returns 1 even though the unencrypted file was already written and
         ' ELFCreated was already raised.
@@ -396,7 +399,7 @@ Partial Public NotInheritable Class EFASTPrint2005
             RaiseProcessStatusEvent(theJobNumber, ThePrintJobName, "", Now.ToString, ePrintJobOutcome.EncryptionComplete)
         End If
 
-        Me.RaiseProcessStatusEvent(theJobNumber, Me.ThePrintJobName, m_ELFCreateLocation & m_FilingName & ".DOL", Now.ToString, ePrintJobOutcome.ELFFilingSaved)
+        Me.RaiseProcessStatusEvent(theJobNumber, Me.ThePrintJobName, m_ELFCreateLocation & m_FilingName & strELFExtension, Now.ToString, ePrintJobOutcome.ELFFilingSaved)
 
         CreateELF = 0        'Return a value of zero (0) to the PrintQueue object signifying success
 

@@ -63,10 +63,12 @@ Partial Public NotInheritable Class EFASTPrint2005
             ElseIf j = 1 Then
                 If Not strFieldname = "" Then
                     ExportFILData = ExportFILData & strFieldname
+                    strFieldname = ""
                 End If
             ElseIf j = 2 Then
                 If Not strFieldname = "" Then
                     ExportFILData = ExportFILData & strFieldname
+                    strFieldname = ""
                 End If
 
             End If

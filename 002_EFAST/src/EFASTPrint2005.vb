@@ -302,7 +302,7 @@ Partial Public NotInheritable Class EFASTPrint2005
         Dim bitmap As System.Drawing.Bitmap
         Dim fImage As FormImage
         Try
-            myResourceManager = ResourceManager.CreateFileBasedResourceManager("EFAST_RES", Application.ExecutablePath, Nothing)
+            myResourceManager = ResourceManager.CreateFileBasedResourceManager("EFAST_RES", Application.StartupPath, Nothing)
             For Each key In myImageKeys
                 bitmap = CType(myResourceManager.GetObject(key), System.Drawing.Bitmap)
                 fImage = New FormImage(key, bitmap)
