@@ -165,6 +165,9 @@ namespace Common.ConvertClasses
 
                 DefaultViewIndex = gv(nod, "DefaultViewIndex", DefaultViewIndex);
                 ETIE_ProductionAddress = gv(nod, "ETIE_ProductionAddress", ETIE_ProductionAddress);
+                TransmitFolder = System.IO.Path.Combine(ConvertHelper.ApplicationPath, gv(nod, "TransmitFolder", TransmitFolder));
+                AckFolder = System.IO.Path.Combine(ConvertHelper.ApplicationPath, gv(nod, "AckFolder", AckFolder));
+                DatabaseFolder = System.IO.Path.Combine(ConvertHelper.ApplicationPath, gv(nod, "DatabaseFolder", DatabaseFolder));
 
                 AllwaysTrustInvalidCertificate = "YES".Equals(gv(nod, "AllwaysTrustInvalidCertificate", "")) ? true : false;
 

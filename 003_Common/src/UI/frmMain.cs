@@ -188,6 +188,7 @@ namespace Common.UI
 			this.lvEFiles.View = System.Windows.Forms.View.Details;
 			this.lvEFiles.SelectedIndexChanged += new System.EventHandler(this.lvEFiles_SelectedIndexChanged);
 			this.lvEFiles.ItemCheck += new System.Windows.Forms.ItemCheckEventHandler(this.lvEFiles_ItemCheck);
+			this.lvEFiles.ItemChecked += new System.Windows.Forms.ItemCheckedEventHandler(this.lvEFiles_ItemChecked);
 			// 
 			// columnHeader4
 			// 
@@ -696,6 +697,12 @@ Confirmation Number:\cf3  \cf5\b\f1 [[VAR10]]\cf3\b0\f0\par
 			}
 					
 			dr[2] = (e.NewValue == CheckState.Checked) ? "1" : "0";
+		}
+
+		private void lvEFiles_ItemChecked(object sender, System.Windows.Forms.ItemCheckedEventArgs e)
+		{ // A ListView that takes the check lvEFiles_ItemCheck refused gets it put back
+			if( e.Item.Checked != "1".Equals((string)((DataRow)e.Item.Tag)[2]) )
+				e.Item.Checked = !e.Item.Checked;
 		}
 
 
