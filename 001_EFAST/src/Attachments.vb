@@ -7,6 +7,8 @@ Partial Public Class Attachments
     Inherits System.Collections.Specialized.NameObjectCollectionBase
     Implements IDisposable, System.Collections.IList
 
+    Private _Parent As Object
+
     ''' <summary>
     ''' Gets the object which this collection of attachments belongs to.
     ''' </summary>
@@ -171,7 +173,7 @@ Partial Public Class Attachments
         If ISValidType(value) Then
             Dim index As Integer = IndexOf(value)
             If index <> -1 Then
-                _RemoveAt(index)
+                Ilist_RemoveAt(index)
             End If
         End If
     End Sub

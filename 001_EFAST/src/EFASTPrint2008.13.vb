@@ -1,4 +1,3 @@
-Imports System.Data.OleDb
 Imports Microsoft.Win32
 Imports System.Runtime.InteropServices
 Imports System.Text.RegularExpressions
@@ -31,35 +30,35 @@ Partial Public NotInheritable Class EFASTPrint2008
         strNextString = strNextString & Format(lngSchOccur, "000")
 
         Select Case MyPage.FormID
-            Case FormTypes.A_VA_3_Schedule_A
+            Case Pages.FormTypes.ScheduleA
                 strNextString = strNextString & "A  "
-            Case FormTypes.B_VB_3_Schedule_B
+            Case Pages.FormTypes.ScheduleB
                 strNextString = strNextString & "B  "
-            Case FormTypes.C_VC_3_Schedule_C
+            Case Pages.FormTypes.ScheduleC
                 strNextString = strNextString & "C  "
-            Case FormTypes.D_VD_3_Schedule_D
+            Case Pages.FormTypes.ScheduleD
                 strNextString = strNextString & "D  "
-            Case FormTypes.E_VE_3_Schedule_E
+            Case Pages.FormTypes.ScheduleE
                 strNextString = strNextString & "E  "
-            Case FormTypes.F_VF_3_Schedule_F
+            Case Pages.FormTypes.ScheduleF
                 strNextString = strNextString & "F  "
-            Case FormTypes.H_VH_3_Schedule_H
+            Case Pages.FormTypes.ScheduleH
                 strNextString = strNextString & "H  "
-            Case FormTypes.I_VI_3_Schedule_I
+            Case Pages.FormTypes.ScheduleI
                 strNextString = strNextString & "I  "
-            Case FormTypes.R_VR_3_Schedule_R
+            Case Pages.FormTypes.ScheduleR
                 strNextString = strNextString & "R  "
-            Case FormTypes.G_VG_3_Schedule_G
+            Case Pages.FormTypes.ScheduleG
                 strNextString = strNextString & "G  "
-            Case FormTypes.P_VP_3_Schedule_P
+            Case Pages.FormTypes.ScheduleP
                 strNextString = strNextString & "P  "
-            Case FormTypes.T_VT_3_Schedule_T
+            Case Pages.FormTypes.ScheduleT
                 strNextString = strNextString & "T  "
-            Case FormTypes.Schedule_SSA
+            Case Pages.FormTypes.ScheduleSSA
                 strNextString = strNextString & "SSA"
-            Case FormTypes.Schedule_MB
+            Case Pages.FormTypes.ScheduleMB
                 strNextString = strNextString & "MB"
-            Case FormTypes.Schedule_SB
+            Case Pages.FormTypes.ScheduleSB
                 strNextString = strNextString & "SB"
 
         End Select
@@ -83,7 +82,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 ElseIf specSkip = 1 Then
                     'Special Field Handled, But Is Not Ready To Be Outputed
                     If strSpecialPrevFieldData <> "" Then
-                        If MyPage.FormID <> FormTypes.R_VR_3_Schedule_R Then
+                        If MyPage.FormID <> Pages.FormTypes.ScheduleR Then
                             strNextString = strNextString & strSpecialPrevFieldData
                         Else
                             If strSpecialPrevFieldData.Substring(0, 6) = "[0250]" Or strSpecialPrevFieldData.Substring(0, 6) = "[0260]" Then	 'Don't truncate if it's coming from one of the specific checkboxes
@@ -230,7 +229,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 If InStr(gstrSpecialFieldValue, "]") = Len(gstrSpecialFieldValue) Then
                     gstrSpecialFieldValue = ""
                 Else
-                    If MyPage.FormID <> FormTypes.R_VR_3_Schedule_R Then
+                    If MyPage.FormID <> Pages.FormTypes.ScheduleR Then
                         strNextString = strNextString & gstrSpecialFieldValue
                     Else
                         If gstrSpecialFieldValue.Substring(0, 6) = "[0250]" Or gstrSpecialFieldValue.Substring(0, 6) = "[0260]" Then	 'Don't truncate if it's coming from one of the specific checkboxes
@@ -482,20 +481,20 @@ err_trap:
     ''' <summary>
     ''' Codes are three characters wide, but unlisted forms get only two spaces.
     ''' </summary>
-    Private Function GetFormScheduleAttachedTo(ByVal FormID As EFAST.FormTypes) As String
+    Private Function GetFormScheduleAttachedTo(ByVal FormID As Pages.FormTypes) As String
 
 		Select Case FormID
-			Case FormTypes.Form_5500 : Return "5  "
-            Case FormTypes.Form_5500_Attachment : Return "Z  " 'Intentionally Route to Paper
-            Case FormTypes.A_VA_3_Schedule_A : Return "A  "
-            Case FormTypes.B_VB_3_Schedule_B : Return "B  "
-            Case FormTypes.C_VC_3_Schedule_C : Return "C  "
-            Case FormTypes.D_VD_3_Schedule_D : Return "D  "
-            Case FormTypes.E_VE_3_Schedule_E : Return "E  "
-            Case FormTypes.G_VG_3_Schedule_G : Return "G  "
-            Case FormTypes.H_VH_3_Schedule_H : Return "H  "
-            Case FormTypes.I_VI_3_Schedule_I : Return "I  "
-            Case FormTypes.P_VP_3_Schedule_P
+			Case Pages.FormTypes.Form5500 : Return "5  "
+            Case Pages.FormTypes.Form_5500_Attachment : Return "Z  " 'Intentionally Route to Paper
+            Case Pages.FormTypes.ScheduleA : Return "A  "
+            Case Pages.FormTypes.ScheduleB : Return "B  "
+            Case Pages.FormTypes.ScheduleC : Return "C  "
+            Case Pages.FormTypes.ScheduleD : Return "D  "
+            Case Pages.FormTypes.ScheduleE : Return "E  "
+            Case Pages.FormTypes.ScheduleG : Return "G  "
+            Case Pages.FormTypes.ScheduleH : Return "H  "
+            Case Pages.FormTypes.ScheduleI : Return "I  "
+            Case Pages.FormTypes.ScheduleP
                 ' Schedules P and T are still coded. The warning is traced only when Warning
                 ' tracing is on, and GetFrame(0) reports this method's name.
                 If TraceWrapper.DoTrace(TraceLevel.Warning) Then
@@ -504,16 +503,16 @@ err_trap:
                     TraceWrapper.TracePrintCom("Schedule P, which is no longer supported is included in filing.", TraceLevel.Warning, sfPFrame.GetMethod().Name)
                 End If
                 Return "P  "
-            Case FormTypes.R_VR_3_Schedule_R : Return "R  "
-            Case FormTypes.Schedule_SSA : Return "SSA"
-            Case FormTypes.T_VT_3_Schedule_T
+            Case Pages.FormTypes.ScheduleR : Return "R  "
+            Case Pages.FormTypes.ScheduleSSA : Return "SSA"
+            Case Pages.FormTypes.ScheduleT
                 If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                     Dim stTTrace As New StackTrace(True)
                     Dim sfTFrame As StackFrame = stTTrace.GetFrame(0)
                     TraceWrapper.TracePrintCom("Schedule T, which is no longer supported is included in filing.", TraceLevel.Warning, sfTFrame.GetMethod().Name)
                 End If
                 Return "T  "
-            Case FormTypes.Form_5500_SF : Return "5  "
+            Case Pages.FormTypes.Form_5500_SF : Return "5  "
             Case Else
                 Return "  "
         End Select

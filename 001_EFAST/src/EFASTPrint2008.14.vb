@@ -3,11 +3,9 @@ Option Strict Off
 Option Explicit On
 Imports System.Reflection
 Imports System.IO
-Imports System.Data.SqlClient
 Imports Microsoft.VisualBasic
 Imports System.Runtime.InteropServices
 Imports System.Drawing.Printing
-Imports EFAST.Shared
 #End Region
 
 Partial Public NotInheritable Class EFASTPrint2008
@@ -231,7 +229,7 @@ Proc_Err:
 
     Private Function GetField(ByVal strFieldID As String, ByVal lngPageIndex As Long) As Long
         Try
-            Return Me._Pages.Item(lngPageIndex).Fields(myEFAST_DS).Item(strFieldID).FieldELFNumber
+            Return Me._Pages.Item(lngPageIndex).Fields(myEFAST_DS).ItemByKey(strFieldID).FieldELFNumber
         Catch ex As Exception
             RaiseProcessStatusEvent(myPrintJobNumber.ToString(), ThePrintJobName, ex.Message, Now.ToString(), ePrintJobOutcome.ELFFieldNotOnPage)
             If TraceWrapper.DoTrace(TraceLevel.Warning) Then

@@ -3,8 +3,6 @@ Option Explicit On
 
 Imports System.IO
 Imports System.Drawing.Printing
-Imports Interop.RLECOMPRESSLib2008
-Imports intRLECOMPRESSLib2008
 Imports System.Runtime.Serialization.Formatters.Binary
 Imports System.Drawing
 Imports System.Runtime.InteropServices
@@ -99,195 +97,86 @@ Partial Public NotInheritable Class EFASTPrint2008
         ' reached a final state. A new enum value must be added here or it falls to Case Else.
         Select Case anOutcome
 
-            Case ePrintJobOutcome.PollingQueuesUntilImagePrinterReady
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrintSpoolerError
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.AttemptingToStartPrinter
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.DraftPrinted
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.GeneralAbend
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrintJobError
+            ' Steps of a job that goes on.
+            Case ePrintJobOutcome.UnsubmittedForProcessing, _
+                 ePrintJobOutcome.PrintingStarted, _
+                 ePrintJobOutcome.InEFASTQueue, _
+                 ePrintJobOutcome.PrintingSeparaterPage, _
+                 ePrintJobOutcome.ELFCreated, _
+                 ePrintJobOutcome.SpooledNowSaving, _
+                 ePrintJobOutcome.CreatedFolderForDOLFile, _
+                 ePrintJobOutcome.SpooledNowELF, _
+                 ePrintJobOutcome.FilingSavedNowELF, _
+                 ePrintJobOutcome.ParsingFilingInEFXFile, _
+                 ePrintJobOutcome.AlphanumericFieldTruncated
                 isAnErrorOutcome = False
                 myIsPrintJobComplete = False
-            Case ePrintJobOutcome.PageSizeError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.FormBoundaryVerificationError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImageWidthOrHeightError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImageDrawError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImageLoadError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ELFLoadError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ELFPageLoadError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.SignatureError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImageConversionError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.InternalError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.TimingRulesError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.DraftPrintCanceled
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.RleCompressioError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImageSaveError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.FormLoadError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrintJobAbend
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrinterNotFound
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrinterTrayNotFound
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrintJobCanceled
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrintJobAlreadySetup
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.AttemptingToPrintTestPage
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.TestPagePrinted
+
+            ' The last step of a job that succeeded.
+            Case ePrintJobOutcome.SpooledToPrinter, _
+                 ePrintJobOutcome.FilingSaved, _
+                 ePrintJobOutcome.FilingProcessed, _
+                 ePrintJobOutcome.EncryptionComplete, _
+                 ePrintJobOutcome.ELFFilingSaved
                 isAnErrorOutcome = False
                 myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrintingSeparaterPage
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.SeparatorPagePrinted
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.SendingImages
+
+            ' Errors after which the filing or the job goes on.
+            Case ePrintJobOutcome.UnableToRender1DBarcode, _
+                 ePrintJobOutcome.UnableToRender2DBarcode, _
+                 ePrintJobOutcome.UnableToCompressImage, _
+                 ePrintJobOutcome.UnabletoLoadFieldsClass, _
+                 ePrintJobOutcome.InValidParentForFieldsClass, _
+                 ePrintJobOutcome.InvalidpagenumberinForm5500, _
+                 ePrintJobOutcome.InvalidpagenumberinForm5500EZ, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleA, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleB, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleC, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleD, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleE, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleG, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleH, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleI, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleP, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleR, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleSSA, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleT, _
+                 ePrintJobOutcome.InvalidpagenumberinSystemForms, _
+                 ePrintJobOutcome.Invalidformidentificationnumber, _
+                 ePrintJobOutcome.UnableToSaveImage, _
+                 ePrintJobOutcome.UnableToRender1DBarcodeSave, _
+                 ePrintJobOutcome.UnableToRender2DBarcodeSave, _
+                 ePrintJobOutcome.UnableToReadFileForELFAppend, _
+                 ePrintJobOutcome.UnknownFieldValidationError, _
+                 ePrintJobOutcome.ELFFieldNotOnPage
                 isAnErrorOutcome = True
                 myIsPrintJobComplete = False
-            Case ePrintJobOutcome.ConsumerQueueError
+
+            ' Errors that end the job.
+            Case ePrintJobOutcome.ZeroPageCountInPrintJob, _
+                 ePrintJobOutcome.InvalidPrinterSettings, _
+                 ePrintJobOutcome.HorizontalPrinterResolutionTooLow, _
+                 ePrintJobOutcome.VerticalPrinterResolutionTooLow, _
+                 ePrintJobOutcome.PaperSourceNotFound, _
+                 ePrintJobOutcome.UnableToPrintFiling, _
+                 ePrintJobOutcome.PrintJobCancelled, _
+                 ePrintJobOutcome.UnableToProcessFiling, _
+                 ePrintJobOutcome.UnableToOpenELFFile, _
+                 ePrintJobOutcome.UnableToCreateOrAppendELF, _
+                 ePrintJobOutcome.UnableToEncryptFiling, _
+                 ePrintJobOutcome.MaxFieldLengthExceeded, _
+                 ePrintJobOutcome.NumericValueExpectedForField, _
+                 ePrintJobOutcome.InvalidOrMissingCreationTypeForDOL, _
+                 ePrintJobOutcome.FailedToCreatedFolderForDOLFile, _
+                 ePrintJobOutcome.FailedToWriteToELFFile, _
+                 ePrintJobOutcome.PrinterIsNotValid, _
+                 ePrintJobOutcome.InvalidEFXTextLine, _
+                 ePrintJobOutcome.PrintJobCancelledByUser, _
+                 ePrintJobOutcome.InvalidFormID, _
+                 ePrintJobOutcome.InvalidPYB_PYELength, _
+                 ePrintJobOutcome.InvalidPYB_PYEYear
                 isAnErrorOutcome = True
                 myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImagePrinterNotActive
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImagePrinterStateUnknown
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.EfastPrinterNotActive
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrintBegin
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrintComplete
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.EfastPrinterError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.EfastPrinterStateUnknown
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.Unknown
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrintJobTimeout
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.PrintJobNotFound
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImagesAddedToDDS
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.TooManyImagesAddedToDDS
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.DDSError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.DDSNotAvailable
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.DDSPending
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.ImageCaptureComplete
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImageCaptureError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImageCaptureBegin
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ImageCapturePending
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.ImageCaptureQueued
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.RleCompressionComplete
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.RleCompressionError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.RleCompressionAbend
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.RleCompressionBegin
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.RleCompressionPending
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.RleCompressionQueued
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.ELFCreateComplete
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.ELFCreateError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.EncryptionError
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = True
-            Case ePrintJobOutcome.EncryptionWarning
-                isAnErrorOutcome = True
-                myIsPrintJobComplete = False
-            Case ePrintJobOutcome.PendingPrint
-                isAnErrorOutcome = False
-                myIsPrintJobComplete = False
 
             ' Unlisted outcomes are treated as both an error and complete, so they get logged and
             ' no job is left looking in progress.

@@ -1,10 +1,7 @@
 Option Explicit On
 
-Imports EFAST.EFASTUtilities2008
 Imports EFAST.EFASTPrint2008.Win32API
 
-Imports EFAST.EFASTBarcodes
-Imports EFAST.EFASTFont
 Imports System.Drawing.Imaging
 Imports System.Drawing.Printing
 Imports System.Runtime.InteropServices

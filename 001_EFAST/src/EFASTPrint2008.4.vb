@@ -12,7 +12,6 @@ Partial Public NotInheritable Class EFASTPrint2008
     Private Const mciFormCount As Integer = 15
 
 
-    Public Property PrinterName As String
 
     ''' <summary>
     ''' Sends the filing to the printer or a .PRN file, can also save every page as one multi-page

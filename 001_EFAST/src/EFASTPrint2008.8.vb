@@ -24,42 +24,42 @@ Partial Public NotInheritable Class EFASTPrint2008
         End If
         Select Case ErrCode
 
-            Case TALBar.TALError.TALErr_UnknownError
+            Case eTalBarErrCode.TALErr_UnknownError
                 GetTalBarErrString = "TALErr_UnknownError"
-            Case TALBar.TALError.TALErr_InvalidMsgLen
+            Case eTalBarErrCode.TALErr_InvalidMsgLen
                 GetTalBarErrString = "TALErr_InvalidMsgLen"
-            Case TALBar.TALError.TALErr_InvalidCommentLen
+            Case eTalBarErrCode.TALErr_InvalidCommentLen
                 GetTalBarErrString = "TALErr_InvalidCommentLen"
-            Case TALBar.TALError.TALErr_InvalidSupplement
+            Case eTalBarErrCode.TALErr_InvalidSupplement
                 GetTalBarErrString = "TALErr_InvalidSupplement"
-            Case TALBar.TALError.TALErr_InvalidSupplementLen
+            Case eTalBarErrCode.TALErr_InvalidSupplementLen
                 GetTalBarErrString = "TALErr_InvalidSupplementLen"
-            Case TALBar.TALError.TALErr_InvalidBarWidth
+            Case eTalBarErrCode.TALErr_InvalidBarWidth
                 GetTalBarErrString = "TALErr_InvalidBarWidth"
-            Case TALBar.TALError.TALErr_InvalidBarWidthReduction
+            Case eTalBarErrCode.TALErr_InvalidBarWidthReduction
                 GetTalBarErrString = "TALErr_InvalidBarWidthReduction"
 
-            Case TALBar.TALError.TALErr_InvalidHeight
+            Case eTalBarErrCode.TALErr_InvalidHeight
                 GetTalBarErrString = "TALErr_InvalidHeight"
-            Case TALBar.TALError.TALErr_InvalidColor
+            Case eTalBarErrCode.TALErr_InvalidColor
                 GetTalBarErrString = "TALErr_InvalidColor"
-            Case TALBar.TALError.TALErr_InvalidOrientation
+            Case eTalBarErrCode.TALErr_InvalidOrientation
                 GetTalBarErrString = "TALErr_InvalidOrientation"
-            Case TALBar.TALError.TALErr_InvalidNarrowToWideRatio
+            Case eTalBarErrCode.TALErr_InvalidNarrowToWideRatio
                 GetTalBarErrString = "TALErr_InvalidNarrowToWideRatio"
-            Case TALBar.TALError.TALErr_InvalidFontSize
+            Case eTalBarErrCode.TALErr_InvalidFontSize
                 GetTalBarErrString = "TALErr_InvalidFontSize"
-            Case TALBar.TALError.TALErr_BarCodeTooLarge
+            Case eTalBarErrCode.TALErr_BarCodeTooLarge
                 GetTalBarErrString = "TALErr_BarCodeTooLarge"
-            Case TALBar.TALError.TALErr_InvalidPrinterResolution
+            Case eTalBarErrCode.TALErr_InvalidPrinterResolution
                 GetTalBarErrString = "TALErr_InvalidPrinterResolution"
-            Case TALBar.TALError.TALErr_MissingFileName
+            Case eTalBarErrCode.TALErr_MissingFileName
                 GetTalBarErrString = "TALErr_MissingFileName"
-            Case TALBar.TALError.TALErr_UnableToCreateMetafile
+            Case eTalBarErrCode.TALErr_UnableToCreateMetafile
                 GetTalBarErrString = "TALErr_UnableToCreateMetafile"
-            Case TALBar.TALError.TALErr_InvalidDeviceContext
+            Case eTalBarErrCode.TALErr_InvalidDeviceContext
                 GetTalBarErrString = "TALErr_InvalidDeviceContext"
-            Case TALBar.TALError.TALErr_InvalidOutputOption
+            Case eTalBarErrCode.TALErr_InvalidOutputOption
                 GetTalBarErrString = "TALErr_InvalidOutputOption"
             ' Codes not listed above, including values outside TALError, map to this text
             ' rather than to TALErr_UnknownError.

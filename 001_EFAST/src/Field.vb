@@ -55,7 +55,7 @@ Public Class Field
                 Return False
             Else
                 Dim tmpsection As Page = _Parent
-                Return (tmpsection.FormID = Pages.FormTypes.BlankForm)
+                Return (tmpsection.FormID = Pages.FormTypes.SystemForms)
             End If
         Catch ex As Exception
             If DoTrace(TraceLevel.Error) Then
@@ -292,7 +292,7 @@ Public Class Field
                                     action.ValidateDataField(strLocalValue, Message, ActionFired, Outcome)
                                     If ActionFired Then
                                         Select Case action.TheActionLevel
-                                            Case eErrorActionLevel.ErrorState
+                                            Case ValidationAction.ActionLevel.AnError
                                                 MyParent = CType(_Parent, Page).Parent
                                                 MyParent.RaiseProcessStatusEvent(MyParent.ThePrintJobNumber, MyParent.ThePrintJobName, Message, Now().ToString(), EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear)
                                                 If DoTrace(TraceLevel.Error) Then

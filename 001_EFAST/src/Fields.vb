@@ -255,7 +255,7 @@ Partial Public Class Fields
 
             intIndex = IndexOf(value)
             If (intIndex <> -1) Then
-                _RemoveAt(intIndex)
+                IList_RemoveAt(intIndex)
             End If
         End If
 

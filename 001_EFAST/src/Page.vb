@@ -1,4 +1,3 @@
-Imports System.Data.OleDb
 
 
 <Microsoft.VisualBasic.ComClass("0C367D6B-2008-47ef-A8DA-A8DD0CCDA796", "8EE79A5A-2008-4ae7-9EC7-FB6B1C04953F", "0E90A29C-2008-4c94-AB1B-1AA4C06B99D0")> _
@@ -12,6 +11,7 @@ Partial Public Class Page
     Public Const InterfaceId As String = "8EE79A5A-2008-4ae7-9EC7-FB6B1C04953F"
     Public Const EventsId As String = "0E90A29C-2008-4c94-AB1B-1AA4C06B99D0"
 
+    Private _Fields As Fields
     Private myEFAST_DS As DataSet
 
     'Variables used by Page class

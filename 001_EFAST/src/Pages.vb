@@ -31,6 +31,8 @@ Public Class Pages
         SystemForms = 32
         ScheduleMB = 50
         ScheduleSB = 52
+        Form_5500_Attachment = 54
+        Form_5500_SF = 56
     End Enum
 #End Region
 

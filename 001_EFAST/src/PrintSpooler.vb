@@ -141,7 +141,7 @@ Public NotInheritable Class PrintSpooler
             End If
 
             Select Case myActivePrintJob.TheEFASTPrint2008.ThePrintJobType
-                Case EFASTPrint2008.ePrintJobType.ePrintJobTypeUnknown
+                Case EFASTPrint2008.ePrintJobType.InValidPrintJobType
                     If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                         Dim st As New StackTrace(True)
                         Dim sf As StackFrame = st.GetFrame(0)
@@ -155,7 +155,7 @@ Public NotInheritable Class PrintSpooler
                         Now.ToString(), _
                         EFASTPrint2008.ePrintJobOutcome.UnableToPrintFiling)
 
-                Case EFASTPrint2008.ePrintJobType.ePrintJobTypePrintOnly
+                Case EFASTPrint2008.ePrintJobType.PrintOnly
                     If TraceWrapper.DoTrace(TraceLevel.Info) Then
                         Dim st As New StackTrace(True)
                         Dim sf As StackFrame = st.GetFrame(0)
@@ -164,7 +164,7 @@ Public NotInheritable Class PrintSpooler
 
                     myActivePrintJob.TheEFASTPrint2008.PrintFiling(False, theJobNumber, thePrintJobName, CompressImage)
 
-                Case EFASTPrint2008.ePrintJobType.ePrintJobTypePrintWithOptions
+                Case EFASTPrint2008.ePrintJobType.PrintWithOptions
                     If TraceWrapper.DoTrace(TraceLevel.Info) Then
                         Dim st As New StackTrace(True)
                         Dim sf As StackFrame = st.GetFrame(0)
@@ -178,7 +178,7 @@ Public NotInheritable Class PrintSpooler
                                                                      myActivePrintJob.TheEFASTPrint2008.TheELFOption, _
                                                                      myActivePrintJob.TheEFASTPrint2008.ThePrintWithOptionsJobTypeSaveImages)
 
-                Case EFASTPrint2008.ePrintJobType.ePrintJobTypeCreateELF
+                Case EFASTPrint2008.ePrintJobType.CreateElfJobType
                     If TraceWrapper.DoTrace(TraceLevel.Info) Then
                         Dim st As New StackTrace(True)
                         Dim sf As StackFrame = st.GetFrame(0)

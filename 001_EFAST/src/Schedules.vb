@@ -231,7 +231,7 @@ Partial Public Class Schedules
 
             intIndex = IndexOf(value)
             If (intIndex <> -1) Then
-                _RemoveAt(intIndex)
+                IList_RemoveAt(intIndex)
             End If
         End If
 

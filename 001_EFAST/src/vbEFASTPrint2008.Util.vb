@@ -332,7 +332,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 If DoTrace(TraceLevel.Warning) Then
                     TracePrintCom("Unable to write DOL file (4): " & m_ELFCreateLocation & m_FilingName, TraceLevel.Warning, New StackTrace(True).GetFrame(0).GetMethod.Name)
                 End If
-                Return CONST_ERROR_200013(0)
+                Return CONST_ERROR_90500(0)
 			End If
 
             ' Now copy the filing attachments to disk here
@@ -345,7 +345,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                     If DoTrace(TraceLevel.Warning) Then
                         TracePrintCom("Unable to write DOL file (3): " & m_ELFCreateLocation & m_FilingName, TraceLevel.Warning, New StackTrace(True).GetFrame(0).GetMethod.Name)
                     End If
-                    Return CONST_ERROR_200013(0)
+                    Return CONST_ERROR_90500(0)
                 End If
                 bSucceeded = Copy_Attachments(m_ELFCreateLocation, 0)
             Else
@@ -367,7 +367,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                         If DoTrace(TraceLevel.Warning) Then
                             TracePrintCom("Unable to write DOL file (2): " & m_ELFCreateLocation & m_FilingName, TraceLevel.Warning, New StackTrace(True).GetFrame(0).GetMethod.Name)
                         End If
-                        Return CONST_ERROR_200013(0)
+                        Return CONST_ERROR_90500(0)
                     Else
                         ' Copy the filing(s) and cif attachments to disk here in the temp directory
                         bSucceeded = Copy_Attachments(m_ELFTempCreateLocation, 0)
@@ -398,7 +398,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                         If DoTrace(TraceLevel.Warning) Then
                             TracePrintCom("Unable to write DOL file (1): " & m_ELFCreateLocation & m_FilingName, TraceLevel.Warning, New StackTrace(True).GetFrame(0).GetMethod.Name)
                         End If
-                        Return CONST_ERROR_200013(0)
+                        Return CONST_ERROR_90500(0)
                     Else
                         ' Now copy the filing attachments to disk here
                         bSucceeded = Copy_Attachments(m_ELFCreateLocation, 0)
