@@ -15,7 +15,7 @@ namespace Common.ConvertClasses
     //     <Form>L</Form>  (L long form, S short form)
     //     ...the return...
     //   </PR_1040>
-    // named <prefix><status letter><14 characters>.xml, the status letter becoming "A" once accepted.
+    // named like EFile_N38U581234567PR.xml: a status letter ("N" new) before 38U<SSN>PR.xml, made "A" once accepted.
     // A client is found by SSN, so a send's result stays with it when its file is read again.
     public class ClientManager
     {
