@@ -1,0 +1,117 @@
+Imports System.IO
+Imports EFAST
+Imports Xunit
+Imports Outcome = EFAST.EFASTPrint2005.ePrintJobOutcome
+
+' The rules, branches and error paths the jobs rest on.
+Public Class RuleTests
+
+    <Fact>
+    Public Sub FieldValuesAreCheckedAgainstTheLayout()
+        Dim h As New Host()
+        Dim f As Fields = h.Filing.Pages.AddItem(Pages.FormTypes.Form5500, 1, h.DS).Fields(h.DS)
+        f("SPONS-EIN").Value = "applied for"
+        Assert.Equal("APPLIED FOR", f("SPONS-EIN").Value)
+        f("PLAN-YEAR-END").Value = "2005123a"
+        Assert.Equal("", f("PLAN-YEAR-END").Value)
+        Assert.Contains(10001, h.Messages)
+        Assert.True(h.Has(Outcome.NumericValueExpectedForField))
+        f("PLAN-NAME").Value = "a[b]c" & Chr(9) & "d"
+        Assert.Equal("A B C D", f("PLAN-NAME").Value)
+
+        Assert.Null(h.Filing.Pages.AddItem(Pages.FormTypes.Form5500, 4, h.DS))
+        Assert.True(h.Has(Outcome.InvalidpagenumberinForm5500))
+        Assert.Equal(1, h.Filing.Pages.Count)
+    End Sub
+
+    <Fact>
+    Public Sub FilingNameRejectsReservedCharacters()
+        Dim h As New Host()
+        h.Filing.FilingName = "BAD#NAME"
+        Assert.Equal("PLAN2005", h.Filing.FilingName)
+        Assert.Contains(10011, h.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub EachSpecialGroupIsExportedOnce()
+        Dim h As Host = New Host().WithFiling()
+        h.Filing.CreateELF(1, False)
+        Dim fil As String = h.Text("PLAN2005.FIL")
+        Assert.Contains("[0020]2[0030]1[0040]PAT#", fil)
+        Assert.Equal(1, Split(fil, "[0020]").Length - 1)
+    End Sub
+
+    <Theory>
+    <InlineData("111111", "987654321", TransType.FloppyDisk, RecordType.Test, 20002)>
+    <InlineData("123456", "111111111", TransType.FloppyDisk, RecordType.Test, 20003)>
+    <InlineData("123456", "987654321", TransType.CDROM, RecordType.Test, 20004)>
+    <InlineData("123456", "987654321", TransType.FloppyDisk, RecordType.Live, 20005)>
+    Public Sub AppendRefusesAnotherFiler(ByVal efin As String, ByVal ein As String, ByVal trans As TransType, ByVal rec As RecordType, ByVal code As Integer)
+        Dim first As Host = New Host().WithFiling()
+        first.Filing.CreateDOL = True
+        first.Filing.CreateELF(1, False)
+        Dim before As String = first.Text("PLAN2005.DOL")
+        Dim second As Host = New Host(first.Folder.TrimEnd(Path.DirectorySeparatorChar)).WithFiling()
+        second.Filing.EFIN = efin
+        second.Filing.EIN = ein
+        second.Filing.TransmissionType = trans
+        second.Filing.RecordTypeIndicator = rec
+
+        Assert.Equal(code, second.Filing.CreateELF(2, True))
+        Assert.Contains(code, second.Messages)
+        Assert.True(second.Has(Outcome.UnableToCreateOrAppendELF))
+        Assert.Equal(before, second.Text("PLAN2005.DOL"))
+    End Sub
+
+    <Theory>
+    <InlineData("000997", 0, "999")>
+    <InlineData("000999", 20006, Nothing)>
+    Public Sub AppendHoldsAtMostAThousandFilings(ByVal earlier5500 As String, ByVal code As Integer, ByVal number As String)
+        Dim first As Host = New Host().WithFiling()
+        first.Filing.CreateDOL = True
+        first.Filing.CreateELF(1, False)
+        Dim dol As String = first.Text("PLAN2005.DOL")
+        ' The recap counts the earlier 5500 filings at 34-39 and the 5500-EZ ones at 40-45.
+        Dim recap As String = dol.Substring(dol.Length - 64)
+        recap = recap.Substring(0, 33) & earlier5500 & "000001" & recap.Substring(45)
+        File.WriteAllText(first.Folder & "PLAN2005.DOL", dol.Substring(0, dol.Length - 64) & recap)
+        Dim second As Host = New Host(first.Folder.TrimEnd(Path.DirectorySeparatorChar)).WithFiling()
+
+        Assert.Equal(code, second.Filing.CreateELF(2, True))
+        If code = 0 Then
+            Dim text As String = second.Text("PLAN2005.DOL")
+            Dim sum As Integer = text.LastIndexOf("0112****SUM  ")
+            Assert.Equal(number, text.Substring(sum + 49, 3))
+        Else
+            Assert.True(second.Has(Outcome.UnableToCreateOrAppendELF))
+        End If
+    End Sub
+
+    <Fact>
+    Public Sub CollectionsRemoveByIndex()
+        Dim h As New Host()
+        Dim atts As IList = h.Filing.Attachments
+        Dim names() As String = {"a.pdf", "b.pdf", "c.pdf"}
+        For Each n As String In names
+            Dim att As New Attachment()
+            att.FileName = n
+            atts.Add(att)
+        Next
+        atts.RemoveAt(1)
+        Assert.Equal(2, atts.Count)
+        Assert.Equal("c.pdf", h.Filing.Attachments(1).FileName)
+        Dim d As New Attachment()
+        d.FileName = "d.pdf"
+        atts(0) = d
+        atts.Remove(d)
+        Assert.Equal("c.pdf", h.Filing.Attachments(0).FileName)
+
+        Dim schedules As New Schedules(Nothing)
+        schedules.Add(New Schedule(6, "1"))
+        schedules.Add(New Schedule(6, "2"))
+        CType(schedules, IList).RemoveAt(0)
+        Assert.Equal("2", schedules(0).PageNumber)
+        Assert.Equal(1, schedules.Count)
+    End Sub
+
+End Class
