@@ -14,8 +14,9 @@
  * nonce (12 bytes) | cipher text | GCM tag (16 bytes), on one line.
  * The cipher is AES-256-GCM from OpenSSL's libcrypto with the record as associated data; its
  * key is PBKDF2-HMAC-SHA256 of the key string with the record's salt.
- * A valid key is any string that is not empty or blanks only (the callers treat an empty key
- * as "no key given"); the plain DOL must begin with its 0064****TRANS record.
+ * A valid key is the filer's EncryptionKey as any string that is not empty or blanks only
+ * (such a key is no key given; the callers' messages ask for one to be provided); it is used
+ * as given. The plain DOL must begin with its 0064****TRANS record.
  * Results are the callers' giCRYPTO_* codes.
  */
 #include <ctype.h>
