@@ -149,10 +149,12 @@ ErrorHandler:
             ElseIf Ret = 1 Then
                 If Y <> "" Then
                     TmpStr = TmpStr & Y
+                    Y = ""
                 End If
             ElseIf Ret = 2 Then
                 If Y <> "" Then
                     TmpStr = TmpStr & Y
+                    Y = ""
                 End If
             End If
 

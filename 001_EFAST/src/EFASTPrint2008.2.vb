@@ -662,11 +662,11 @@ Partial Public NotInheritable Class EFASTPrint2008
         ' Check for the \ delimited file name and strip off that info
         ' since all we want is the original path for the application
         iLen = Len(strTmp)
-        ' Scans from the end for the last backslash. For example, "C:\App\EFAST.dll" gives
-        ' iKey = 7 and the result "C:\App\", backslash included. A path with no backslash
-        ' gives "".
+        ' Scans from the end for the last backslash, or the directory separator of this system.
+        ' For example, "C:\App\EFAST.dll" gives iKey = 7 and the result "C:\App\", separator
+        ' included. A path with no separator gives "".
         For i = iLen To 1 Step -1
-            If Mid(strTmp, i, 1) = "\" Then
+            If Mid(strTmp, i, 1) = "\" Or Mid(strTmp, i, 1) = IO.Path.DirectorySeparatorChar Then
                 iKey = i
                 Exit For
             End If

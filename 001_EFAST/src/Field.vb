@@ -335,6 +335,7 @@ LocalError:
             TracePrintCom("Unknow field validation error.", TraceLevel.Error, sf.GetMethod().Name)
         End If
         CType(Me._Parent, Page).Parent.RaiseMessage(Err.Number, Err.Description)
+        MyParent = CType(Me._Parent, Page).Parent
         MyParent.RaiseProcessStatusEvent(MyParent.ThePrintJobNumber, MyParent.ThePrintJobName, Err.Description, Now().ToString(), EFASTPrint2008.ePrintJobOutcome.UnknownFieldValidationError)
         Return True
     End Function

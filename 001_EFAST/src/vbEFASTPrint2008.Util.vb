@@ -127,16 +127,16 @@ Partial Public NotInheritable Class EFASTPrint2008
                     sPrevDOL = Mid(sPrevDOL, 65, Len(sPrevDOL) - 128)
                 End If
                 If rblnFilingError = False Then
-                    ' Compares as plain strings against the six characters at position 19 of the
-                    ' previous transmitter record. The EFIN, EIN, transaction type and record type
-                    ' must all match before an append is allowed.
-                    If mstrEFIN <> Mid(sDOL_INITIAL_VARIABLE, 19, 6) Then
+                    ' Compares, zero-padded as the transmitter record writes them, against the
+                    ' fields of the previous transmitter record. The EFIN, EIN, transaction type
+                    ' and record type must all match before an append is allowed.
+                    If Format(CInt(mstrEFIN), "000000") <> Mid(sDOL_INITIAL_VARIABLE, 19, 6) Then
                         ' you can not append to this ELF because the data belongs to another EFIN
                         RaiseMessage(CONST_ERROR_20002)
 						RaiseProcessStatusEvent(theJobNumber.ToString, Me.ThePrintJobName, CONST_ERROR_20002(1), Now.ToString, ePrintJobOutcome.UnableToCreateOrAppendELF)
 						Return CONST_ERROR_20002(0)
 					End If
-					If mstrEIN <> Mid(sDOL_INITIAL_VARIABLE, 25, 9) Then
+					If Format(CInt(mstrEIN), "000000000") <> Mid(sDOL_INITIAL_VARIABLE, 25, 9) Then
 						RaiseMessage(CONST_ERROR_20003)
 						RaiseProcessStatusEvent(theJobNumber.ToString, Me.ThePrintJobName, CONST_ERROR_20003(1), Now.ToString, ePrintJobOutcome.UnableToCreateOrAppendELF)
 						Return CONST_ERROR_20003(0)
@@ -411,7 +411,7 @@ Partial Public NotInheritable Class EFASTPrint2008
         ptrTheseSchedules.Dispose()
         ptrThisSchedule = Nothing
 
-		RaiseEvent ELFCreated(m_ELFCreateLocation & m_FilingName + ".DOL", m_FilingName)
+		RaiseEvent ELFCreated(m_ELFCreateLocation & m_FilingName + If(gblnAppend Or m_bCreateDOL, ".DOL", ".FIL"), m_FilingName)
 
 		If myDOLEncrypt = True Then
 			'EncryptDOL returns TRUE if successful...
@@ -423,7 +423,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             RaiseProcessStatusEvent(theJobNumber.ToString, Me.ThePrintJobName, "", Now.ToString, ePrintJobOutcome.EncryptionComplete)
         End If
 
-        RaiseProcessStatusEvent(theJobNumber.ToString, Me.ThePrintJobName, m_ELFCreateLocation & m_FilingName + ".DOL", Now.ToString, ePrintJobOutcome.ELFFilingSaved)
+        RaiseProcessStatusEvent(theJobNumber.ToString, Me.ThePrintJobName, m_ELFCreateLocation & m_FilingName + If(gblnAppend Or m_bCreateDOL, ".DOL", ".FIL"), Now.ToString, ePrintJobOutcome.ELFFilingSaved)
 
         ' Reached only when no step above returned early.
         CreateELF = 0
