@@ -15,7 +15,7 @@ using Xunit;
 
 namespace Common.Tests
 {
-    public class EFileSendTests : IDisposable
+    public partial class EFileSendTests : IDisposable
     {
         private readonly String dir;
         private frmMain form;
@@ -29,6 +29,10 @@ namespace Common.Tests
 
         public void Dispose()
         {
+            if (service != null)
+            {
+                service.Stop();
+            }
             if (form != null && !form.IsDisposed)
             {
                 form.Dispose();
@@ -36,12 +40,12 @@ namespace Common.Tests
             try { Directory.Delete(dir, true); } catch { }
         }
 
-        private String AddEFile(String ssn, String name, String spouseSsn, String spouseName, String jointly, String form)
+        private String AddEFile(String ssn, String name, String spouseSsn, String spouseName, String jointly, String form, String withheld = "980.00")
         {
             String f = Path.Combine(dir, "Transmit", "EFile_N38U" + ssn + "PR.xml");
-            File.WriteAllText(f, "<PR_1040><SoftwareID>PRSW2008</SoftwareID><Taxpayer><SSN>" + ssn + "</SSN><Name>" + name
+            File.WriteAllText(f, "<PR_1040><SoftwareID>PRSW2008</SoftwareID><TaxYear>2008</TaxYear><Taxpayer><SSN>" + ssn + "</SSN><Name>" + name
                 + "</Name></Taxpayer><Spouse><SSN>" + spouseSsn + "</SSN><Name>" + spouseName + "</Name></Spouse><FilingJointly>"
-                + jointly + "</FilingJointly><Form>" + form + "</Form></PR_1040>");
+                + jointly + "</FilingJointly><Form>" + form + "</Form><Income>21400.00</Income><TaxWithheld>" + withheld + "</TaxWithheld></PR_1040>");
             return f;
         }
 
@@ -49,6 +53,7 @@ namespace Common.Tests
         private void StartProgram()
         {
             ConvertHelper.ApplicationPath = dir;
+            ConvertHelper.SLogin = new Common.ETIE.SpecialistLogin();
             ConvertHelper.cfg = new WConfig();
             ConvertHelper.cfg.Load();
             ConvertHelper.InitDBs();
