@@ -1,8 +1,10 @@
 ' The host's part for EFASTPrint2005: starts the spooler, builds a 2005 filing (a Form 5500 with a
-' Schedule A and attachments) from the command line, queues it as an ELF job, prints the events
-' and the files written, and stops the spooler.
+' Schedule A and attachments) from the command line, queues it as an ELF job (or, with --print,
+' --compress or --save-images, as a job that prints and/or saves the page images, then writes the
+' ELF), prints the events and the files written, and stops the spooler. --modem KEY writes a modem
+' DOL encrypted with the filer's encryption key KEY.
 '
-'   Example2005 <output folder> <filing name> <EFIN> <EIN> <plan name> [attachment file ...]
+'   Example2005 <output folder> <filing name> <EFIN> <EIN> <plan name> [--print] [--compress] [--save-images] [--modem KEY] [attachment file ...]
 Imports System.IO
 Imports System.Threading
 Imports EFAST
@@ -14,9 +16,21 @@ Module Program
 
     Function Main(ByVal args() As String) As Integer
         If args.Length < 5 Then
-            Console.WriteLine("usage: Example2005 <output folder> <filing name> <EFIN> <EIN> <plan name> [attachment file ...]")
+            Console.WriteLine("usage: Example2005 <output folder> <filing name> <EFIN> <EIN> <plan name> [--print] [--compress] [--save-images] [--modem KEY] [attachment file ...]")
             Return 2
         End If
+        Dim print, compress, saveImages As Boolean
+        Dim modemKey As String = Nothing
+        Dim attachments As New List(Of String)
+        For i As Integer = 5 To args.Length - 1
+            Select Case args(i)
+                Case "--print" : print = True
+                Case "--compress" : print = True : compress = True
+                Case "--save-images" : saveImages = True
+                Case "--modem" : i += 1 : modemKey = args(i)
+                Case Else : attachments.Add(args(i))
+            End Select
+        Next
         Dim folder As String = Path.GetFullPath(args(0)) & Path.DirectorySeparatorChar
         Directory.CreateDirectory(folder)
 
@@ -38,6 +52,18 @@ Module Program
             .ThePrintJobNumber = 1
             .ThePrintJobName = "Example 2005 filing " & args(1)
             .ThePrintJobType = EFASTPrint2005.ePrintJobType.CreateElfJobType
+            If print Or saveImages Then
+                .ThePrintJobType = EFASTPrint2005.ePrintJobType.PrintWithOptions
+                .ThePrintWithOptionsJobTypePrintImages = print
+                .ThePrintWithOptionsJobTypeSaveImages = saveImages
+                .TheELFOption = EFASTPrint2005.eELF.CreateELF
+                .ImageLocation = folder & "Images"
+            End If
+            If modemKey IsNot Nothing Then
+                .TransmissionType = TransType.Modem
+                .EncryptionKey = modemKey
+                .TheDOLEncrypt = True
+            End If
         End With
 
         Dim ds As DataSet = Filing.TheEFAST_DS
@@ -54,22 +80,22 @@ Module Program
         schA.Fields(ds)("INS-CARRIER-NAME").Value = "Mutual Carrier"
         schA.Fields(ds)("INS-PERSONS-COVERED-CNT").Value = "40"
 
-        For i As Integer = 5 To args.Length - 1
+        For Each attachmentFile As String In attachments
             Dim att As New Attachment()
-            att.FileName = Path.GetFullPath(args(i))
+            att.FileName = Path.GetFullPath(attachmentFile)
             att.Attachment_Format = Att_Format.PDF
             att.Attachment_Type = Att_Types.Other
             att.AttachTo = Att_To.Filing
             Filing.Attachments.Add(att)
         Next
 
-        Dim jobNumber As Integer = PrintSpooler.AddPrintJobToSpooler(Filing, False)
+        Dim jobNumber As Integer = PrintSpooler.AddPrintJobToSpooler(Filing, compress)
         Console.WriteLine("queued job " & jobNumber)
-        If Not JobDone.WaitOne(30000) Then Console.WriteLine("job did not finish in 30 s")
+        If Not JobDone.WaitOne(120000) Then Console.WriteLine("job did not finish in 120 s")
 
         Console.WriteLine("files written in " & folder & ":")
-        For Each f As String In Directory.GetFiles(folder)
-            Console.WriteLine("  " & Path.GetFileName(f) & " (" & New FileInfo(f).Length & " bytes)")
+        For Each f As String In Directory.GetFiles(folder, "*", SearchOption.AllDirectories)
+            Console.WriteLine("  " & f.Substring(folder.Length) & " (" & New FileInfo(f).Length & " bytes)")
         Next
 
         spooler.TheThread.Abort()
@@ -81,8 +107,23 @@ Module Program
     Private Sub Filing_EFASTProcessJobOutcome(ByVal TheJobNumber As Integer, ByVal ThePrintJobName As String, ByVal Comments As String, _
             ByVal TheDateTime As String, ByVal ThePrintJobOutcome As EFASTPrint2005.ePrintJobOutcome, ByVal theFolder As String, ByVal thePrinter As String) _
             Handles Filing.EFASTProcessJobOutcome
-        Console.WriteLine("outcome: job " & TheJobNumber & " " & ThePrintJobOutcome.ToString & If(Comments <> "", " - " & Comments, ""))
-        If ThePrintJobOutcome <> EFASTPrint2005.ePrintJobOutcome.InPrintQueue AndAlso Filing.TheIsPrintJobComplete Then JobDone.Set()
+        Console.WriteLine("outcome: job " & TheJobNumber & " " & ThePrintJobOutcome.ToString & If(Comments <> "", " - " & Comments, "") & _
+                If(thePrinter <> "", " (printer " & thePrinter & ")", ""))
+        ' A job that prints or saves ends with FilingProcessed (or UnableToProcessFiling) once its ELF is written.
+        If Filing.ThePrintJobType = EFASTPrint2005.ePrintJobType.PrintWithOptions Then
+            If ThePrintJobOutcome = EFASTPrint2005.ePrintJobOutcome.FilingProcessed OrElse _
+                ThePrintJobOutcome = EFASTPrint2005.ePrintJobOutcome.UnableToProcessFiling Then JobDone.Set()
+        ElseIf ThePrintJobOutcome <> EFASTPrint2005.ePrintJobOutcome.InPrintQueue AndAlso Filing.TheIsPrintJobComplete Then
+            JobDone.Set()
+        End If
+    End Sub
+
+    Private Sub Filing_PagePrinted(ByVal PageNumber As Integer) Handles Filing.PagePrinted
+        Console.WriteLine("page printed: " & PageNumber)
+    End Sub
+
+    Private Sub Filing_EncryptionComplete(ByVal FullFilePath As String, ByVal FilingName As String) Handles Filing.EncryptionComplete
+        Console.WriteLine("EncryptionComplete: " & FullFilePath)
     End Sub
 
     Private Sub Filing_ELFCreated(ByVal FullFilePath As String, ByVal FilingName As String) Handles Filing.ELFCreated

@@ -326,7 +326,12 @@ Partial Public NotInheritable Class EFASTPrint2005
                 'definition outside of namespace to access
                 If Not (PrinterName Is Nothing) AndAlso PrinterName <> "" Then
 
-                    myPD.PrinterSettings.PrinterName = PrinterName
+                    ' Mono throws on a printer name it does not know, where .NET leaves the settings
+                    ' invalid; IsValid below reports it either way.
+                    Try
+                        myPD.PrinterSettings.PrinterName = PrinterName
+                    Catch ex As NullReferenceException
+                    End Try
                     If Not myPD.PrinterSettings.IsValid Then
 
                         myPrintStartTimeNow = Date.Now
@@ -356,10 +361,10 @@ Partial Public NotInheritable Class EFASTPrint2005
                 'MOVED HERE BECAUSE THE PRINTERRESOLUTION IS NOT AVAILABLE UNTIL AFTER THE PRINTER IS "SELECTED", BUT WE NEED TO CONSISTENTLY MEASURE THE SIZE OF THINGS BY PIXELS
                 Dim PrintRes As Printing.PrinterResolution
                 For Each PrintRes In myPD.PrinterSettings.PrinterResolutions
-                    If PrintRes.X > 300 And PrintRes.X < myPD.PrinterSettings.DefaultPageSettings.PrinterResolution.X Then
-                        myPD.PrinterSettings.DefaultPageSettings.PrinterResolution = PrintRes
+                    If PrintRes.X > 300 And PrintRes.X < myPD.DefaultPageSettings.PrinterResolution.X Then
+                        myPD.DefaultPageSettings.PrinterResolution = PrintRes
                     ElseIf PrintRes.X = 300 Then
-                        myPD.PrinterSettings.DefaultPageSettings.PrinterResolution = PrintRes
+                        myPD.DefaultPageSettings.PrinterResolution = PrintRes
                         Exit For
                     End If
                 Next PrintRes
@@ -370,13 +375,13 @@ Partial Public NotInheritable Class EFASTPrint2005
                     RaiseProcessStatusEvent(theJobNumber, thePrintJobName, "", myPrintStartTimeNow.ToString, ePrintJobOutcome.InvalidPrinterSettings)
                     Debug.Assert(False)
                     Exit Function
-                ElseIf myPD.PrinterSettings.DefaultPageSettings.PrinterResolution.X < 300 Then
+                ElseIf myPD.DefaultPageSettings.PrinterResolution.X < 300 Then
                     myPrintStartTimeNow = Date.Now
                     RaiseProcessStatusEvent(theJobNumber, thePrintJobName, "", myPrintStartTimeNow.ToString, ePrintJobOutcome.HorizontalPrinterResolutionTooLow)
                     RaiseMessage(CONST_ERROR_10007)
                     Debug.Assert(False)
                     Exit Function
-                ElseIf myPD.PrinterSettings.DefaultPageSettings.PrinterResolution.Y < 300 Then
+                ElseIf myPD.DefaultPageSettings.PrinterResolution.Y < 300 Then
                     myPrintStartTimeNow = Date.Now
                     RaiseProcessStatusEvent(theJobNumber, thePrintJobName, "", myPrintStartTimeNow.ToString, ePrintJobOutcome.VerticalPrinterResolutionTooLow)
                     RaiseMessage(CONST_ERROR_10007)
@@ -391,7 +396,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                     Dim thePaperSource As System.Drawing.Printing.PaperSource
                     For Each thePaperSource In myPD.PrinterSettings.PaperSources
                         If UCase(Trim(PrinterTray)) = UCase(Trim(thePaperSource.SourceName)) Then
-                            myPD.PrinterSettings.DefaultPageSettings.PaperSource = thePaperSource
+                            myPD.DefaultPageSettings.PaperSource = thePaperSource
                             blnTrayFound = True
                             Exit For
                         End If

@@ -329,7 +329,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                 strFilingRecord = (strTransRecord & strFilingRecord & strSummary)
                 ' For a modem transmission, the plain .DOL and its attachments are written to the
                 ' temporary folder first. The encryptor then writes the encrypted .DOL into the
-                ' create location. After that the plain copy is deleted and a .RDY file marks the
+                ' create location. After that the plain copies are deleted and a .RDY file marks the
                 ' filing as ready.
                 If TransmissionType = TransType.Modem Then
                     'Copy File to temp location
@@ -350,8 +350,8 @@ Partial Public NotInheritable Class EFASTPrint2005
                         ' A return value of zero from EFAST_EncryptDOL means the encryption
                         ' succeeded.
                         If lngLastError = 0 Then
-                            'Move the file
-                            Kill(m_ELFTempCreateLocation & m_FilingName & ".DOL")
+                            'Move the files: the DOL and its attachments
+                            Kill(m_ELFTempCreateLocation & m_FilingName & ".*")
                             'Create .RDY File
                             Dim RDY_Writer As New System.IO.StreamWriter(m_ELFCreateLocation & m_FilingName & ".RDY")
                             ' Writes the "JF" placeholder line, leaving room for the filing type.

@@ -109,7 +109,9 @@ Partial Public NotInheritable Class EFASTPrint2005
 
     Private Declare Ansi Function DeviceCapabilities Lib "winspool.drv" Alias "DeviceCapabilitiesA" (ByVal lpDeviceName As String, ByVal lpPort As String, ByVal iIndex As Integer, ByVal lpOutput As String, ByVal dev As Integer) As Integer
 
-    Public Declare Function DeleteObject Lib "gdi32.dll" (ByVal hObject As IntPtr) As Boolean
+    ' Under Mono gdi32 is libgdiplus and the handle GetHbitmap gives is a GDI+ image, which
+    ' GdipDisposeImage frees.
+    Public Declare Function DeleteObject Lib "gdi32.dll" Alias "GdipDisposeImage" (ByVal hObject As IntPtr) As Boolean
 
 
     Private msForms() As String = New String() {"", "", "5  ", "", "Z  ", "", "A  ", "", "B  ", "", "C  ", "", "D  ", "", "E  ", "", "F  ", "", "H  ", "", "I  ", "", "R  ", "", "G  ", "", "P  ", "", "T  ", "", "SSA"}

@@ -1,6 +1,8 @@
+Imports System.Drawing
 Imports System.IO
 Imports System.Threading
 Imports EFAST
+Imports ZXing
 Imports Outcome = EFAST.EFASTPrint2005.ePrintJobOutcome
 
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
@@ -15,6 +17,8 @@ Friend Class Host
     Public ReadOnly Comments As New List(Of String)
     Public ReadOnly Messages As New List(Of Integer)
     Public ReadOnly Created As New List(Of String)
+    Public ReadOnly PagesPrinted As New List(Of Integer)
+    Public ReadOnly Encrypted As New List(Of String)
     Public Acknowledge As Boolean
 
     Public Sub New(Optional ByVal folder As String = Nothing, Optional ByVal jobNumber As Integer = 1)
@@ -24,6 +28,8 @@ Friend Class Host
         AddHandler Filing.EFASTProcessJobOutcome, AddressOf OnOutcome
         AddHandler Filing.Message, Sub(n, d) Messages.Add(n)
         AddHandler Filing.ELFCreated, Sub(p, n) Created.Add(p)
+        AddHandler Filing.PagePrinted, Sub(n) PagesPrinted.Add(n)
+        AddHandler Filing.EncryptionComplete, Sub(p, n) Encrypted.Add(p)
         With Filing
             .ELFCreateLocation = Me.Folder
             .FilingName = "PLAN2005"
@@ -74,6 +80,19 @@ Friend Class Host
         Return Me
     End Function
 
+    ' A modem DOL filer with an encryption key of its own.
+    Public Function Modem() As Host
+        Filing.TransmissionType = TransType.Modem
+        Filing.CreateDOL = True
+        Filing.EncryptionKey = "filer key"
+        Return Me
+    End Function
+
+    ' A plan name no other filing has.
+    Public Shared Function Marker() As String
+        Return "PLAN " & Guid.NewGuid().ToString("N").Substring(0, 6).ToUpperInvariant()
+    End Function
+
     Public Function Has(ByVal anOutcome As Outcome) As Boolean
         SyncLock Outcomes
             Return Outcomes.Contains(anOutcome)
@@ -90,6 +109,78 @@ Friend Class Host
 
     Public Function Text(ByVal fileName As String) As String
         Return File.ReadAllText(Folder & fileName)
+    End Function
+
+    ' Queues the filing as a job of the given type on a spooler of its own and waits for the outcome.
+    Public Function RunJob(ByVal jobType As EFASTPrint2005.ePrintJobType, ByVal compress As Boolean, ByVal last As Outcome) As Boolean
+        Dim spooler As PrintSpooler = StartSpooler()
+        Try
+            Filing.ThePrintJobType = jobType
+            PrintSpooler.AddPrintJobToSpooler(Filing, compress)
+            Return WaitFor(last, 60000)
+        Finally
+            [Stop](spooler)
+        End Try
+    End Function
+
+    ' What the PDF printer wrote for a job: the first PDF in ~/PDF written since the test began
+    ' whose text or barcodes hold the marker, with its text and the barcodes found on each page.
+    Public Class Printout
+        Public Text As String
+        Public ReadOnly Pages As New List(Of String())
+    End Class
+
+    Public Shared Function FindPrintout(ByVal marker As String, ByVal since As Date) As Printout
+        Dim outbox As String = Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF")
+        Dim seen As New List(Of String)
+        Dim limit As Date = Now.AddSeconds(60)
+        Do While Now < limit
+            If Directory.Exists(outbox) Then
+                For Each pdf As String In Directory.GetFiles(outbox, "*.pdf")
+                    If seen.Contains(pdf) OrElse File.GetLastWriteTime(pdf) < since.AddSeconds(-1) Then Continue For
+                    If Run("pdfinfo", pdf) Is Nothing Then Continue For
+                    seen.Add(pdf)
+                    Dim found As New Printout With {.Text = Run("pdftotext", pdf, "-")}
+                    Dim pngs As String = Path.Combine(Path.GetTempPath(), "efast2005-" & Guid.NewGuid().ToString("N"))
+                    Run("pdftoppm", "-r", "300", "-png", pdf, pngs)
+                    For Each png As String In Directory.GetFiles(Path.GetTempPath(), Path.GetFileName(pngs) & "*.png").OrderBy(Function(f) f)
+                        found.Pages.Add(Barcodes(png))
+                        File.Delete(png)
+                    Next
+                    If found.Text.Contains(marker) OrElse found.Pages.Any(Function(p) p.Any(Function(b) b.Contains(marker))) Then
+                        File.Delete(pdf)
+                        Return found
+                    End If
+                Next
+            End If
+            Thread.Sleep(500)
+        Loop
+        Return Nothing
+    End Function
+
+    ' The texts of the PDF417 and Code 39 symbols on a page image.
+    Public Shared Function Barcodes(ByVal imageFile As String) As String()
+        Dim reader As New BarcodeReader()
+        reader.Options.TryHarder = True
+        reader.Options.PossibleFormats = New List(Of BarcodeFormat) From {BarcodeFormat.PDF_417, BarcodeFormat.CODE_39}
+        Using page As New Bitmap(imageFile)
+            Dim found() As Result = reader.DecodeMultiple(page)
+            If found Is Nothing Then Return New String() {}
+            Return found.Select(Function(r) r.Text).ToArray()
+        End Using
+    End Function
+
+    ' Runs a poppler tool; its output, or Nothing when it fails.
+    Private Shared Function Run(ByVal tool As String, ByVal ParamArray arguments() As String) As String
+        Dim info As New ProcessStartInfo(tool, String.Join(" ", arguments.Select(Function(a) """" & a & """")))
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        Using p As Process = Process.Start(info)
+            Dim output As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return If(p.ExitCode = 0, output, Nothing)
+        End Using
     End Function
 
     ' A spooler thread for one test; Stop ends it.

@@ -141,4 +141,126 @@ Public Class JobTests
         Assert.Contains("ePrintJobOutcome: UnableToReadFileForELFAppend", lines)
     End Sub
 
+    ' Issue 9: rendering. Each filing carries a plan name of its own, by which its printout is found.
+
+    <Fact>
+    Public Sub PrintsTheFilingWithItsMarksAndBarcodes()
+        Dim since As Date = Now
+        Dim marker As String = Host.Marker()
+        Dim h As Host = New Host().WithFiling(marker)
+        Assert.True(h.RunJob(EFASTPrint2005.ePrintJobType.PrintOnly, False, Outcome.SpooledToPrinter))
+        Assert.Equal(New Integer() {0, 1, 2, 3}, h.PagesPrinted.ToArray())
+        Assert.Equal("THIS IS NOT A VALID EFAST FORM", h.Filing.Pages(0).PageHeader)
+
+        Dim printout As Host.Printout = Host.FindPrintout(marker, since)
+        Assert.Equal(4, printout.Pages.Count)
+        Assert.Contains(h.Filing.GetBarcodeString(0).TrimEnd(Chr(0)), printout.Pages(0))
+        ' Form 02, year 05, vendor XX (no vendor key), page 01, "0" and the check character.
+        Assert.Contains("0205XX010V", printout.Pages(0))
+        Assert.Contains("0605XX010Z", printout.Pages(3))
+    End Sub
+
+    <Fact>
+    Public Sub PrintsTheFilingCompressed()
+        Dim since As Date = Now
+        Dim marker As String = Host.Marker()
+        Dim h As Host = New Host().WithFiling(marker)
+        Assert.True(h.RunJob(EFASTPrint2005.ePrintJobType.PrintOnly, True, Outcome.SpooledToPrinter))
+        Assert.False(h.Has(Outcome.UnableToCompressImage))
+
+        Dim printout As Host.Printout = Host.FindPrintout(marker, since)
+        Assert.Equal(4, printout.Pages.Count)
+        Assert.Contains(h.Filing.GetBarcodeString(3).TrimEnd(Chr(0)), printout.Pages(3))
+        Assert.Contains("0205XX010V", printout.Pages(0))
+    End Sub
+
+    <Fact>
+    Public Sub SavesThePageImagesInImageLocation()
+        Dim h As Host = New Host().WithFiling()
+        h.Filing.ImageLocation = h.Folder & "Images"
+        h.Filing.ThePrintWithOptionsJobTypeSaveImages = True
+        h.Filing.TheELFOption = EFASTPrint2005.eELF.NoELF
+        Assert.True(h.RunJob(EFASTPrint2005.ePrintJobType.PrintWithOptions, False, Outcome.FilingProcessed))
+        Assert.True(h.Has(Outcome.FilingSaved))
+
+        Dim images() As String = Directory.GetFiles(h.Folder & "Images").Select(Function(f) Path.GetFileName(f)).OrderBy(Function(f) f).ToArray()
+        Assert.Equal(New String() {"0200_0000.PNG", "0201_0001.PNG", "0202_0002.PNG", "0603_0003.PNG"}, images)
+        Dim codes() As String = Host.Barcodes(h.Folder & "Images/0200_0000.PNG")
+        Assert.Contains(h.Filing.GetBarcodeString(0).TrimEnd(Chr(0)), codes)
+        Assert.Contains("0205XX010V", codes)
+    End Sub
+
+    <Fact>
+    Public Sub ProcessWithOptionsPrintsAndSavesThenWritesTheELF()
+        Dim since As Date = Now
+        Dim marker As String = Host.Marker()
+        Dim h As Host = New Host().WithFiling(marker)
+        h.Filing.ImageLocation = h.Folder & "Images"
+        h.Filing.ThePrintWithOptionsJobTypePrintImages = True
+        h.Filing.ThePrintWithOptionsJobTypeSaveImages = True
+        h.Filing.TheELFOption = EFASTPrint2005.eELF.CreateELF
+        Assert.True(h.RunJob(EFASTPrint2005.ePrintJobType.PrintWithOptions, False, Outcome.FilingProcessed))
+
+        Dim steps() As Outcome = {Outcome.SpooledNowSaving, Outcome.FilingSavedNowELF, Outcome.ELFFilingSaved, Outcome.FilingProcessed}
+        Assert.Equal(steps, h.Outcomes.Where(Function(o) steps.Contains(o)).ToArray())
+        Assert.Equal(4, Directory.GetFiles(h.Folder & "Images").Length)
+        Assert.Contains(marker, h.Text("PLAN2005.FIL"))
+        Assert.NotNull(Host.FindPrintout(marker, since))
+    End Sub
+
+    ' Issue 10: a modem DOL, encrypted with the filer's key through efcryp32.
+
+    <Fact>
+    Public Sub ModemDOLIsEncryptedWithItsAttachments()
+        Dim h As Host = New Host().WithFiling().Modem()
+        h.Filing.TheDOLEncrypt = True
+        Assert.Equal(0, h.Filing.CreateELF(1, False))
+
+        Assert.StartsWith("0040****CRYPT", h.Text("PLAN2005.DOL"))
+        Assert.StartsWith("0040****CRYPT", h.Text("PLAN2005.001"))
+        Assert.Equal("JF", h.Text("PLAN2005.RDY").Trim())
+        Assert.Equal(New String() {h.Folder & "PLAN2005.DOL"}, h.Encrypted.ToArray())
+        Assert.True(h.Has(Outcome.EncryptionComplete))
+        ' No plain copy is left behind in the temporary folder.
+        Assert.Empty(Directory.GetFiles(h.Folder & "Temp"))
+
+        Directory.CreateDirectory(h.Folder & "plain")
+        Assert.Equal(0, EFAST_DecryptDOL("filer key", h.Folder, h.Folder & "plain", "PLAN2005.DOL"))
+        Assert.StartsWith("0064****TRANSTEST 123456987654321 M", h.Text("plain/PLAN2005.DOL"))
+        Assert.Equal("%PDF-1.4 report", h.Text("plain/PLAN2005.001"))
+    End Sub
+
+    <Fact>
+    Public Sub EncryptDOLEncryptsAWrittenModemDOL()
+        Dim h As Host = New Host().WithFiling().Modem()
+        h.Filing.TransmissionType = TransType.FloppyDisk
+        h.Filing.CreateELF(1, False)
+        ' The same DOL as a modem transmission (position 35 of its TRANS record).
+        Dim dol As String = h.Text("PLAN2005.DOL")
+        File.WriteAllText(h.Folder & "PLAN2005.DOL", dol.Substring(0, 34) & "M" & dol.Substring(35))
+
+        Assert.True(h.Filing.EncryptDOL(1))
+        Assert.StartsWith("0040****CRYPT", h.Text("PLAN2005.DOL"))
+        Assert.True(File.Exists(h.Folder & "PLAN2005.RDY"))
+        Assert.Equal(New String() {h.Folder & "PLAN2005.DOL"}, h.Encrypted.ToArray())
+        Assert.Empty(Directory.GetFiles(h.Folder & "Temp"))
+    End Sub
+
+    <Fact>
+    Public Sub AppendingToAnEncryptedDOLIsRefused()
+        Dim first As Host = New Host().WithFiling().Modem()
+        first.Filing.CreateELF(1, False)
+        Dim before As String = first.Text("PLAN2005.DOL")
+        Dim second As Host = New Host(first.Folder.TrimEnd(Path.DirectorySeparatorChar)).WithFiling().Modem()
+
+        Assert.Equal(20001, second.Filing.CreateELF(2, True))
+        Assert.Contains(20001, second.Messages)
+        Assert.True(second.Has(Outcome.UnableToCreateOrAppendELF))
+        Assert.Equal(before, second.Text("PLAN2005.DOL"))
+    End Sub
+
+    ' The stand-in's decryption, to read back what was encrypted.
+    Private Declare Function EFAST_DecryptDOL Lib "efcryp32" (ByVal KEY As String, ByVal CipherTextPath As String, _
+            ByVal PlainTextPath As String, ByVal DOLBatchFile As String) As Integer
+
 End Class

@@ -114,4 +114,60 @@ Public Class RuleTests
         Assert.Equal(1, schedules.Count)
     End Sub
 
+    <Fact>
+    Public Sub SeparatorPageComesFirstAndADraftMessageTakesThePlaceOfTheBarcodes()
+        Dim since As Date = Now
+        Dim h As New Host()
+        h.Filing.Pages.AddItem(Pages.FormTypes.Form5500, 1, h.DS)
+        h.Filing.ThePlanName = Host.Marker()
+        h.Filing.ThePrintSeparatorPage = True
+        h.Filing.DraftMessage = "DRAFT - NOT FOR FILING"
+        Assert.True(h.RunJob(EFASTPrint2005.ePrintJobType.PrintOnly, False, Outcome.SpooledToPrinter))
+        Assert.Equal(New Integer() {0, 0}, h.PagesPrinted.ToArray())
+
+        Dim printout As Host.Printout = Host.FindPrintout(h.Filing.ThePlanName, since)
+        Assert.Contains("Filing Separator Page", printout.Text)
+        Assert.Equal(2, printout.Pages.Count)
+        Assert.Empty(printout.Pages(1))
+    End Sub
+
+    <Fact>
+    Public Sub CompressedPrintingSpoolsTheSeparatorPageOnItsOwn()
+        Dim since As Date = Now
+        Dim h As New Host()
+        h.Filing.Pages.AddItem(Pages.FormTypes.Form5500, 1, h.DS)
+        h.Filing.ThePlanName = Host.Marker()
+        h.Filing.ThePrintSeparatorPage = True
+        Assert.True(h.RunJob(EFASTPrint2005.ePrintJobType.PrintOnly, True, Outcome.SpooledToPrinter))
+        Assert.True(h.Has(Outcome.PrintingSeparaterPage))
+
+        Dim printout As Host.Printout = Host.FindPrintout(h.Filing.ThePlanName, since)
+        Assert.Contains("Filing Separator Page", printout.Text)
+        Assert.Equal(1, printout.Pages.Count)
+    End Sub
+
+    <Fact>
+    Public Sub AnUnknownPrinterGivesInvalidPrinterSettings()
+        Dim h As New Host()
+        h.Filing.Pages.AddItem(Pages.FormTypes.Form5500, 1, h.DS)
+        h.Filing.PrinterName = "NO-SUCH-PRINTER"
+        Assert.True(h.RunJob(EFASTPrint2005.ePrintJobType.PrintOnly, False, Outcome.InvalidPrinterSettings))
+        Assert.Contains(10006, h.Messages)
+        Assert.False(h.Has(Outcome.SpooledToPrinter))
+    End Sub
+
+    <Fact>
+    Public Sub EncryptDOLRefusesAMissingOrNonModemDOL()
+        Dim h As Host = New Host().WithFiling().Modem()
+        Assert.False(h.Filing.EncryptDOL(1))
+        Assert.Contains(20011, h.Messages)
+
+        h.Filing.TransmissionType = TransType.FloppyDisk
+        h.Filing.CreateELF(1, False)
+        Assert.False(h.Filing.EncryptDOL(1))
+        Assert.Contains(20012, h.Messages)
+        Assert.StartsWith("0064****TRANS", h.Text("PLAN2005.DOL"))
+        Assert.Empty(h.Encrypted)
+    End Sub
+
 End Class
