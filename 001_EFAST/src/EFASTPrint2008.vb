@@ -419,6 +419,8 @@ Partial Public NotInheritable Class EFASTPrint2008
                     aFormImage = Nothing
                 End If
             Next
+            ' The disposed bitmaps leave the cache, so a later page loads its image again.
+            myFormImages = Nothing
             Return True
         End If
     End Function
