@@ -141,7 +141,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 ' still saved.
                 If lngReturnCode = 0 Then
                     Try
-                        imgBarCode = Image.FromFile(Application.StartupPath & "\BC417.WMF")
+                        imgBarCode = Image.FromFile(Path.Combine(Application.StartupPath, "BC417.WMF"))
                         ' This is the 2D barcode position in pixels at 300 dpi.
                         g.DrawImage(imgBarCode, 225, 2505)
                     Catch exSaveIMG4 As Exception
@@ -181,7 +181,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 strReturnCodeDescription = _Barcode.Print_Barcode_Ex()
                 If strReturnCodeDescription = "0" Then
                     Try
-                        imgBarCode1D = Image.FromFile(Application.StartupPath & "\BC39.WMF")
+                        imgBarCode1D = Image.FromFile(Path.Combine(Application.StartupPath, "BC39.WMF"))
                         g.DrawImage(imgBarCode1D, 795, 2900)
                         If TraceWrapper.DoTrace(TraceLevel.Verbose) Then
                             Dim myStackTrace As New StackTrace(True)
@@ -225,6 +225,8 @@ Partial Public NotInheritable Class EFASTPrint2008
                 ' next page rewrites the same file.
                 If imgBarCode IsNot Nothing Then imgBarCode.Dispose()
                 If imgBarCode1D IsNot Nothing Then imgBarCode1D.Dispose()
+                ' The barcode object is shared with the print paths, which draw onto the page.
+                _Barcode.OutputOption = 3
             End If
 
         End If
@@ -297,9 +299,9 @@ Partial Public NotInheritable Class EFASTPrint2008
             myFormBitmap.Dispose()
         End If
 
+        g.Dispose()
         myBitmap.Dispose()
         myBitmapNew.Dispose()
-        g.Dispose()
 
 
     End Function

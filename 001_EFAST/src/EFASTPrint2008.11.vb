@@ -15,6 +15,12 @@ Partial Public NotInheritable Class EFASTPrint2008
 
 #Region " Methods "
     ''' <summary>
+    ''' libgdiplus (Mono) places text on a printer page in points whatever the page unit, so
+    ''' there the printed pages are drawn on a bitmap first.
+    ''' </summary>
+    Private Shared ReadOnly myIsTextPlacedInPoints As Boolean = Type.GetType("Mono.Runtime") IsNot Nothing
+
+    ''' <summary>
     ''' Renders one page into a 300 DPI bitmap, hands it to the RLE compressor, then adds barcodes
     ''' on non-draft pages and ends the page. Returns False when the form ID is invalid or
     ''' compression fails, and both failures are also raised as status events.
@@ -230,9 +236,9 @@ Partial Public NotInheritable Class EFASTPrint2008
 
         ' EndPage runs on both the draft and non-draft paths, after any barcodes.
         myRLECompress.EndPage()
+        myImgGraphicPrintFast.Dispose()
         MyBitmapPrintFast.Dispose()
         MyBitmap.Dispose()
-        myImgGraphicPrintFast.Dispose()
         Return True
     End Function
 
@@ -300,7 +306,8 @@ Partial Public NotInheritable Class EFASTPrint2008
                 PrintPageWithCompression(MyGraphics, theJobNumber, ImgBarcode)
             Else
                 MyGraphics.PageUnit = GraphicsUnit.Document
-                If myPrintToFile Then
+                ' Under Mono the page is drawn on a bitmap first, as for a print to file.
+                If myPrintToFile OrElse myIsTextPlacedInPoints Then
                     If Not LocalPrintToFile(MyGraphics, theJobNumber, ImgBarcode) Then
                         If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                             Dim usecStackTrace As New StackTrace(True)
@@ -418,9 +425,8 @@ Partial Public NotInheritable Class EFASTPrint2008
             ' barcodes.
             If FormID <> 32 And FormID <> 50 And FormID <> 52 Then ' 50 is the Batch Cover Sheet - no barcodes
                 Dim lBarcodeHDC As IntPtr = MyGraphics.GetHdc()
-                MyGraphics.ReleaseHdc(lBarcodeHDC)
                 _Barcode.MessageBuffer2D = Left(BuildBarcodeString(PRINT_PAGEINDEX), 1325) & vbNullChar
-                _Barcode.OutputHDC = lBarcodeHDC.ToInt32
+                _Barcode.OutputHDC = lBarcodeHDC
                 _Barcode.Preferences = 65536 ' for output hdc
                 _Barcode.XPosInInches = 0.5 ' Offset in inches on the actual page
                 _Barcode.YPosInInches = 8.2
@@ -451,6 +457,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 _Barcode.XPosInInches = 2.4
                 _Barcode.YPosInInches = 9.6
                 lRet = _Barcode.Print_Barcode
+                MyGraphics.ReleaseHdc(lBarcodeHDC)
 
                 If TraceWrapper.DoTrace(TraceLevel.Verbose) Then
                     Dim usecStackTrace As New StackTrace(True)
@@ -473,7 +480,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             ' releases it.
             Dim bmphandle As System.IntPtr = aBitmapIn.GetHbitmap()
             'start of compression and printing
-            myRLECompress.RLECompressAndPrint(bmphandle.ToInt32, 0, mciFormCount)
+            myRLECompress.RLECompressAndPrint(bmphandle, 0, mciFormCount)
 
             'destroy the bitmap handle
             DeleteObject(bmphandle)
@@ -516,16 +523,16 @@ Partial Public NotInheritable Class EFASTPrint2008
             'start of compression and printing
 
             If myPrintToFile Then
-                myRLECompress.RLECompressOnly(bmphandle.ToInt32, "c:\testcompress" & m_rleCompressReentrancy.ToString & ".bmp")
+                myRLECompress.RLECompressOnly(bmphandle, "c:\testcompress" & m_rleCompressReentrancy.ToString & ".bmp")
                 DeleteObject(bmphandle)
                 m_rleCompressReentrancy = m_rleCompressReentrancy + 1
             Else
                 ' The second argument is 1 for landscape and 0 for portrait. This test has to stay
                 ' in step with the landscape test in PrintPageWithCompression.
                 If _Pages(PRINT_PAGEINDEX).FormID = 32 And _Pages(PRINT_PAGEINDEX).PageNumber = 2 Then ' Landscape orientation (Safe Harbor)
-                    myRLECompress.RLECompressAndPrint(bmphandle.ToInt32, 1, GetTrayType(_Pages(PRINT_PAGEINDEX).PrinterTray))
+                    myRLECompress.RLECompressAndPrint(bmphandle, 1, GetTrayType(_Pages(PRINT_PAGEINDEX).PrinterTray))
                 Else
-                    myRLECompress.RLECompressAndPrint(bmphandle.ToInt32, 0, GetTrayType(_Pages(PRINT_PAGEINDEX).PrinterTray))
+                    myRLECompress.RLECompressAndPrint(bmphandle, 0, GetTrayType(_Pages(PRINT_PAGEINDEX).PrinterTray))
                 End If
                 'destroy the bitmap handle
                 DeleteObject(bmphandle)

@@ -397,6 +397,10 @@ Proc_Err:
                             ' The file is moved, not copied. From here the only plain copy is in
                             ' the temp folder until encryption succeeds.
                             File.Move(m_ELFCreateLocation & m_FilingName & fileExtension, m_ELFTempCreateLocation & m_FilingName & fileExtension)
+                            ' The attachment files (FilingName.NNN) go with it, to be encrypted too.
+                            For Each attachmentFile As String In Directory.GetFiles(m_ELFCreateLocation, m_FilingName & ".*")
+                                If UCase(Path.GetExtension(attachmentFile)) Like ".[0-9A-F][0-9A-F][0-9A-F]" Then File.Move(attachmentFile, m_ELFTempCreateLocation & Path.GetFileName(attachmentFile))
+                            Next
 
                             ' Reads the plain file from the temp folder and writes the encrypted
                             ' file under the same name in the create location. A nonzero status
@@ -413,7 +417,7 @@ Proc_Err:
                                 streamW.Close()
 
                                 RaiseEvent EncryptionComplete(m_ELFCreateLocation & m_FilingName & fileExtension, m_FilingName)
-
+                                Return True
                             Else
                                 RaiseMessage(CONST_ERROR_20009)
                                 RaiseProcessStatusEvent(theJobNumber.ToString(), ThePrintJobName, CONST_ERROR_20009(1), Now.ToString(), ePrintJobOutcome.UnableToEncryptFiling)

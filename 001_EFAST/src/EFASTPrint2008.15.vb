@@ -586,16 +586,13 @@ Partial Public NotInheritable Class EFASTPrint2008
     '
     Public Class Win32API
         ''' <summary>
-        ''' RtlMoveMemory copies cbCopy bytes from hpvSource to the address in hpvDest. hpvDest is a
-        ''' raw address marshaled as a 32-bit integer, not an array. cbCopy must not exceed
-        ''' hpvSource.Length or the space available at hpvDest.
+        ''' Copies cbCopy bytes from hpvSource to the address in hpvDest, as RtlMoveMemory did.
+        ''' cbCopy must not exceed hpvSource.Length or the space available at hpvDest.
         ''' </summary>
-        <DllImport("KERNEL32.DLL", EntryPoint:="RtlMoveMemory", ExactSpelling:=True, CharSet:=CharSet.Auto, _
-                   SetLastError:=True, CallingConvention:=CallingConvention.StdCall)> _
-        Public Overloads Shared Sub CopyArrayTo(<[In]()> <MarshalAs(UnmanagedType.I4)> _
-                                 ByVal hpvDest As Integer, _
-                                 <[In](), Out()> ByVal hpvSource As Byte(), _
+        Public Overloads Shared Sub CopyArrayTo(ByVal hpvDest As IntPtr, _
+                                 ByVal hpvSource As Byte(), _
                                  ByVal cbCopy As Integer)
+            Marshal.Copy(hpvSource, 0, hpvDest, cbCopy)
         End Sub
     End Class
 

@@ -141,7 +141,12 @@ Partial Public NotInheritable Class EFASTPrint2008
         AddHandler myPD.QueryPageSettings, AddressOf SetPrintPageSettings
 
         If Not PrinterName Is Nothing AndAlso PrinterName <> "" Then
-            myPD.PrinterSettings.PrinterName = PrinterName
+            ' Mono throws on a printer name it does not know, where .NET leaves the settings
+            ' invalid; IsValid below reports it either way.
+            Try
+                myPD.PrinterSettings.PrinterName = PrinterName
+            Catch ex As NullReferenceException
+            End Try
 
             If Not myPD.PrinterSettings.IsValid Then
                 myDate3 = System.DateTime.Now
@@ -404,13 +409,13 @@ Partial Public NotInheritable Class EFASTPrint2008
         Dim rect As New Rectangle(0, 0, width, height)
         Dim bmData As BitmapData = destBM.LockBits(rect, ImageLockMode.WriteOnly, PixelFormat.Format8bppIndexed)
         Dim ptr As IntPtr = bmData.Scan0
-        Dim destPtr As Integer
+        Dim destPtr As IntPtr
 
         If bmData.Stride > 0 Then
-            destPtr = ptr.ToInt32
+            destPtr = ptr
         Else
             'If the stride is negative, Scan0 points to the last scan line in the buffer.
-            destPtr = ptr.ToInt32 + bmData.Stride * (height - 1)
+            destPtr = ptr + bmData.Stride * (height - 1)
         End If
 
         Dim strideAbs As Integer = Math.Abs(bmData.Stride)
@@ -432,9 +437,10 @@ Partial Public NotInheritable Class EFASTPrint2008
                 ' absolute stride. Padding bytes past width stay zero.
                 Dim index As Integer = y * strideAbs + x
 
-                Dim R As Byte = m_PixBytes(CInt(pixPos))
+                ' A 24bppRgb pixel is stored as the bytes B, G, R.
+                Dim B As Byte = m_PixBytes(CInt(pixPos))
                 Dim G As Byte = m_PixBytes(CInt(pixPos + 1))
-                Dim B As Byte = m_PixBytes(CInt(pixPos + 2))
+                Dim R As Byte = m_PixBytes(CInt(pixPos + 2))
                 pixPos += 3
 
                 'NTSC weighting formula: Y = 0.299 * R + 0.587 * G + 0.114 * B

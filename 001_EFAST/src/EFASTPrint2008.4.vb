@@ -130,7 +130,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                             myPD.PrinterSettings.PrintToFile = True
                             ' The stored name is a folder up to here; from this line on it holds
                             ' the full .PRN file path.
-                            m_OutputFilename = m_OutputFilename & "\" & thePrintJobName & ".PRN"
+                            m_OutputFilename = IO.Path.Combine(m_OutputFilename, thePrintJobName & ".PRN")
                             myPD.PrinterSettings.PrintFileName = m_OutputFilename
                             myPrintToFile = True
                         End If
@@ -201,7 +201,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 ' The Flush frame closes the multi-frame TIFF. It must follow the last page and
                 ' come before the bitmap is disposed, or the file is left unfinished.
                 myEncoderParameters.Param(0) = New System.Drawing.Imaging.EncoderParameter(myEncoder, EncoderValue.Flush)
-                multiPageTIFBitmap.SaveAdd(myEncoderParameters)
+                multiPageTIF.Close()
 
                 If Not (myEncoderParameters.Param(0) Is Nothing) Then
                     myEncoderParameters.Param(0).Dispose()

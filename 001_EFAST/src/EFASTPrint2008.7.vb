@@ -16,7 +16,17 @@ Partial Public NotInheritable Class EFASTPrint2008
         ' The separator is sent as its own physical page. HasMorePages is set to True and the
         ' index is not advanced, so the next call prints page PRINT_PAGEINDEX itself.
         If myPrintSeparatorPage Then
-            PrintSeparator(Sender, e)
+            If myIsTextPlacedInPoints Then
+                ' The separator drawn on a bitmap, as for compressed printing.
+                Dim aSeparatorBitmap As New Bitmap(2550, 3300)
+                aSeparatorBitmap.SetResolution(300, 300)
+                DrawSeparatorPageOnBitmap(aSeparatorBitmap)
+                e.Graphics.PageUnit = GraphicsUnit.Document
+                e.Graphics.DrawImage(aSeparatorBitmap, 0, 0)
+                aSeparatorBitmap.Dispose()
+            Else
+                PrintSeparator(Sender, e)
+            End If
             myPrintSeparatorPage = False
             e.HasMorePages = True
             RaiseEvent PagePrinted(PRINT_PAGEINDEX)

@@ -7,6 +7,7 @@ Imports System.drawing.text
 Imports System.Drawing.Printing
 Imports System.IO
 Imports System.Runtime.InteropServices
+Imports BitMiracle.LibTiff.Classic
 
 Partial Public NotInheritable Class EFASTPrint2008
 
@@ -138,8 +139,9 @@ Partial Public NotInheritable Class EFASTPrint2008
                 myEncoderParameters.Param(0) = New System.Drawing.Imaging.EncoderParameter(myEncoder, CLng(EncoderValue.MultiFrame))
                 multiPageTIFBitmap = CompressImageTo8Bit(myImage)
                 ' The file written is the myImageFileName field. myFile appears only in the
-                ' trace messages.
-                multiPageTIFBitmap.Save(myImageFileName, myImageCodecInfo, myEncoderParameters)
+                ' trace messages. LibTiff.NET writes the pages, which libgdiplus cannot add.
+                multiPageTIF = Tiff.Open(myImageFileName, "w")
+                AddTIFPage(multiPageTIFBitmap)
 
                 If (myEncoderParameters.Param(0) IsNot Nothing) Then myEncoderParameters.Param(0).Dispose()
 
@@ -153,7 +155,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             Else
                 Dim objImage As Bitmap
                 objImage = CompressImageTo8Bit(myImage)
-                multiPageTIFBitmap.SaveAdd(objImage, myEncoderParameters)
+                AddTIFPage(objImage)
 
                 myImage.Dispose()
                 objImage.Dispose()
@@ -178,6 +180,46 @@ Partial Public NotInheritable Class EFASTPrint2008
         End Try
 
     End Function
+
+    ''' <summary>
+    ''' Writes an 8 bpp indexed page as the next page of multiPageTIF: 8-bit palette colour,
+    ''' LZW compressed, at the bitmap's resolution.
+    ''' </summary>
+    Private Sub AddTIFPage(ByVal aPage As Bitmap)
+        Dim width As Integer = aPage.Width
+        Dim height As Integer = aPage.Height
+        Dim red(255), green(255), blue(255) As UShort
+        Dim entries() As Color = aPage.Palette.Entries
+        For index As Integer = 0 To entries.Length - 1
+            red(index) = CUShort(entries(index).R * 257)
+            green(index) = CUShort(entries(index).G * 257)
+            blue(index) = CUShort(entries(index).B * 257)
+        Next
+        multiPageTIF.SetField(TiffTag.SUBFILETYPE, FileType.PAGE)
+        multiPageTIF.SetField(TiffTag.IMAGEWIDTH, width)
+        multiPageTIF.SetField(TiffTag.IMAGELENGTH, height)
+        multiPageTIF.SetField(TiffTag.BITSPERSAMPLE, 8)
+        multiPageTIF.SetField(TiffTag.SAMPLESPERPIXEL, 1)
+        multiPageTIF.SetField(TiffTag.PHOTOMETRIC, Photometric.PALETTE)
+        multiPageTIF.SetField(TiffTag.COLORMAP, red, green, blue)
+        multiPageTIF.SetField(TiffTag.COMPRESSION, Compression.LZW)
+        multiPageTIF.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG)
+        multiPageTIF.SetField(TiffTag.ROWSPERSTRIP, 64)
+        multiPageTIF.SetField(TiffTag.XRESOLUTION, aPage.HorizontalResolution)
+        multiPageTIF.SetField(TiffTag.YRESOLUTION, aPage.VerticalResolution)
+        multiPageTIF.SetField(TiffTag.RESOLUTIONUNIT, ResUnit.INCH)
+        Dim pageData As BitmapData = aPage.LockBits(New Rectangle(0, 0, width, height), ImageLockMode.ReadOnly, PixelFormat.Format8bppIndexed)
+        Try
+            Dim row(width - 1) As Byte
+            For y As Integer = 0 To height - 1
+                Marshal.Copy(pageData.Scan0 + y * pageData.Stride, row, 0, width)
+                multiPageTIF.WriteScanline(row, y)
+            Next
+        Finally
+            aPage.UnlockBits(pageData)
+        End Try
+        multiPageTIF.WriteDirectory()
+    End Sub
 
     Private Function SaveImageToPDFFileMBSB(ByVal myImage As Bitmap, ByVal myImageFileName As String) As Boolean
 
@@ -205,7 +247,10 @@ Partial Public NotInheritable Class EFASTPrint2008
             objImage = New Bitmap(objImage, New Size(1500, 2200))
             ' SavePDF reads this exact ".JPG" name, so the JPG must be written before that
             ' call and deleted only after it.
-            objImage.Save((myImageFileName & ".JPG"), System.Drawing.Imaging.ImageFormat.Jpeg)
+            ' Saved through a stream, which takes the folder's path as the file calls do.
+            Using jpgStream As New FileStream(myImageFileName & ".JPG", FileMode.Create)
+                objImage.Save(jpgStream, System.Drawing.Imaging.ImageFormat.Jpeg)
+            End Using
             SavePDF(myImageFileName)
             ' This is reached only when SavePDF succeeds. After an exception the .JPG file
             ' stays on disk and myImage is not disposed here.
@@ -429,9 +474,9 @@ Partial Public NotInheritable Class EFASTPrint2008
                 myImage.Dispose()
             End If
 
+            NewGraphic.Dispose()
             NewPage.Dispose()
             BGBitMap.Dispose()
-            NewGraphic.Dispose()
 
             ' The result is set in Finally. The invalid form ID return above happens before
             ' the Try and never reaches this point.

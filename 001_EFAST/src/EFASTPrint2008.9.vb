@@ -124,8 +124,8 @@ Partial Public NotInheritable Class EFASTPrint2008
 
         'print the output of the offscreen graphics engine to the graphics
         'region, which in this modules case is setup to render the bitmap
-        'to a bitmapped area, then to a disk file
-        MyGraphics.DrawImage(ImgGraphicPrintFast, 0, 0)
+        'to a bitmapped area, then to a disk file: after the draft message, or before the
+        'barcodes, which go onto the graphics region itself
 
         'V2.6.2.0
         If m_strDraftMessage <> "" Then
@@ -161,12 +161,14 @@ Partial Public NotInheritable Class EFASTPrint2008
             sf.FormatFlags = StringFormatFlags.NoClip
 
             myImgGraphicPrintFast.DrawString(m_strDraftMessage, fDraftFont, Brushes.Black, rf, sf)
+            MyGraphics.DrawImage(ImgGraphicPrintFast, 0, 0)
 
             'Free up the system resources by destroying the font object
             fDraftFont.Dispose()
             System.Windows.Forms.Application.DoEvents()
 
         Else
+            MyGraphics.DrawImage(ImgGraphicPrintFast, 0, 0)
 
             'code to render the 2 bar codes
             'Only print the bar code if the document is not the face sheet
@@ -180,8 +182,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 Dim localHDC As IntPtr
                 'local hdc pointer used to point to graphic's hdc information for the talbar component
                 localHDC = MyGraphics.GetHdc
-                _Barcode.OutputHDC = localHDC.ToInt32
-                MyGraphics.ReleaseHdc(localHDC)
+                _Barcode.OutputHDC = localHDC
                 ' The 2D message is cut to 1325 characters and then ends with a Chr(0) terminator,
                 ' so the buffer holds at most 1326 characters.
                 _Barcode.MessageBuffer2D = Left(BuildBarcodeString(PRINT_PAGEINDEX), 1325) & Chr(0)
@@ -255,19 +256,20 @@ Partial Public NotInheritable Class EFASTPrint2008
                     Dim sf As StackFrame = st.GetFrame(0)
                     TraceWrapper.TracePrintCom("Print to file 1 D Barcode", TraceLevel.Verbose, sf.GetMethod.Name)
                 End If
+                MyGraphics.ReleaseHdc(localHDC)
                 'END: 1D BARCODE
                 '===============================================================================
             End If
         End If
 
 
-        'dispose of the graphics object resources
-        If Not ImgOffScreen Is Nothing Then
-            ImgOffScreen.Dispose()
-        End If
-
+        'dispose of the graphics object resources, the Graphics before the bitmap it draws on
         If Not myImgGraphicPrintFast Is Nothing Then
             myImgGraphicPrintFast.Dispose()
+        End If
+
+        If Not ImgOffScreen Is Nothing Then
+            ImgOffScreen.Dispose()
         End If
 
         If Not ImgGraphicPrintFast Is Nothing Then

@@ -36,6 +36,7 @@ Partial Public NotInheritable Class EFASTPrint2008
     Private myPrintToFile As Boolean = False
     Private myImageFileName As String = ""
     Private multiPageTIFBitmap As Bitmap
+    Private multiPageTIF As BitMiracle.LibTiff.Classic.Tiff
     'Drafting variables
     Private myLoggingPath As String = System.Windows.Forms.Application.StartupPath + "\Log"
     Private myIsPrintJobComplete As Boolean
@@ -230,7 +231,9 @@ Partial Public NotInheritable Class EFASTPrint2008
     ''' </summary>
     Private Declare Ansi Function DeviceCapabilitiesBin Lib "winspool.drv" Alias "DeviceCapabilitiesA" (ByVal lpDeviceName As String, ByVal lpPort As String, ByVal iIndex As Integer, ByVal lpOutput() As Short, ByVal lpDevMode As Integer) As Integer
     Private Declare Ansi Function DeviceCapabilities Lib "winspool.drv" Alias "DeviceCapabilitiesA" (ByVal lpDeviceName As String, ByVal lpPort As String, ByVal iIndex As Integer, ByVal lpOutput As String, ByVal dev As Integer) As Integer
-    Public Declare Function DeleteObject Lib "gdi32.dll" (ByVal hObject As IntPtr) As Boolean
+    ' A bitmap handle from GetHbitmap is a GDI+ image under libgdiplus (which gdi32.dll maps to),
+    ' which GdipDisposeImage frees.
+    Public Declare Function DeleteObject Lib "gdi32.dll" Alias "GdipDisposeImage" (ByVal hObject As IntPtr) As Boolean
 
 #End Region
     ''' <summary>

@@ -2,8 +2,10 @@
 ' reach as TalBar.clsTalBarClass. Written from its callers: it draws a PDF417 symbol
 ' (Print_2DBarcode, message in MessageBuffer2D) or a Code 39 symbol (Print_Barcode,
 ' Print_Barcode_Ex, message in MessageBuffer), encoded by ZXing.Net, either into the file named
-' in OutputFilename (OutputOption 1) or onto the device context in OutputHDC at
-' XPosInInches/YPosInInches on the page (OutputOption 3).
+' in OutputFilename (OutputOption 1, a bitmap image at HorizontalDPI/VerticalDPI, 300 when unset,
+' that Image.FromFile reads whatever the file's extension) or onto the device context in
+' OutputHDC at XPosInInches/YPosInInches on the page (OutputOption 3). A message ends at its first
+' Chr(0).
 ' Lengths (NarrowBarWidth, PDFModuleWidth, BarCodeHeight) are in thousandths of a centimetre,
 ' NarrowToWideRatio in tenths, BGColor an OLE colour. Preferences bit 2 prints the message in
 ' Fontname/FontSize under a Code 39 symbol. Return codes are the library's error numbers
@@ -33,6 +35,10 @@ Namespace TalBar
         Private Const ErrUnableToCreateMetafile As Integer = 17
         Private Const ErrInvalidDeviceContext As Integer = 18
         Private Const ErrInvalidOutputOption As Integer = 19
+
+        ' libgdiplus: a Graphics' device context is locked and unlocked through these.
+        Private Declare Function GdipReleaseDC Lib "gdiplus" (ByVal graphics As IntPtr, ByVal hdc As IntPtr) As Integer
+        Private Declare Function GdipGetDC Lib "gdiplus" (ByVal graphics As IntPtr, ByRef hdc As IntPtr) As Integer
 
         Private Const PrefPrintText As Integer = 2
         Private Const DefaultDPI As Integer = 300
@@ -153,14 +159,25 @@ Namespace TalBar
                     Catch ex As Exception
                         Return ErrInvalidDeviceContext
                     End Try
-                    ' Where the handle is the caller's own Graphics, it stays the caller's to dispose.
+                    ' Under libgdiplus a device context is the Graphics that gave it out (a printer
+                    ' page), or a new Graphics on the same bitmap. The first kind stays the caller's
+                    ' to dispose, and is locked while the caller holds its context: it is unlocked
+                    ' for the drawing and locked again for the caller to release.
                     Dim own As Boolean = True
+                    Dim locked As Boolean = False
                     Try
                         Dim h As IntPtr = g.GetHdc()
                         own = (h <> OutputHDC)
                         g.ReleaseHdc(h)
+                    Catch ex As MemberAccessException
+                        own = False
+                        locked = True
                     Catch
                     End Try
+                    If locked AndAlso GdipReleaseDC(OutputHDC, OutputHDC) <> 0 Then
+                        GC.SuppressFinalize(g)
+                        Return ErrInvalidDeviceContext
+                    End If
                     Try
                         Dim dpiX As Single = Math.Max(g.DpiX, DefaultDPI)
                         Dim dpiY As Single = Math.Max(g.DpiY, DefaultDPI)
@@ -176,6 +193,10 @@ Namespace TalBar
                     Catch ex As Exception
                         Return ErrInvalidDeviceContext
                     Finally
+                        If locked Then
+                            Dim again As IntPtr
+                            GdipGetDC(OutputHDC, again)
+                        End If
                         If own Then g.Dispose() Else GC.SuppressFinalize(g)
                     End Try
                     Return 0
