@@ -157,7 +157,7 @@ namespace Common.Tests
             try
             {
                 List<String> names = null;
-                for (Int32 i = 0; i < 600 && names == null && !p.HasExited; i++)
+                for (Int32 i = 0; i < 600 && (names == null || !names.Contains("Errors") || !names.Contains("Send Selected EFiles")) && !p.HasExited; i++)
                 {
                     System.Threading.Thread.Sleep(100);
                     names = X11.WindowNames("Puerto Rico EFile Send V1");

@@ -8,33 +8,28 @@ namespace Common.Tests
     static class X11
     {
         [DllImport("libX11.so.6")] static extern IntPtr XOpenDisplay(IntPtr name);
-        [DllImport("libX11.so.6")] static extern int XCloseDisplay(IntPtr display);
         [DllImport("libX11.so.6")] static extern IntPtr XDefaultRootWindow(IntPtr display);
         [DllImport("libX11.so.6")] static extern int XQueryTree(IntPtr display, IntPtr w, out IntPtr root, out IntPtr parent, out IntPtr children, out int n);
         [DllImport("libX11.so.6")] static extern int XFetchName(IntPtr display, IntPtr w, out IntPtr name);
         [DllImport("libX11.so.6")] static extern int XFree(IntPtr data);
 
+        // One connection, kept open: an X server resets when its last client leaves, and a program that starts
+        // meanwhile can't open the display.
+        static IntPtr d = XOpenDisplay(IntPtr.Zero);
+
         // The names of the top-level window called title and of all windows inside it; null when there is none.
         public static List<String> WindowNames(String title)
         {
-            IntPtr d = XOpenDisplay(IntPtr.Zero);
-            try
+            foreach (IntPtr w in Children(d, XDefaultRootWindow(d)))
             {
-                foreach (IntPtr w in Children(d, XDefaultRootWindow(d)))
+                if (title.Equals(Name(d, w)))
                 {
-                    if (title.Equals(Name(d, w)))
-                    {
-                        List<String> names = new List<String>();
-                        Collect(d, w, names);
-                        return names;
-                    }
+                    List<String> names = new List<String>();
+                    Collect(d, w, names);
+                    return names;
                 }
-                return null;
             }
-            finally
-            {
-                XCloseDisplay(d);
-            }
+            return null;
         }
 
         static void Collect(IntPtr d, IntPtr w, List<String> names)

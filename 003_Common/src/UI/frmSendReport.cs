@@ -55,7 +55,7 @@ namespace Common.UI
 			this.lvErrors.Location = new System.Drawing.Point(8, 8);
 			this.lvErrors.Name = "lvErrors";
 			this.lvErrors.ShowItemToolTips = true;
-			this.lvErrors.Size = new System.Drawing.Size(584, 224);
+			this.lvErrors.Size = new System.Drawing.Size(744, 224);
 			this.lvErrors.TabIndex = 0;
 			this.lvErrors.View = System.Windows.Forms.View.Details;
 			// 
@@ -72,13 +72,13 @@ namespace Common.UI
 			// columnHeader3
 			// 
 			this.columnHeader3.Text = "Message";
-			this.columnHeader3.Width = 320;
+			this.columnHeader3.Width = 480;
 			// 
 			// btClose
 			// 
 			this.btClose.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Right)));
 			this.btClose.DialogResult = System.Windows.Forms.DialogResult.Cancel;
-			this.btClose.Location = new System.Drawing.Point(517, 240);
+			this.btClose.Location = new System.Drawing.Point(677, 240);
 			this.btClose.Name = "btClose";
 			this.btClose.Size = new System.Drawing.Size(75, 24);
 			this.btClose.TabIndex = 1;
@@ -88,7 +88,7 @@ namespace Common.UI
 			// 
 			this.AcceptButton = this.btClose;
 			this.CancelButton = this.btClose;
-			this.ClientSize = new System.Drawing.Size(600, 272);
+			this.ClientSize = new System.Drawing.Size(760, 272);
 			this.Controls.Add(this.lvErrors);
 			this.Controls.Add(this.btClose);
 			this.Name = "frmSendReport";
