@@ -153,14 +153,13 @@ Public Class JobTests
         Assert.Equal({Path.Combine(first.Dir, "TESTFIL.DOL")}, second.ElfFiles.Select(Function(f) f.Replace("\", "/")).ToArray())
     End Sub
 
-    ' Job 4, refusals: another EFIN, EIN, transmission or record type, an encrypted DOL, or a DOL
-    ' already holding 1000 filings.
+    ' Job 4, refusals: another EFIN, EIN, transmission or record type, or a DOL already holding
+    ' 1000 filings (an encrypted DOL: EncryptionTests).
     <Theory>
     <InlineData("EFIN", 20002)>
     <InlineData("EIN", 20003)>
     <InlineData("TRANS", 20004)>
     <InlineData("RECORD", 20005)>
-    <InlineData("CRYPT", 20001)>
     <InlineData("COUNT", 20006)>
     Public Sub AppendRefused(ByVal change As String, ByVal code As Integer)
         Dim first = WriteDol()
@@ -174,7 +173,6 @@ Public Class JobTests
             Case "EIN" : second.Filing.EIN = "87654321"
             Case "TRANS" : second.Filing.TransmissionType = TransType.CDROM
             Case "RECORD" : second.Filing.RecordTypeIndicator = RecordType.Live
-            Case "CRYPT" : File.WriteAllText(dolFile, before.Insert(64, "0040****CRYPT"))
             Case "COUNT" : File.WriteAllText(dolFile, before.Substring(0, before.Length - 31) & "000999000001" & before.Substring(before.Length - 19))
         End Select
         Dim written = File.ReadAllText(dolFile)
