@@ -299,9 +299,9 @@ Partial Public NotInheritable Class EFASTPrint2008
             myFormBitmap.Dispose()
         End If
 
-        g.Dispose()
         myBitmap.Dispose()
         myBitmapNew.Dispose()
+        g.Dispose()
 
 
     End Function

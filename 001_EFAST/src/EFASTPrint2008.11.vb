@@ -236,9 +236,9 @@ Partial Public NotInheritable Class EFASTPrint2008
 
         ' EndPage runs on both the draft and non-draft paths, after any barcodes.
         myRLECompress.EndPage()
-        myImgGraphicPrintFast.Dispose()
         MyBitmapPrintFast.Dispose()
         MyBitmap.Dispose()
+        myImgGraphicPrintFast.Dispose()
         Return True
     End Function
 

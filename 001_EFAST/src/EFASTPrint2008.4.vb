@@ -198,8 +198,8 @@ Partial Public NotInheritable Class EFASTPrint2008
                     myEncoderParameters.Param(0).Dispose()
                 End If
 
-                ' The Flush frame closes the multi-frame TIFF. It must follow the last page and
-                ' come before the bitmap is disposed, or the file is left unfinished.
+                ' Closing the TIFF ends the multi-page file. It must follow the last page, or the
+                ' file is left unfinished.
                 myEncoderParameters.Param(0) = New System.Drawing.Imaging.EncoderParameter(myEncoder, EncoderValue.Flush)
                 multiPageTIF.Close()
 

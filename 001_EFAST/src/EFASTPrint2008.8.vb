@@ -474,9 +474,9 @@ Partial Public NotInheritable Class EFASTPrint2008
                 myImage.Dispose()
             End If
 
-            NewGraphic.Dispose()
             NewPage.Dispose()
             BGBitMap.Dispose()
+            NewGraphic.Dispose()
 
             ' The result is set in Finally. The invalid form ID return above happens before
             ' the Try and never reaches this point.

@@ -263,7 +263,8 @@ Partial Public NotInheritable Class EFASTPrint2008
         End If
 
 
-        'dispose of the graphics object resources, the Graphics before the bitmap it draws on
+        'dispose of the graphics object resources, the Graphics before the bitmap it draws on:
+        'once the bitmap went onto the printer page, libgdiplus crashes the other way round
         If Not myImgGraphicPrintFast Is Nothing Then
             myImgGraphicPrintFast.Dispose()
         End If
