@@ -17,6 +17,18 @@ namespace Common.Tests
     {
         private StandIn.ETIE.Service service;
 
+        // Runs on the program's thread each time it makes a request to the service, the progress window open.
+        private static Action requesting;
+
+        private class RequestWatch : IWebRequestCreate
+        {
+            public WebRequest Create(Uri uri)
+            {
+                if (requesting != null) requesting();
+                return WebRequest.CreateDefault(uri);
+            }
+        }
+
         // Points dir's PREF_Config.cfg at a free loopback port, with the stand-in listening there when start is set.
         private void UseService(Boolean start)
         {
@@ -24,6 +36,7 @@ namespace Common.Tests
             l.Start();
             String address = "http://127.0.0.1:" + ((IPEndPoint)l.LocalEndpoint).Port + "/ETIE/";
             l.Stop();
+            WebRequest.RegisterPrefix(address, new RequestWatch());
             String cfg = Path.Combine(dir, "PREF_Config.cfg");
             File.WriteAllText(cfg, File.ReadAllText(cfg).Replace("http://127.0.0.1:8095/ETIE/", address));
             Directory.CreateDirectory(Path.Combine(dir, "ACK"));
@@ -53,15 +66,14 @@ namespace Common.Tests
             return (T)o.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Public | BindingFlags.Instance).GetValue(o);
         }
 
-        // Clicks Send while a timer hands each dialog, once it shows, to the answer for its title (a message box
-        // is closed); gives each dialog shown as "title" or "title: message".
+        // Clicks Send and hands each dialog, once it shows, to the answer for its title (a message box is closed);
+        // gives each dialog shown as "title" or "title: message". A timer looks for the modal dialogs; the progress
+        // window, which can open and close between two ticks, is looked for as each request to the service is made.
         private List<String> Send(Dictionary<String, Action<Form>> answers)
         {
             List<String> shown = new List<String>();
             HashSet<Form> seen = new HashSet<Form>();
-            Timer t = new Timer();
-            t.Interval = 10;
-            t.Tick += delegate
+            Action look = delegate
             {
                 foreach (Form f in ToList(Application.OpenForms))
                 {
@@ -72,8 +84,13 @@ namespace Common.Tests
                     else if (text != null) f.Close();
                 }
             };
+            Timer t = new Timer();
+            t.Interval = 10;
+            t.Tick += delegate { look(); };
+            requesting = look;
             t.Start();
             Get<Button>("btSend").PerformClick();
+            requesting = null;
             t.Stop();
             t.Dispose();
             return shown;
