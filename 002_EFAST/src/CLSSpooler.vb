@@ -302,9 +302,9 @@ Partial Public Class Schedules
     Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) _
      Implements IList.Insert
         If ISValidType(value) Then
-            ' The index argument is not used. The value is stored under its own Key and does not
-            ' get the occurrence numbering that Add assigns.
-            MyBase.BaseAdd(CType(value.Key, String), value)
+            ' The index argument is not used. The value goes through Add, which gives it its Key,
+            ' its Parent and the occurrence numbering.
+            Add(GetStrongType(value))
         End If
     End Sub
     Private ReadOnly Property IList_isFixedSize() As Boolean Implements IList.IsFixedSize
@@ -363,8 +363,9 @@ Partial Public Class Schedules
             value.Page_Occurrence = lngPageOccur
             ' The stored key joins FormID, a dash, PageNumber and the count before the add, with
             ' no separator after the page. Example: FormID 5, page "2", three items already
-            ' present gives "5-23".
-            BaseAdd(value.FormID.ToString & "-" & value.PageNumber.ToString & Me.Count.ToString, value)
+            ' present gives "5-23". The Schedule keeps it as its Key, so adding it again is caught.
+            value._Key = value.FormID.ToString & "-" & value.PageNumber.ToString & Me.Count.ToString
+            BaseAdd(value.Key, value)
             ' NewIndex holds the position of the item just added, which is the last position.
             _intNewIndex = Me.Count - 1
             Return _intNewIndex
@@ -494,7 +495,7 @@ Public Class Schedule
             mvarFormID = Value
         End Set
     End Property
-    Private _Key As String
+    Friend _Key As String
     Public Function Key() As String
         Return _Key
     End Function
