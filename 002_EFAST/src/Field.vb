@@ -78,6 +78,7 @@ Public Class Field
                     Next
                 ElseIf lngAsc = 42 Or lngAsc = 35 Or lngAsc = 91 Or lngAsc = 93 Then
                     'star, bracket, hash sign
+                    pstrValue = Replace(pstrValue, "*", " ")
                     pstrValue = Replace(pstrValue, "#", " ")
                     pstrValue = Replace(pstrValue, "[", " ")
                     pstrValue = Replace(pstrValue, "]", " ")
