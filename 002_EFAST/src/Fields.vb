@@ -153,7 +153,15 @@ Partial Public Class Fields
 
     Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
         If Me.ISValidType(value) Then
-            Me.BaseAdd(CType(value, Field).Key, value)
+            Me.Add(Me.GetStrongType(value))
+            ' Add appends; moving each field from index to the end, in turn, brings the new one
+            ' to index.
+            For i As Integer = index To Me.Count - 2
+                Dim key As String = Me.BaseGetKey(index), item As Object = Me.BaseGet(index)
+                Me.BaseRemoveAt(index)
+                Me.BaseAdd(key, item)
+            Next
+            _intNewIndex = Me.IndexOf(value)
         End If
     End Sub
 
@@ -239,6 +247,9 @@ Partial Public Class Fields
         ' Keys stay unique only through this method. A Field's Key is its FieldName.
         If Me.BaseGet(value.Key) Is Nothing Then
             Me.BaseAdd(value.Key, value)
+            ' NewIndex holds the position of the field just added, which is the last position.
+            _intNewIndex = Me.Count - 1
+            Return _intNewIndex
         Else
             Throw New ArgumentException("The Key you are attempting to insert already exists in this collection")
         End If
