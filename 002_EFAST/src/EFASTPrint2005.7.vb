@@ -983,8 +983,8 @@ Err_Create:
         ' adding mintFilings_Count + 1 to reflect current filing inorder for createELR to work.
         ' v1.4 EFAST2 OCX revisions
         ' this is also applied to counting in the createELR function
-        If mintFilings_Count < 1000 Then
-            ' With 2 earlier filings this writes "003". Counts of 1000 or more write "000".
+        If mintFilings_Count + 1 < 1000 Then
+            ' With 2 earlier filings this writes "003". Counts of 999 or more write "000".
             strELFSummary = strELFSummary & Format(mintFilings_Count + 1, "000")
         Else
             strELFSummary = strELFSummary & "000"
