@@ -102,6 +102,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                         theFontAlign.FormatFlags = StringFormatFlags.NoWrap Or StringFormatFlags.NoClip
                     End If
                     e.DrawString(strTextToDraw, theFont, Brushes.Black, theRectF, theFontAlign)
+                    theFont.Dispose()
                 End If
             Next
             theFont = New Font("Courier New", 12)
@@ -122,6 +123,9 @@ Partial Public NotInheritable Class EFASTPrint2005
                 theRectF = New RectangleF(20, 3120, 2510, 50)
                 e.DrawString(_Pages(PageIndex).PageFooter, theFont, Brushes.Black, theRectF, theFontAlign)
             End If
+            theFont.Dispose()
+            thePen.Dispose()
+            theFontAlign.Dispose()
 
 
             ' The logged name is FormID (2 digits), PageIndex (2 digits), "_" and PRINT_PAGEINDEX
