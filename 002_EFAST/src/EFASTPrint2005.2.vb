@@ -259,7 +259,10 @@ Partial Public NotInheritable Class EFASTPrint2005
             ELFActivityToFollow = (CreateELF = eELF.CreateELF) Or (CreateELF = eELF.AppendELF)
 
             If PrintFiling Or SaveImage Then
-                PrintFilingWithOpts(ELFActivityToFollow, theJobNumber, thePrintJobName, CompressImage, PrintFiling, SaveImage)
+                If Not PrintFilingWithOpts(ELFActivityToFollow, theJobNumber, thePrintJobName, CompressImage, PrintFiling, SaveImage) Then
+                    RaiseProcessStatusEvent(theJobNumber, thePrintJobName, "Unable to print filing", Now.ToString, ePrintJobOutcome.UnableToProcessFiling)
+                    Exit Sub
+                End If
             End If
 
             If CreateELF = eELF.CreateELF Then
@@ -284,7 +287,7 @@ Partial Public NotInheritable Class EFASTPrint2005
 
     End Sub
 
-    Private Function PrintFilingWithOpts(ByVal ELFActivityToFollow As Boolean, ByVal theJobNumber As Integer, ByVal thePrintJobName As String, ByVal CompressImage As Boolean, ByVal PrintPaper As Boolean, ByVal SaveImage As Boolean)
+    Private Function PrintFilingWithOpts(ByVal ELFActivityToFollow As Boolean, ByVal theJobNumber As Integer, ByVal thePrintJobName As String, ByVal CompressImage As Boolean, ByVal PrintPaper As Boolean, ByVal SaveImage As Boolean) As Boolean
 
         Dim myPrintStartTimeNow As Date
         Try
@@ -510,6 +513,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                 End If
 
             End If
+            Return True
 
 
         Catch ex As Exception
