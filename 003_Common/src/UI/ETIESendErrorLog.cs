@@ -21,6 +21,7 @@ namespace Common.UI
         {
             frmSendReport f = new frmSendReport(al);
             f.ShowDialog();
+            f.Dispose();
         }
 
         public static Int32 Count()

@@ -86,7 +86,7 @@ namespace Common.WinAPI
 		public static extern int SendMessage( int hWnd, uint Msg, uint wParam, int lParam);
 		
 		[DllImport("user32.dll", CharSet=CharSet.Auto)]
-		public static extern long PostMessage( int hWnd, uint Msg, uint wParam, long lParam);
+		public static extern int PostMessage( int hWnd, uint Msg, uint wParam, int lParam);
 
 		[DllImport("user32.dll")]
 		public static extern int SendMessage( int hWnd, uint Msg, uint wParam, string lParam);
@@ -140,7 +140,7 @@ namespace Common.WinAPI
 		public static extern int MessageBox( int hWnd, string Caption, string Title, uint uFlag );
 		
 		[DllImport("Kernel32.dll")]
-		public static extern long GetVolumeInformation(string PathName, StringBuilder VolumeNameBuffer, uint VolumeNameSize,
+		public static extern int GetVolumeInformation(string PathName, StringBuilder VolumeNameBuffer, uint VolumeNameSize,
 			ref uint VolumeSerialNumber, ref uint MaximumComponentLength, ref uint FileSystemFlags, StringBuilder FileSystemNameBuffer, uint FileSystemNameSize);
 
 		[DllImport("KERNEL32.dll")]
@@ -216,6 +216,10 @@ namespace Common.WinAPI
             catch (Exception Ex)
             {
                 return false;
+            }
+            finally
+            {
+                myProcess.Dispose();
             }
 
             return ret;
