@@ -160,7 +160,7 @@ namespace Sollavo.Efc.Comm.Transmission
 				return false;
 
 			// Return true if the fields match:
-			return x.Name == y.Name;
+			return x.Id == y.Id;
 		}
 		public static bool operator != (Bank x, Bank y)
 		{
@@ -174,7 +174,7 @@ namespace Sollavo.Efc.Comm.Transmission
 
 		public override int GetHashCode()
 		{
-			return _name.GetHashCode();
+			return _id.GetHashCode();
 		}
 		public override string ToString()
 		{

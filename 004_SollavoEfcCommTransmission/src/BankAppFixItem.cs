@@ -61,7 +61,7 @@ namespace Sollavo.Efc.Comm.Transmission
 		internal BankAppFixItem( TransmissionManifestBankAppFix manifest, IArchiveExtractorWrapper archive )
 		{
 			this.clientBankAppId = manifest.ClientBankAppId;
-			this.bank = Sollavo.Efc.Comm.Transmission.Bank.ParseName(manifest.BankName);
+			this.bank = Sollavo.Efc.Comm.Transmission.Bank.ParseEfcName(manifest.BankName);
 			this.archiveFilename = manifest.ArchiveFilename;
 			this.itemData = archive.GetFileBytes(archiveFilename);
 		}
@@ -71,7 +71,7 @@ namespace Sollavo.Efc.Comm.Transmission
 			return new TransmissionManifestBankAppFix()
 			{
 				ClientBankAppId=ClientBankAppId,
-				BankName = this.Bank.Name,
+				BankName = this.Bank.EfcType,
 				ArchiveFilename = ArchiveFilename
 			};
 		}

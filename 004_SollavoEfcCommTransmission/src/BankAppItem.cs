@@ -64,7 +64,7 @@ namespace Sollavo.Efc.Comm.Transmission
         internal BankAppItem(TransmissionManifestReturnBundleEFileBankApp manifest, IArchiveExtractorWrapper archive)
         {
             this.clientBankAppId = manifest.ClientBankAppId;
-            this.bank = Sollavo.Efc.Comm.Transmission.Bank.ParseName(manifest.BankName);
+            this.bank = Sollavo.Efc.Comm.Transmission.Bank.ParseEfcName(manifest.BankName);
             this.archiveFilename = manifest.ArchiveFilename;
             this.itemData = archive.GetFileBytes(archiveFilename);
         }
@@ -75,7 +75,7 @@ namespace Sollavo.Efc.Comm.Transmission
 			return new TransmissionManifestReturnBundleEFileBankApp()
 			{
 				ClientBankAppId=ClientBankAppId,
-				BankName = this.Bank.Name,
+				BankName = this.Bank.EfcType,
 				ArchiveFilename = ArchiveFilename
 			};
 		}

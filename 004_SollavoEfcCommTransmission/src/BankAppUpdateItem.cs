@@ -29,7 +29,7 @@ namespace Sollavo.Efc.Comm.Transmission
 		internal BankAppUpdateItem(TransmissionManifestBankAppUpdate manifest, IArchiveExtractorWrapper archive)
 		{
 			this.clientBankAppId = manifest.ClientBankAppId;
-			this.bank = Bank.ParseName(manifest.BankName);
+			this.bank = Bank.ParseEfcName(manifest.BankName);
 			this.archiveFilename = manifest.ArchiveFilename;
 			this.itemData = archive.GetFileBytes(archiveFilename);
 		}
@@ -67,7 +67,7 @@ namespace Sollavo.Efc.Comm.Transmission
 			return new TransmissionManifestBankAppUpdate()
 						{
 							ClientBankAppId = this.ClientBankAppId,
-							BankName = this.Bank.Name,
+							BankName = this.Bank.EfcType,
 							ArchiveFilename = this.ArchiveFilename
 						};
 		}

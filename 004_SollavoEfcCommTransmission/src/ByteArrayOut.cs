@@ -1,6 +1,7 @@
 using System;
 using System.IO;
 using System.Runtime.InteropServices;
+using Sollavo.Efc.CommonUtils;
 namespace Sollavo.Efc.Comm.Transmission
 {
     [ComVisible(true)]
@@ -27,8 +28,9 @@ namespace Sollavo.Efc.Comm.Transmission
 		
 		public void WriteToAdaptor(Stream input)
 		{
-			_byteArray = new byte[ input.Length];
-			input.Read( _byteArray, 0, (int)input.Length);
+			MemoryStream output = new MemoryStream();
+			Utilities.CopyTo( input, output );
+			_byteArray = output.ToArray();
 		}
 
 		#endregion

@@ -52,7 +52,7 @@ namespace Sollavo.Efc.Comm.Transmission
 		/// <param name="archive"></param>
 		internal CheckPrintRecItem( TransmissionManifestCheckPrintRecord manifest, IArchiveExtractorWrapper archive )
 		{
-			this.bank = Sollavo.Efc.Comm.Transmission.Bank.ParseName(manifest.BankName);
+			this.bank = Sollavo.Efc.Comm.Transmission.Bank.ParseEfcName(manifest.BankName);
 			this.archiveFilename = manifest.ArchiveFilename;
 			this.itemData = archive.GetFileBytes(this.archiveFilename);
 		}
@@ -61,7 +61,7 @@ namespace Sollavo.Efc.Comm.Transmission
 		{
 			return new TransmissionManifestCheckPrintRecord()
 			{
-				BankName = this.bank.Name,
+				BankName = this.bank.EfcType,
 				ArchiveFilename = this.archiveFilename
 			};
 			

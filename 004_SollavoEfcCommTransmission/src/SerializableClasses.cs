@@ -61,7 +61,7 @@ namespace Sollavo.Efc.Comm.Transmission
 		public DisclosureFlags SerializableFlags
 		{
 			get { return serializableFlags;	}
-			set { serializableFlags = value; }
+			set { serializableFlags = value; disclosureFlags = value; }
 		}
 	}
 }

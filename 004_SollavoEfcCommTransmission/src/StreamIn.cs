@@ -24,7 +24,9 @@ namespace Sollavo.Efc.Comm.Transmission
 		{
 			int count = (int)this.IncomingStream.Length;
 			byte [] buffer = new byte[count];
-			this.IncomingStream.Read( buffer, 0, count );
+			this.IncomingStream.Position = 0;
+			for (int read = 0, n = 1; read < count && n > 0; read += n)
+				n = this.IncomingStream.Read( buffer, read, count - read );
 			this.IncomingStream.Position = 0;
 			return buffer;
 		}

@@ -1,5 +1,8 @@
 using System;
 using System.IO;
+using System.IO.Compression;
+using System.Text;
+using System.Xml.Serialization;
 using Sollavo.Efc.Comm.Transmission;
 using Xunit;
 
@@ -144,6 +147,63 @@ namespace SollavoEfcCommTransmission.Tests
             {
                 File.Delete(file);
             }
+        }
+
+        [Fact]
+        public void Adaptors_ReadAndWriteTheWholeStream()
+        {
+            byte[] text = Encoding.UTF8.GetBytes("return data");
+
+            // a stream just written is read from its start
+            MemoryStream written = new MemoryStream();
+            written.Write(text, 0, text.Length);
+            Assert.Equal(text, new StreamIn(written).ReadFromAdaptor());
+
+            // a decompression stream, and a stream part read, are written out whole from where they stand
+            MemoryStream zipped = new MemoryStream();
+            using (GZipStream gzip = new GZipStream(zipped, CompressionMode.Compress, true))
+                gzip.Write(text, 0, text.Length);
+            zipped.Position = 0;
+            ByteArrayOut output = new ByteArrayOut();
+            output.WriteToAdaptor(new GZipStream(zipped, CompressionMode.Decompress));
+            Assert.Equal(text, output.ByteArray);
+            MemoryStream partRead = new MemoryStream(text);
+            partRead.Position = 7;
+            output.WriteToAdaptor(partRead);
+            Assert.Equal("data", Encoding.UTF8.GetString(output.ByteArray));
+        }
+
+        [Fact]
+        public void Disclosures_KeepTheirFlagsThroughXml()
+        {
+            XmlSerializer serializer = new XmlSerializer(typeof(Disclosures));
+            StringWriter xml = new StringWriter();
+            serializer.Serialize(xml, new Disclosures { Flags = DisclosureFlags.Bank | DisclosureFlags.FeeCollect });
+
+            Disclosures read = (Disclosures)serializer.Deserialize(new StringReader(xml.ToString()));
+            Assert.Equal(DisclosureFlags.Bank | DisclosureFlags.FeeCollect, read.Flags);
+        }
+
+        [Fact]
+        public void Banks_SharingADisplayNameStayApartThroughBuildAndLoad()
+        {
+            Assert.NotEqual(Bank.Unknown, Bank.Republicdirect);
+            Assert.False(Bank.CountyBankdirect == Bank.Unknown);
+            Assert.True(Bank.RiverCity == Bank.ParseId("K"));
+
+            TransmissionPackage package = new PackageFactory().CreatePackage("C-1", Product.TWD, "1");
+            package.AddReturnBundle(BundleParams.Sample()).AddEfileItem(Jurisdiction.Federal, ServiceCenter.IRSAndover, EfcReturnType.IndividualReturn, Period.Annual, Data.Of("efile"))
+                .AddBankAppItem("BA1", Bank.Republicdirect, Data.Of("bank"));
+            package.AddBankAppFixItem("F1", Bank.CountyBankdirect, Data.Of("fix"));
+            package.AddBankAppUpdateItem("U1", Bank.Republicdirect, Data.Of("update"));
+            package.AddCheckPrintRecItem(Data.Of("check"), Bank.CountyBankdirect);
+
+            TransmissionPackage loaded = BuildAndLoad(package);
+
+            Assert.Same(Bank.Republicdirect, loaded.ReturnBundles[0].ReturnBundleItems.GetFirstItemOfType<EfileItem>().BankAppItem.Bank);
+            Assert.Same(Bank.CountyBankdirect, loaded.PackageItems.GetFirstItemOfType<BankAppFixItem>().Bank);
+            Assert.Same(Bank.Republicdirect, loaded.PackageItems.GetFirstItemOfType<BankAppUpdateItem>().Bank);
+            Assert.Same(Bank.CountyBankdirect, loaded.PackageItems.GetFirstItemOfType<CheckPrintRecItem>().Bank);
         }
 
         [Fact]
