@@ -21,10 +21,10 @@ Partial Public NotInheritable Class EFASTPrint2005
 
 
     ''' <summary>
-    ''' Returns 0 on success. It returns 1 on an unhandled error or when EncryptDOL fails, and
-    ''' returns the code from element 0 of the error constant when a check against the existing file
-    ''' fails. When blnAppend is set, the filing is added to the existing .DOL; otherwise a new file
-    ''' is written.
+    ''' Returns 0 on success. It returns 1 on an unhandled error, when an attachment of a modem DOL
+    ''' cannot be copied or when EncryptDOL fails, and returns the code from element 0 of the error
+    ''' constant when a check against the existing file fails or the file cannot be written. When
+    ''' blnAppend is set, the filing is added to the existing .DOL; otherwise a new file is written.
     ''' </summary>
     Public Function CreateELF(ByVal theJobNumber As Integer, ByVal blnAppend As Boolean) As Integer
         On Error GoTo ERROR_CreateEFILE
@@ -303,7 +303,7 @@ Partial Public NotInheritable Class EFASTPrint2005
             strFilingRecord = (strTransRecord & sFile & strFilingRecord & strSummary)
             If Not WriteToFile(theJobNumber, strFilingRecord, m_ELFCreateLocation & m_FilingName & ".DOL") Then
                 Debug.Assert(False)
-                CreateELF = 0
+                CreateELF = CInt(CONST_ERROR_90500(0))
                 Exit Function
             End If
 
@@ -316,7 +316,7 @@ Partial Public NotInheritable Class EFASTPrint2005
             If m_bCreateDOL = False Then
                 If Not WriteToFile(theJobNumber, strFilingRecord, m_ELFCreateLocation & m_FilingName & ".FIL") Then
                     Debug.Assert(False)
-                    CreateELF = 0
+                    CreateELF = CInt(CONST_ERROR_90500(0))
                     Exit Function
                 End If
 
@@ -339,7 +339,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                     End If
                     If Not WriteToFile(theJobNumber, strFilingRecord, m_ELFTempCreateLocation & m_FilingName & ".DOL") Then
                         Debug.Assert(False)
-                        CreateELF = 0
+                        CreateELF = CInt(CONST_ERROR_90500(0))
                         Exit Function
                     End If
                     blnCopyStatus = Copy_Attachments(m_ELFTempCreateLocation)
@@ -369,11 +369,16 @@ Partial Public NotInheritable Class EFASTPrint2005
                             Exit Function
 
                         End If
+                    Else
+                        'Error: an attachment was not copied, so nothing was encrypted
+                        Me.RaiseProcessStatusEvent(theJobNumber, Me.ThePrintJobName, "", Now.ToString, ePrintJobOutcome.UnableToCreateOrAppendELF)
+                        CreateELF = 1
+                        Exit Function
                     End If
                 Else
                     If Not WriteToFile(theJobNumber, strFilingRecord, m_ELFCreateLocation & m_FilingName & ".DOL") Then
                         Debug.Assert(False)
-                        CreateELF = 0
+                        CreateELF = CInt(CONST_ERROR_90500(0))
                         Exit Function
                     End If
                     blnCopyStatus = Copy_Attachments(m_ELFCreateLocation)

@@ -170,4 +170,35 @@ Public Class RuleTests
         Assert.Empty(h.Encrypted)
     End Sub
 
+    ' Issue 18: what the ELF, its files and the collections report.
+
+    <Theory>
+    <InlineData(False, False)>
+    <InlineData(True, False)>
+    <InlineData(True, True)>
+    Public Sub CreateELFReportsAFileItCannotWrite(ByVal createDOL As Boolean, ByVal append As Boolean)
+        Dim h As Host = New Host().WithFiling()
+        ' The create location lies under a file, so its folder cannot be made.
+        h.Filing.ELFCreateLocation = h.Folder & "report.pdf" & Path.DirectorySeparatorChar & "out" & Path.DirectorySeparatorChar
+        h.Filing.CreateDOL = createDOL
+
+        Assert.Equal(90500, h.Filing.CreateELF(1, append))
+        Assert.True(h.Has(Outcome.FailedToCreatedFolderForDOLFile))
+        Assert.False(h.Has(Outcome.ELFFilingSaved))
+        Assert.Empty(h.Created)
+    End Sub
+
+    <Fact>
+    Public Sub ModemDOLWithAMissingAttachmentIsNotReportedAsSaved()
+        Dim h As Host = New Host().WithFiling().Modem()
+        h.Filing.Attachments(0).FileName = h.Folder & "missing.pdf"
+
+        Assert.Equal(1, h.Filing.CreateELF(1, False))
+        Assert.Contains(20008, h.Messages)
+        Assert.True(h.Has(Outcome.UnableToCreateOrAppendELF))
+        Assert.False(h.Has(Outcome.ELFFilingSaved))
+        Assert.Empty(h.Created)
+        Assert.False(File.Exists(h.Folder & "PLAN2005.DOL"))
+    End Sub
+
 End Class
