@@ -207,16 +207,15 @@ Partial Public NotInheritable Class EFASTPrint2005
                 strMultiOccurData = ""
             End If
             boolIsHoldingValue = False
-        Else
-            ' Otherwise a pending special value is written, unless its first "]" is its last
-            ' character, which means a tag with no value.
-            If Not (gstrSpecialFieldValue = "") Then
-                If InStr(gstrSpecialFieldValue, "]") = Len(gstrSpecialFieldValue) Then
-                    gstrSpecialFieldValue = ""
-                Else
-                    ExportFILData = ExportFILData & gstrSpecialFieldValue & ""
-                    gstrSpecialFieldValue = ""
-                End If
+        End If
+        ' Then a pending special value is written, unless its first "]" is its last character,
+        ' which means a tag with no value.
+        If Not (gstrSpecialFieldValue = "") Then
+            If InStr(gstrSpecialFieldValue, "]") = Len(gstrSpecialFieldValue) Then
+                gstrSpecialFieldValue = ""
+            Else
+                ExportFILData = ExportFILData & gstrSpecialFieldValue & ""
+                gstrSpecialFieldValue = ""
             End If
         End If
 
@@ -492,27 +491,26 @@ ErrHandler:
                 strMultiOccurData = ""
             End If
             boolIsHoldingValue = False
-        Else
-            If Not (gstrSpecialFieldValue = "") Then
-                If InStr(gstrSpecialFieldValue, "]") = Len(gstrSpecialFieldValue) Then
-                    gstrSpecialFieldValue = ""
-                Else
-                    ' The schedule R cut also applies to a special value still pending at the end
-                    ' of the page.
-                    If (MyPage.FormID = ePageFormId.eA5500SchRData) Then
-                        If (gstrSpecialFieldValue.Substring(0, 6) = "[0250]" Or gstrSpecialFieldValue.Substring(0, 6) = "[0260]") Then
-                            If Len(gstrSpecialFieldValue) > 6 Then
-                                gstrSpecialFieldValue = Left(gstrSpecialFieldValue, 7)
-                            End If
-                            ExportSCHData = ExportSCHData & gstrSpecialFieldValue
-                        Else
-                            ExportSCHData = ExportSCHData & gstrSpecialFieldValue
+        End If
+        If Not (gstrSpecialFieldValue = "") Then
+            If InStr(gstrSpecialFieldValue, "]") = Len(gstrSpecialFieldValue) Then
+                gstrSpecialFieldValue = ""
+            Else
+                ' The schedule R cut also applies to a special value still pending at the end
+                ' of the page.
+                If (MyPage.FormID = ePageFormId.eA5500SchRData) Then
+                    If (gstrSpecialFieldValue.Substring(0, 6) = "[0250]" Or gstrSpecialFieldValue.Substring(0, 6) = "[0260]") Then
+                        If Len(gstrSpecialFieldValue) > 6 Then
+                            gstrSpecialFieldValue = Left(gstrSpecialFieldValue, 7)
                         End If
+                        ExportSCHData = ExportSCHData & gstrSpecialFieldValue
                     Else
                         ExportSCHData = ExportSCHData & gstrSpecialFieldValue
                     End If
-                    gstrSpecialFieldValue = ""
+                Else
+                    ExportSCHData = ExportSCHData & gstrSpecialFieldValue
                 End If
+                gstrSpecialFieldValue = ""
             End If
         End If
 

@@ -201,4 +201,48 @@ Public Class RuleTests
         Assert.False(File.Exists(h.Folder & "PLAN2005.DOL"))
     End Sub
 
+    <Fact>
+    Public Sub ASpecialValuePendingAtTheEndOfAPageStaysInItsRecord()
+        Dim h As New Host()
+        ' A copy of the layout in which page 3 and the Schedule A page end with an address group
+        ' and then a select-one pair.
+        Dim ds As DataSet = h.DS.Copy()
+        Dim t As DataTable = ds.Tables("tblFields")
+        Dim plain As DataRow = t.Select("FieldName = 'ADMIN-NAME'")(0)
+        Dim choice As DataRow = t.Select("FieldName = 'ENTITY-CODE1'")(0)
+        Dim addField = Sub(form As Integer, pg As Integer, seq As Integer, name As String, elf As Integer, model As DataRow)
+                           Dim r As DataRow = t.NewRow()
+                           r.ItemArray = model.ItemArray
+                           r("FormID") = form : r("Page") = pg : r("FieldSeq") = seq : r("FieldName") = name : r("ElfFieldNumber") = elf
+                           t.Rows.Add(r)
+                       End Sub
+        addField(2, 3, 3, "SIGN-ADDR1", 62, plain)
+        addField(2, 3, 4, "SIGN-ADDR2", 63, plain)
+        addField(2, 3, 5, "SIGN-ROLE-CODE1", 64, choice)
+        addField(2, 3, 6, "SIGN-ROLE-CODE2", 65, choice)
+        addField(6, 1, 5, "INS-ADDR1", 104, plain)
+        addField(6, 1, 6, "INS-ADDR2", 105, plain)
+        addField(6, 1, 7, "INS-TYPE-CODE1", 106, choice)
+        addField(6, 1, 8, "INS-TYPE-CODE2", 107, choice)
+
+        h.Filing.Pages.AddItem(Pages.FormTypes.Form5500, 1, ds).Fields(ds)("PLAN-NAME").Value = "ACME"
+        h.Filing.Pages.AddItem(Pages.FormTypes.Form5500, 2, ds).Fields(ds)("TOT-PARTCP-BOY-CNT").Value = "42"
+        Dim p3 As Fields = h.Filing.Pages.AddItem(Pages.FormTypes.Form5500, 3, ds).Fields(ds)
+        p3("SIGN-ADDR1").Value = "1 MAIN ST"
+        p3("SIGN-ADDR2").Value = "SUITE 2"
+        p3("SIGN-ROLE-CODE1").Value = "X"
+        Dim a1 As Fields = h.Filing.Pages.AddItem(Pages.FormTypes.ScheduleA, 1, ds).Fields(ds)
+        a1("INS-CARRIER-NAME").Value = "MUTUAL"
+        a1("INS-ADDR1").Value = "2 ELM ST"
+        a1("INS-ADDR2").Value = "SUITE 9"
+        a1("INS-TYPE-CODE2").Value = "X"
+        h.Filing.Pages.AddItem(Pages.FormTypes.ScheduleA, 1, ds).Fields(ds)("INS-CARRIER-NAME").Value = "OTHER"
+
+        Assert.Equal(0, h.Filing.CreateELF(1, False))
+        Dim fil As String = h.Text("PLAN2005.FIL")
+        Assert.Contains("PG003 ][0062]1 MAIN ST SUITE 2[0064]1#", fil)
+        Assert.Contains("[SCH  001A  0001 PG001 ][0100]MUTUAL[0104]2 ELM ST SUITE 9[0106]2#", fil)
+        Assert.Contains("[SCH  002A  0001 PG001 ][0100]OTHER#", fil)
+    End Sub
+
 End Class
