@@ -600,7 +600,7 @@ On_Error:
                         GetFormScheduleAttachedTo(Me.Pages.Item(Me.Attachments.Item(lngLoopCounter).PageIndex).FormID) & _
                         Format(Me.Pages.Item(Me.Attachments.Item(lngLoopCounter).PageIndex).Page_Occurrence, "0000") & "PG" & _
                         Format(Me.Pages.Item(Me.Attachments.Item(lngLoopCounter).PageIndex).PageNumber, "000") & "FD" & _
-                        CStr(GetField(Me.Attachments.Item(lngLoopCounter).Field, Me.Attachments.Item(lngLoopCounter).PageIndex)) & " "
+                        Format(GetField(Me.Attachments.Item(lngLoopCounter).Field, Me.Attachments.Item(lngLoopCounter).PageIndex), "0000") & " "
 
                     strAttachmentHeading = strAttachmentHeading & "]"
 

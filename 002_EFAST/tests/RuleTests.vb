@@ -245,4 +245,19 @@ Public Class RuleTests
         Assert.Contains("[SCH  002A  0001 PG001 ][0100]OTHER#", fil)
     End Sub
 
+    <Fact>
+    Public Sub TextAttachmentOnAFieldNamesTheFieldInFourDigits()
+        Dim h As Host = New Host().WithFiling()
+        Dim note As New Attachment()
+        note.Attachment_Format = Att_Format.TEXT_ATTACHMENT
+        note.AttachTo = Att_To.Field
+        note.Field = "PLAN-NAME"
+        note.PageIndex = 0
+        note.AttText = "SEE NOTE"
+        h.Filing.Attachments.Add(note)
+
+        Assert.Equal(0, h.Filing.CreateELF(1, False))
+        Assert.Contains("PG001FD0010 ][100]SEE NOTE#", h.Text("PLAN2005.FIL"))
+    End Sub
+
 End Class
