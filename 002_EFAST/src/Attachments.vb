@@ -126,7 +126,14 @@
     End Sub
     Private Sub System_Collections_IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
         If ISValidType(value) Then
-            MyBase.BaseAdd(value.Key, value)
+            Add(GetStrongType(value))
+            ' Add appends; the entries from index on then move behind it, each keeping its key.
+            For i As Integer = index To MyBase.Count - 2
+                Dim key As String = MyBase.BaseGetKey(index)
+                Dim entry As Object = MyBase.BaseGet(index)
+                MyBase.BaseRemoveAt(index)
+                MyBase.BaseAdd(key, entry)
+            Next
         End If
     End Sub
     Private ReadOnly Property System_Collections_IList_IsFixedSize() As Boolean Implements IList.IsFixedSize
@@ -173,9 +180,11 @@
             Key &= ConnectChar & value.PageIndex.ToString
             Key &= MyBase.Count.ToString
             MyBase.BaseAdd(Key, value)
+            Result = MyBase.Count - 1
         Else
             Throw New ArgumentException("The Key you are attempting to insert already exists in this collection")
         End If
+        Return Result
     End Function
     ''' <summary>
     ''' Never returns False: Nothing or non-Attachment input throws, so callers that test the result

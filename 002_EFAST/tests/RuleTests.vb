@@ -260,4 +260,17 @@ Public Class RuleTests
         Assert.Contains("PG001FD0010 ][100]SEE NOTE#", h.Text("PLAN2005.FIL"))
     End Sub
 
+    <Fact>
+    Public Sub AttachmentsAddGivesThePositionAndInsertPlacesAtIt()
+        Dim h As New Host()
+        Dim atts As IList = h.Filing.Attachments
+        Dim named = Function(n As String) New Attachment With {.FileName = n}
+        Assert.Equal(0, h.Filing.Attachments.Add(named("a.pdf")))
+        Assert.Equal(1, atts.Add(named("b.pdf")))
+        atts.Insert(1, named("c.pdf"))
+
+        Assert.Equal(New String() {"a.pdf", "c.pdf", "b.pdf"}, h.Filing.Attachments.Cast(Of Attachment).Select(Function(a) a.FileName).ToArray())
+        Assert.Equal(2, atts.IndexOf(h.Filing.Attachments(2)))
+    End Sub
+
 End Class
