@@ -73,7 +73,8 @@ Public Class Pages
     ''' </summary>
     ''' <param name="Key">A String holding the position of the element in the collection.</param>
     Public Function KeyExists(ByVal Key As String) As Boolean
-        KeyExists = Not MyBase.Item(CInt(Key)) Is Nothing
+        Dim index As Int32
+        KeyExists = Int32.TryParse(Key, index) AndAlso index >= 0 AndAlso index < MyBase.Count AndAlso Not MyBase.Item(index) Is Nothing
     End Function
 
     Private Function _Add(ByVal value As Object) As Int32

@@ -273,4 +273,12 @@ Public Class RuleTests
         Assert.Equal(2, atts.IndexOf(h.Filing.Attachments(2)))
     End Sub
 
+    <Fact>
+    Public Sub PagesKeyExistsAnswersFalseForAKeyThatIsNoPosition()
+        Dim h As Host = New Host().WithFiling()
+        Assert.True(h.Filing.Pages.KeyExists("3"))
+        Assert.False(h.Filing.Pages.KeyExists("4"))
+        Assert.False(h.Filing.Pages.KeyExists("Form5500-1-0"))
+    End Sub
+
 End Class
