@@ -6,7 +6,7 @@ Partial Public Class Fields
     Implements IDisposable, IList
 
     ''' <summary>
-    ''' Not assigned anywhere in this class, so NewIndex reads 0 unless set by other code.
+    ''' Set by Add to the index of the field just added.
     ''' </summary>
     Private _intNewIndex As Integer
     Private _Parent As Object
@@ -225,20 +225,26 @@ Partial Public Class Fields
     End Sub
 
     ''' <summary>
-    ''' The index is ignored and the field is appended under its own Key. BaseAdd accepts a key that
-    ''' is already present, and this path skips the duplicate check that Add makes.
+    ''' Add appends the field, with its parent and duplicate check, and the entries from index on
+    ''' are then moved behind it, so the field ends up at index.
     ''' </summary>
     Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
 
         If (ISValidType(value)) Then
-            MyBase.BaseAdd(value.Key, value)
+            Add(GetStrongType(value))
+            For intMoved As Integer = index To MyBase.Count - 2
+                Dim strKey As String = MyBase.BaseGetKey(index)
+                Dim objMoved As Object = MyBase.BaseGet(index)
+                MyBase.BaseRemoveAt(index)
+                MyBase.BaseAdd(strKey, objMoved)
+            Next
         End If
 
     End Sub
 
     Private ReadOnly Property IList_IsFixedSize() As Boolean Implements IList.IsFixedSize
         Get
-            IList_IsFixedSize = MyBase.BaseGetAllValues().IsFixedSize
+            IList_IsFixedSize = Me.IsReadOnly
         End Get
     End Property
 
@@ -357,6 +363,9 @@ Partial Public Class Fields
         ' throws ArgumentException.
         If (MyBase.BaseGet(value.Key()) Is Nothing) Then
             MyBase.BaseAdd(value.Key, value)
+            ' The entry was just appended, so its index is the last one.
+            _intNewIndex = MyBase.Count - 1
+            Add = _intNewIndex
         Else
             If TraceWrapper.DoTrace(TraceLevel.Error) Then
                 Dim trace As New StackTrace(True)
