@@ -86,6 +86,11 @@ Public NotInheritable Class TraceWrapper
                 txt = txt.Replace(" "c, "_"c)
                 txt = txt.Replace("/"c, "_"c)
                 txt = txt.Replace("\"c, "_"c)
+                ' A file opened by an earlier call is closed and its listener taken out first.
+                If myTextFileListener IsNot Nothing Then
+                    System.Diagnostics.Trace.Listeners.Remove(myTextFileListener)
+                    myTextFileListener.Close()
+                End If
                 ' OpenOrCreate writes from the start of an existing file when a name from the same
                 ' second is reused.
                 TraceWrapper.myTextLog = New System.IO.FileStream(System.AppDomain.CurrentDomain.BaseDirectory & "\Trace" & txt & ".txt", IO.FileMode.OpenOrCreate)
@@ -116,8 +121,9 @@ Public NotInheritable Class TraceWrapper
             If Value > 4 Then Value = 4
             myConsoleListenerTraceSwitch.Level = CType(Value, TraceLevel)
             If Value > 0 Then
-                ' The same shared console listener instance is added each time a level above zero
-                ' is set.
+                ' The one shared console listener is taken out before it is added, so it is
+                ' registered once however often a level above zero is set.
+                System.Diagnostics.Trace.Listeners.Remove(myConsoleListener)
                 System.Diagnostics.Trace.Listeners.Add(CType(myConsoleListener, TraceListener))
             End If
         End Set
@@ -146,6 +152,9 @@ Public NotInheritable Class TraceWrapper
                 ' source that is not yet registered can fail without sufficient rights, and
                 ' TracePrintCom catches that failure.
                 myEventLog.Source = "Trace Output EFAST Forms Print Assembly 2008"
+                ' A listener made by an earlier call is taken out first. The event log it wrote to
+                ' is the shared one, which the new listener goes on using.
+                If myEventLogListener IsNot Nothing Then System.Diagnostics.Trace.Listeners.Remove(myEventLogListener)
                 TraceWrapper.myEventLogListener = New System.Diagnostics.EventLogTraceListener(myEventLog)
                 System.Diagnostics.Trace.Listeners.Add(CType(myEventLogListener, TraceListener))
             End If
