@@ -32,6 +32,7 @@ Public NotInheritable Class PrintJob
                     Dim sf As StackFrame = st.GetFrame(0)
                     TraceWrapper.TracePrintCom("anEFASTPrint2008 is nothing.", TraceLevel.Error, sf.GetMethod.Name)
                 End If
+                Throw New ArgumentNullException("anEFASTPrint2008")
             End If
 
             If anEFASTPrint2008.Pages Is Nothing Then
@@ -46,7 +47,7 @@ Public NotInheritable Class PrintJob
             myEFASTPrint2008 = anEFASTPrint2008  'Dont copy because the print call should keep the EFASTPrint.printJobNumber
             myIsCancelled = False
 
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is ArgumentNullException
 
         End Try
     End Sub
