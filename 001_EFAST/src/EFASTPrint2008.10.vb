@@ -252,7 +252,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                     m_strImageLocation = Application.StartupPath & "\Images"
                     Directory.CreateDirectory(m_strImageLocation)
                 Catch exSaveIMG7 As Exception
-                    RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, strReturnCodeDescription, Now.ToString, ePrintJobOutcome.UnableToSaveImage)
+                    RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, exSaveIMG7.Message, Now.ToString, ePrintJobOutcome.UnableToSaveImage)
                     LogThis("UnableToSaveImage 09: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save image file: " & exSaveIMG7.Message)
                     If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                         Dim myStackTrace As New StackTrace(True)
@@ -285,7 +285,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 End If
             End If
         Catch ex As Exception
-            RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, strReturnCodeDescription, Now.ToString, ePrintJobOutcome.UnableToSaveImage)
+            RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, ex.Message, Now.ToString, ePrintJobOutcome.UnableToSaveImage)
             LogThis("UnableToSaveImage 11: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: " & ex.Message)
             If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                 Dim myStackTrace As New StackTrace(True)

@@ -348,6 +348,11 @@ ErrorHandler:
         Catch ex As Exception
             Me.RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, strFilename, Now.ToString, ePrintJobOutcome.FailedToWriteToELFFile)
             LogThis("Failed to write to ELF(DOL) file: " & strFilename & " " & ex.Message)
+            ' Close releases the file even when its flush of the unwritten data fails again.
+            Try
+                objStreamWriter.Close()
+            Catch
+            End Try
             Return False
         End Try
 

@@ -141,6 +141,8 @@ Partial Public NotInheritable Class EFASTPrint2008
                  ePrintJobOutcome.InvalidpagenumberinScheduleR, _
                  ePrintJobOutcome.InvalidpagenumberinScheduleSSA, _
                  ePrintJobOutcome.InvalidpagenumberinScheduleT, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleMB, _
+                 ePrintJobOutcome.InvalidpagenumberinScheduleSB, _
                  ePrintJobOutcome.InvalidpagenumberinSystemForms, _
                  ePrintJobOutcome.Invalidformidentificationnumber, _
                  ePrintJobOutcome.UnableToSaveImage, _
@@ -515,7 +517,13 @@ Partial Public NotInheritable Class EFASTPrint2008
 
         ' Print raises PrintPage on this thread, and PrintSeparator sets
         ' myPrintSeparatorPageComplete. The loop below only ends once that handler has run.
-        PrintBW.Print()
+        ' When Print throws, the document is disposed before the error goes on to the caller.
+        Try
+            PrintBW.Print()
+        Catch
+            PrintBW.Dispose()
+            Throw
+        End Try
 
         '
         '  wait for printing to complete

@@ -773,10 +773,10 @@ Partial Public NotInheritable Class EFASTPrint2008
                     strMessage = strMessage & Chr(13) & Chr(10)
                     strMessage = strMessage & "The EFAST Print assembly is unable to continue and will now terminate."
                     ' The message box blocks until dismissed. Application.Exit then asks the
-                    ' message loops to close, and control still falls through to the True
-                    ' result below.
+                    ' message loops to close, and the failure is returned to the caller.
                     MsgBox(strMessage)
                     System.Windows.Forms.Application.Exit()
+                    Return False
                 End Try
             End If
             Dim st4 As StackTrace

@@ -127,12 +127,16 @@ Partial Public NotInheritable Class EFASTPrint2008
                                     End If
                                 End Try
                             End If
-                            myPD.PrinterSettings.PrintToFile = True
-                            ' The stored name is a folder up to here; from this line on it holds
-                            ' the full .PRN file path.
-                            m_OutputFilename = IO.Path.Combine(m_OutputFilename, thePrintJobName & ".PRN")
-                            myPD.PrinterSettings.PrintFileName = m_OutputFilename
-                            myPrintToFile = True
+                            ' A folder that could not be created left the name blank, so the job
+                            ' goes to the printer.
+                            If m_OutputFilename.Length > 0 Then
+                                myPD.PrinterSettings.PrintToFile = True
+                                ' The stored name is a folder up to here; from this line on it holds
+                                ' the full .PRN file path.
+                                m_OutputFilename = IO.Path.Combine(m_OutputFilename, thePrintJobName & ".PRN")
+                                myPD.PrinterSettings.PrintFileName = m_OutputFilename
+                                myPrintToFile = True
+                            End If
                         End If
                     End If
 
