@@ -395,7 +395,7 @@ Proc_Err:
 
                         Try
                             ' The file is moved, not copied. From here the only plain copy is in
-                            ' the temp folder until encryption succeeds.
+                            ' the temp folder until encryption succeeds; on failure it goes back.
                             File.Move(m_ELFCreateLocation & m_FilingName & fileExtension, m_ELFTempCreateLocation & m_FilingName & fileExtension)
                             ' The attachment files (FilingName.NNN) go with it, to be encrypted too.
                             For Each attachmentFile As String In Directory.GetFiles(m_ELFCreateLocation, m_FilingName & ".*")
@@ -427,6 +427,12 @@ Proc_Err:
                             RaiseMessage(CONST_ERROR_20010)
                             RaiseProcessStatusEvent(theJobNumber.ToString(), ThePrintJobName, CONST_ERROR_20010(1), Now.ToString(), ePrintJobOutcome.UnableToEncryptFiling)
                             Return False
+                        Finally
+                            ' Plain files still in the temp folder (none after success) go back to
+                            ' the create location, unless a file of that name is there.
+                            For Each plainFile As String In Directory.GetFiles(m_ELFTempCreateLocation, m_FilingName & ".*")
+                                If Not File.Exists(m_ELFCreateLocation & Path.GetFileName(plainFile)) Then File.Move(plainFile, m_ELFCreateLocation & Path.GetFileName(plainFile))
+                            Next
                         End Try
                     Else
                         RaiseMessage(CONST_ERROR_20012)

@@ -391,6 +391,11 @@ Partial Public NotInheritable Class EFASTPrint2008
 								Return CONST_ERROR_20009(0)
 							End If
                         Else
+                            ' An attachment was not copied (Copy_Attachments raised its message), so
+                            ' the DOL is not encrypted and the filing is not saved.
+                            RaiseMessage(CONST_ERROR_20009)
+                            RaiseProcessStatusEvent(theJobNumber.ToString, Me.ThePrintJobName, CONST_ERROR_20009(1), Now.ToString, ePrintJobOutcome.UnableToCreateOrAppendELF)
+                            Return CONST_ERROR_20009(0)
                         End If
                     End If
                 Else

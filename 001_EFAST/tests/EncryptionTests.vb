@@ -102,4 +102,39 @@ Public Class EncryptionTests
         Assert.Equal(encrypted, first.ReadElf(".DOL"))
     End Sub
 
+    ' A failed encryption leaves the plain DOL and its attachment where they were, so it can be
+    ' encrypted once the key is given.
+    <Fact>
+    Public Sub FailedEncryptionKeepsDol()
+        Dim h = WrittenDol("M")
+        h.Filing.EncryptionKey = ""
+
+        Assert.False(h.Filing.EncryptDOL(1))
+
+        Assert.StartsWith("0064****TRANS", h.ReadElf(".DOL"))
+        Assert.Equal("attached report", h.ReadElf(".001"))
+        h.Filing.EncryptionKey = "filer key"
+        Assert.True(h.Filing.EncryptDOL(1))
+        Assert.StartsWith(CryptRecord, h.ReadElf(".DOL"))
+    End Sub
+
+    ' A modem DOL whose attachment cannot be copied is neither encrypted nor reported saved.
+    <Fact>
+    Public Sub ModemDolAttachmentMissing()
+        Dim h As New Host()
+        Dim a As New Attachment()
+        a.FileName = Path.Combine(h.Dir, "gone.txt")
+        a.Attachment_Format = Att_Format.txt
+        h.Filing.Attachments.Add(a)
+        h.AddFiling()
+        h.Modem()
+
+        Assert.Equal(20009, h.Filing.CreateELF(1, False))
+
+        Assert.Contains(20008, h.Messages)
+        Assert.Equal(Outcome.UnableToCreateOrAppendELF, h.Outcomes.Last())
+        Assert.DoesNotContain(Outcome.ELFFilingSaved, h.Outcomes)
+        Assert.Empty(h.ElfFiles)
+    End Sub
+
 End Class
