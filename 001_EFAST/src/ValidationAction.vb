@@ -255,14 +255,19 @@ Friend Class ValidationAction
                 ' a failure.
                 e = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
                 Return True
+            ElseIf Not Date.TryParseExact(sPYB_PYE, "yyyyMMdd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, Nothing) Then
+                ' The month and day must make a real date, so "20081301" fails.
+                sMessage = "Validated dates must be valid dates in the form YYYYMMDD"
+                e = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
+                Return True
             Else
                 didValidationFail = False
                 Return True
             End If
         Catch ex As Exception
-            ' Unparsable year text such as "19X5" ends here. The outcome code e is left unchanged
-            ' and didValidationFail stays True.
-            sMessage = "Validated dates indicate a year greater than or equal to 1800"
+            ' Unparsable year text such as "19X5" ends here, and didValidationFail stays True.
+            sMessage = "Validated dates must begin with a numeric year"
+            e = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
             Return True
         End Try
 

@@ -81,4 +81,19 @@ Public Class RuleTests
         Assert.False(File.Exists(Path.Combine(h.Dir, "TESTFIL.001")))
     End Sub
 
+    ' A date whose year passes but whose month or day is impossible stops the ELF.
+    <Theory>
+    <InlineData("FORM-TAX-PRD", "20081301")>
+    <InlineData("FORM-PLAN-YEAR-BEGIN-DATE", "20080230")>
+    Public Sub ImpossibleDateRefused(ByVal field As String, ByVal value As String)
+        Dim h As New Host()
+        h.AddFiling()
+        h.SetValue(h.Filing.Pages(0), field, value)
+
+        Assert.Equal(10015, h.Filing.CreateELF(1, False))
+
+        Assert.Contains(Outcome.InvalidPYB_PYEYear, h.Outcomes)
+        Assert.False(File.Exists(Path.Combine(h.Dir, "TESTFIL.FIL")))
+    End Sub
+
 End Class
