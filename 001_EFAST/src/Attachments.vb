@@ -148,8 +148,8 @@ Partial Public Class Attachments
 
     Private Sub Ilist_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
         If ISValidType(value) Then
-            ' The index is ignored, and the value is appended under its Key.
-            MyBase.BaseAdd(CStr(value.Key), value)
+            ' The index is ignored, and the value is appended through Add.
+            Add(GetStrongType(value))
         End If
     End Sub
 
@@ -197,6 +197,7 @@ Partial Public Class Attachments
             ' added when 3 entries exist gives "a.pdf-23".
             str = value.FileName & "-" & value.PageIndex.ToString & MyBase.Count.ToString
             Me.BaseAdd(str, value)
+            Return MyBase.Count - 1
         Else
             If TraceWrapper.DoTrace(TraceLevel.Error) Then Dim st As New System.Diagnostics.StackTrace(True), sf As System.Diagnostics.StackFrame = st.GetFrame(0) : TraceWrapper.TracePrintCom("The Key you are attempting to insert already exists in this collection.", TraceLevel.Error, sf.GetMethod.Name)
             Throw New System.ArgumentException("The Key you are attempting to insert already exists in this collection")
@@ -205,15 +206,15 @@ Partial Public Class Attachments
 
     ''' <summary>
     ''' Never returns False. It throws ArgumentNullException for Nothing and ArgumentException for
-    ''' anything other than Field, so callers' If tests pass whenever they return.
+    ''' anything other than Attachment, so callers' If tests pass whenever they return.
     ''' </summary>
     Private Function ISValidType(ByVal value As Object) As Boolean
         If value Is Nothing Then
             If TraceWrapper.DoTrace(TraceLevel.Error) Then Dim st As New System.Diagnostics.StackTrace(True), sf As System.Diagnostics.StackFrame = st.GetFrame(0) : TraceWrapper.TracePrintCom("Null argument for field in attachement collection.", TraceLevel.Error, sf.GetMethod.Name)
             Throw New System.ArgumentNullException("value", "Collection does not accept null members")
-        ElseIf Not (TypeOf value Is Field) Then
-            If TraceWrapper.DoTrace(TraceLevel.Error) Then Dim st As New System.Diagnostics.StackTrace(True), sf As System.Diagnostics.StackFrame = st.GetFrame(0) : TraceWrapper.TracePrintCom("Argument is not type of field in  attachement collection.", TraceLevel.Error, sf.GetMethod.Name)
-            Throw New System.ArgumentException("Collection member must be of type Field", "value")
+        ElseIf Not (TypeOf value Is Attachment) Then
+            If TraceWrapper.DoTrace(TraceLevel.Error) Then Dim st As New System.Diagnostics.StackTrace(True), sf As System.Diagnostics.StackFrame = st.GetFrame(0) : TraceWrapper.TracePrintCom("Argument is not type of attachment in  attachement collection.", TraceLevel.Error, sf.GetMethod.Name)
+            Throw New System.ArgumentException("Collection member must be of type Attachment", "value")
         Else : Return True
         End If
     End Function

@@ -102,7 +102,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                                                     printJobName, _
                                                     "Unable to ProcessFiling: " & ex.Message, _
                                                     Now.ToString, _
-                                                    ePrintJobOutcome.FilingProcessed)
+                                                    ePrintJobOutcome.UnableToProcessFiling)
             If DoTrace(TraceLevel.Warning) Then Call TracePrintCom( _
             "Unable to ProcessFiling: " & ex.Message & ". Print job name: " & _
             printJobName, _

@@ -228,7 +228,7 @@ Partial Public Class Page
 
     ''' <summary>
     ''' Returns True after adding every matching row, and True with no fields when nothing matches.
-    ''' Any error is traced and rethrown rather than returned as False.
+    ''' Any error is traced, leaves the page unloaded and is rethrown rather than returned as False.
     ''' </summary>
     Private Function Load_Fields(ByVal FormID As Short, ByVal PageNumber As Short, ByVal aDS As DataSet) As Boolean
         Dim drCurrent As DataRow
@@ -302,6 +302,9 @@ Partial Public Class Page
 
 
             End If
+            ' The fields added so far are dropped, so the next read loads the page again.
+            _Fields.Clear()
+            _blnLoaded = False
             Throw e
         End Try
 

@@ -96,7 +96,10 @@ Public Class Pages
     End Sub
 
     Public Function KeyExists(ByVal Key As String) As Boolean
-        KeyExists = Not MyBase.Item(Key) Is Nothing
+        For Each aPage As Page In Me
+            If aPage.Key = Key Then Return True
+        Next
+        Return False
     End Function
 #End Region
 

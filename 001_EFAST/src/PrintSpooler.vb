@@ -127,8 +127,8 @@ Public NotInheritable Class PrintSpooler
 
     ''' <summary>
     ''' Runs one job according to its type. Returns True when the job was dispatched or skipped, and
-    ''' False when it threw. Exceptions are traced and not rethrown, so one failing job does not
-    ''' stop the worker.
+    ''' False when it threw. Exceptions are traced and reported as UnableToPrintFiling, not
+    ''' rethrown, so one failing job does not stop the worker.
     ''' </summary>
     Private Function PrintFiling(ByVal theJobNumber As Integer, _
                                    ByVal thePrintJobName As String, _
@@ -209,6 +209,7 @@ Public NotInheritable Class PrintSpooler
                 Dim sf As StackFrame = st.GetFrame(0)
                 TraceWrapper.TracePrintCom("Error in '" & myActivePrintJob.TheName & "' : " & ex.Message, TraceLevel.Warning, sf.GetMethod.Name)
             End If
+            myActivePrintJob.TheEFASTPrint2008.RaiseProcessStatusEvent(CStr(theJobNumber), thePrintJobName, ex.Message, Now.ToString(), EFASTPrint2008.ePrintJobOutcome.UnableToPrintFiling)
 
             Return False
         End Try

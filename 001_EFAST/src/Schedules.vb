@@ -201,13 +201,12 @@ Partial Public Class Schedules
     End Sub
 
     ''' <summary>
-    ''' The index is ignored. The value is appended under its own Key without the occurrence
-    ''' numbering that Add performs.
+    ''' The index is ignored. The value is appended through Add, which numbers its occurrences.
     ''' </summary>
     Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
 
         If (ISValidType(value)) Then
-            MyBase.BaseAdd(value.Key, value)
+            Add(GetStrongType(value))
         End If
 
     End Sub
@@ -283,9 +282,9 @@ Partial Public Class Schedules
             'Get the page occurrence of the last schedule occurrence of the same page number for this form
             pageOcc = GetMaxPageOccur(value.FormID, intKey, value.PageNumber) + 1
             value.Page_Occurrence = pageOcc
-            ' The stored key is built from FormID, PageNumber and the current Count, with no
-            ' separator before Count. For example, FormID 5, page 2 and Count 3 give "5-23".
-            strKey = value.FormID.ToString & "-" & value.PageNumber.ToString & MyBase.Count.ToString
+            ' The stored key is built from FormID, PageNumber and the two occurrences, which no
+            ' held entry shares. For example, FormID 5, page 2, occurrences 1 and 3 give "5-2-1-3".
+            strKey = value.FormID.ToString & "-" & value.PageNumber.ToString & "-" & intKey.ToString & "-" & pageOcc.ToString
 
             'Add in the schedule occurence
             MyBase.BaseAdd(strKey, value)
@@ -360,14 +359,14 @@ Partial Public Class Schedules
             Throw New ArgumentNullException("value", "Collection does not accept null members")
 
 
-        ElseIf Not (TypeOf (value) Is Field) Then
+        ElseIf Not (TypeOf (value) Is Schedule) Then
 
             If TraceWrapper.DoTrace(TraceLevel.Error) Then
                 Dim trace As New StackTrace(True)
                 Dim frame As StackFrame = trace.GetFrame(0)
-                TraceWrapper.TracePrintCom("Value is not type of field in ISValidType.", TraceLevel.Error, frame.GetMethod.Name)
+                TraceWrapper.TracePrintCom("Value is not type of schedule in ISValidType.", TraceLevel.Error, frame.GetMethod.Name)
             End If
-            Throw New ArgumentException("Collection member must be of type Field", "value")
+            Throw New ArgumentException("Collection member must be of type Schedule", "value")
 
         End If
         Return True

@@ -257,4 +257,83 @@ Public Class JobTests
         Assert.False(EFASTPrint2008.DisposeAllFormImages())
     End Sub
 
+    ' A page is found by its key: form name, page and index joined with dashes.
+    <Fact>
+    Public Sub PageKeyExists()
+        Dim h As New Host()
+        h.AddFiling()
+
+        Assert.True(h.Filing.Pages.KeyExists("Form5500-1-0"))
+        Assert.True(h.Filing.Pages.KeyExists("ScheduleA-1-1"))
+        Assert.False(h.Filing.Pages.KeyExists("ScheduleA-1-0"))
+    End Sub
+
+    ' The schedules of an ELF are found, added and removed through the list members too.
+    <Fact>
+    Public Sub SchedulesAsList()
+        Dim s As New Schedules(Nothing)
+        Dim a As New Schedule(6, "1"), b As New Schedule(6, "2")
+        s.Add(a)
+        Dim list As IList = s
+        list.Add(b)
+
+        Assert.Equal(0, s.IndexOf(a))
+        Assert.True(s.Contains(b))
+        Assert.True(list.Contains(a))
+        list.Remove(a)
+        Assert.Equal(1, s.Count)
+        Assert.Equal(0, list.IndexOf(b))
+    End Sub
+
+    ' Each schedule is held under a key of its own, so removing one by key removes only it.
+    <Fact>
+    Public Sub ScheduleKeysUnique()
+        Dim s As New Schedules(Nothing)
+        For i = 1 To 3
+            s.Add(New Schedule(6, "1"))
+        Next
+        s.Remove(0)
+        s.Add(New Schedule(6, "1"))
+
+        s.Remove(s.Keys(2))
+
+        Assert.Equal(2, s.Count)
+    End Sub
+
+    ' The filing's attachments are found, added and removed through the list members too.
+    <Fact>
+    Public Sub AttachmentsAsList()
+        Dim h As New Host()
+        Dim a As New Attachment(), b As New Attachment()
+        h.Filing.Attachments.Add(a)
+        Dim list As IList = h.Filing.Attachments
+        list.Add(b)
+
+        Assert.True(h.Filing.Attachments.Contains(a))
+        Assert.Equal(1, list.IndexOf(b))
+        list.Remove(a)
+        Assert.Equal(1, h.Filing.Attachments.Count)
+        Assert.True(list.Contains(b))
+        Dim c As New Attachment()
+        list.Insert(0, c)
+        Assert.True(list.Contains(c))
+    End Sub
+
+    ' A layout row with an empty value fails the page's field load each time it is read, and a
+    ' queued job of such a filing ends with UnableToPrintFiling.
+    <Fact>
+    Public Sub FieldLoadFailure()
+        Dim h As New Host()
+        h.AddFiling()
+        Dim ds = h.Filing.TheEFAST_DS.Copy()
+        ds.Tables("tblFields").Select("FormID = 6 and Page = 1 and FieldSeq > 1")(0)("Length") = DBNull.Value
+        Dim p = h.Filing.Pages.AddItem(Pages.FormTypes.ScheduleA, 1, ds)
+
+        Assert.ThrowsAny(Of Exception)(Function() p.Fields(ds))
+        Assert.ThrowsAny(Of Exception)(Function() p.Fields(ds))
+
+        Assert.False(h.RunJob(EFASTPrint2008.ePrintJobType.CreateElfJobType, False, Outcome.ELFFilingSaved))
+        Assert.Equal(Outcome.UnableToPrintFiling, h.Outcomes.Last())
+    End Sub
+
 End Class
