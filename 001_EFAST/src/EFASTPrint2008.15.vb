@@ -141,8 +141,6 @@ Partial Public NotInheritable Class EFASTPrint2008
                  ePrintJobOutcome.InvalidpagenumberinScheduleR, _
                  ePrintJobOutcome.InvalidpagenumberinScheduleSSA, _
                  ePrintJobOutcome.InvalidpagenumberinScheduleT, _
-                 ePrintJobOutcome.InvalidpagenumberinScheduleMB, _
-                 ePrintJobOutcome.InvalidpagenumberinScheduleSB, _
                  ePrintJobOutcome.InvalidpagenumberinSystemForms, _
                  ePrintJobOutcome.Invalidformidentificationnumber, _
                  ePrintJobOutcome.UnableToSaveImage, _
