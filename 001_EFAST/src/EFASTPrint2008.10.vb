@@ -21,8 +21,8 @@ Partial Public NotInheritable Class EFASTPrint2008
 
     ''' <summary>
     ''' Renders the page at PRINT_PAGEINDEX onto its form image, adds either the draft message or
-    ''' the 2D and 1D barcodes, and saves it as a compressed TIFF. Returns False when
-    ''' myIsValidFormID is not set.
+    ''' the 2D and 1D barcodes, and saves it as a compressed TIFF. Returns True when the page is
+    ''' saved, and False when myIsValidFormID is not set or the save fails.
     ''' </summary>
     Private Function SaveImageEx(ByRef MyGraphics As Graphics, ByVal theJobNumber As Integer, ByRef _Barcode As TalBar.clsTalBarClass) As Boolean
         Dim myInt32PageNumber As Int32
@@ -70,7 +70,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 myFormBitmap = New Bitmap(2550, 3300)
             End If
 
-            Dim rect As New Rectangle(0, 0, 2550, 3300)
+            Dim rect As New Rectangle(0, 0, myFormBitmap.Width, myFormBitmap.Height)
             Dim gr2 As Graphics = Graphics.FromImage(myFormBitmap)
             gr2.FillRectangle(Brushes.White, rect)
             gr2.Dispose()
@@ -267,6 +267,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             ' A failed save is reported through the status event and log, not thrown to the
             ' caller.
             If SaveImageToCompressedTIFFile(myBitmap, m_strImageLocation) = True Then
+                SaveImageEx = True
                 LogThis("Saved Image: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & " " & Now.ToString)
                 If TraceWrapper.DoTrace(TraceLevel.Info) Then
                     Dim myStackTrace As New StackTrace(True)

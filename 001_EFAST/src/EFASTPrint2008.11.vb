@@ -77,7 +77,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 MyusecGraphics.Dispose()
             End If
             ' FirstPrint marks the blank as created here rather than taken from the cache, and
-            ' only then do the failure returns below dispose it.
+            ' only then is it disposed below.
             FirstPrint = True
         Else
             myIsLandscapeOrientation = False
@@ -90,9 +90,9 @@ Partial Public NotInheritable Class EFASTPrint2008
             Return False
         End If
 
-        ' create a graphics image with the form graphic
-        ' 11" x 300 DPI = 3300
-        Dim MyBitmapPrintFast As New Bitmap(2550, 3300) ' create a bitmap, then apply our code to it
+        ' create a graphics image with the form graphic, at the form's size: 2550 x 3300, or
+        ' 3300 x 2550 for the landscape page (11" x 300 DPI = 3300)
+        Dim MyBitmapPrintFast As New Bitmap(preloadedimage.Width, preloadedimage.Height) ' create a bitmap, then apply our code to it
         Const mybmpres As Single = 300
 
         ' At 300 DPI one Document unit (1/300 inch) equals one pixel, so the margins, the draft
@@ -239,6 +239,9 @@ Partial Public NotInheritable Class EFASTPrint2008
         MyBitmapPrintFast.Dispose()
         MyBitmap.Dispose()
         myImgGraphicPrintFast.Dispose()
+        If FirstPrint Then
+            preloadedimage.Dispose()
+        End If
         Return True
     End Function
 
@@ -468,6 +471,9 @@ Partial Public NotInheritable Class EFASTPrint2008
             End If
         End If
 
+        If BoolNeedToDraw Then
+            preloadedimage.Dispose()
+        End If
     End Function
 
     ''' <summary>

@@ -244,13 +244,16 @@ Partial Public NotInheritable Class EFASTPrint2008
             'Fixed JPG size, because using the picture size of 8.5 x 11 creates more space
             'around the page. Many of the incoming image pages lose their legibilities. So resizing 
             'the image is needed. 
-            objImage = New Bitmap(objImage, New Size(1500, 2200))
+            Using objCompressed As Bitmap = objImage
+                objImage = New Bitmap(objCompressed, New Size(1500, 2200))
+            End Using
             ' SavePDF reads this exact ".JPG" name, so the JPG must be written before that
             ' call and deleted only after it.
             ' Saved through a stream, which takes the folder's path as the file calls do.
             Using jpgStream As New FileStream(myImageFileName & ".JPG", FileMode.Create)
                 objImage.Save(jpgStream, System.Drawing.Imaging.ImageFormat.Jpeg)
             End Using
+            objImage.Dispose()
             SavePDF(myImageFileName)
             ' This is reached only when SavePDF succeeds. After an exception the .JPG file
             ' stays on disk and myImage is not disposed here.
@@ -344,7 +347,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 myImage = New Bitmap(2550, 3300)
             End If
 
-            Dim rec As New RectangleF(0, 0, 2550, 3300)
+            Dim rec As New RectangleF(0, 0, myImage.Width, myImage.Height)
             With Graphics.FromImage(myImage)
                 .FillRectangle(Brushes.White, rec)
                 .Dispose()

@@ -133,6 +133,35 @@ Public Class Host
         Return Nothing
     End Function
 
+    ''' <summary>The page images (300 dpi) that the PDF printer wrote for the filing of this plan,
+    ''' found as Printout finds them (its PDF then removed), or Nothing.</summary>
+    Public Function PrintoutImages(ByVal planName As String) As List(Of Bitmap)
+        Dim outbox = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "PDF")
+        Dim seen As New HashSet(Of String)
+        Dim limit = Now.AddSeconds(60)
+        Do While Now < limit
+            For Each pdf In If(Directory.Exists(outbox), Directory.GetFiles(outbox, "*.pdf"), New String() {})
+                If seen.Contains(pdf) OrElse File.GetLastWriteTime(pdf) < Began OrElse Run("pdfinfo", pdf) Is Nothing Then Continue For
+                seen.Add(pdf)
+                Dim prefix = NewPrefix()
+                Run("pdftoppm", "-r", "300", "-png", pdf, prefix)
+                Dim pages As New List(Of Bitmap)
+                For Each png In PageFiles(prefix)
+                    Using page As New Bitmap(png)
+                        pages.Add(New Bitmap(page))
+                    End Using
+                    File.Delete(png)
+                Next
+                If pages.Any(Function(p) Barcodes(p).Any(Function(b) b.Contains(planName))) Then
+                    File.Delete(pdf)
+                    Return pages
+                End If
+            Next
+            Thread.Sleep(500)
+        Loop
+        Return Nothing
+    End Function
+
     ''' <summary>The pages of a PostScript file at 300 dpi, rendered by Ghostscript.</summary>
     Public Shared Function PostScriptPages(ByVal psFile As String) As List(Of Bitmap)
         Dim prefix = NewPrefix()

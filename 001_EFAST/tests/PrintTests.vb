@@ -135,6 +135,43 @@ Public Class PrintTests
         Next
     End Sub
 
+    ' The landscape page (form 32 page 2) is saved 3300 by 2550 and white across its whole width.
+    <Fact>
+    Public Sub SaveLandscapePage()
+        Dim h As New Host()
+        h.AddFiling()
+        h.AddPage(Pages.FormTypes.SystemForms, 2)
+        h.Filing.ImageLocation = h.Dir
+        h.Filing.ThePrintWithOptionsJobTypeSaveImages = True
+        h.Filing.TheELFOption = EFASTPrint2008.eELF.NoELF
+
+        Assert.True(h.RunJob(JobType.PrintWithOptions, False, Outcome.FilingSaved))
+
+        Using image = System.Drawing.Image.FromFile(Path.Combine(h.Dir, "Job TESTFIL.TIF"))
+            image.SelectActiveFrame(Imaging.FrameDimension.Page, 2)
+            Using page As New Bitmap(image)
+                Assert.Equal(New Size(3300, 2550), page.Size)
+                Assert.False(Host.HasInk(page, New Rectangle(2600, 200, 650, 1900)))
+            End Using
+        End Using
+    End Sub
+
+    ' Compressed printing prints the landscape page whole: its header, long enough to pass the
+    ' 2550th pixel of the page's 3300, runs along the left edge of the sheet up to near its top.
+    <Fact>
+    Public Sub CompressedLandscapePage()
+        Dim plan = Host.Marker()
+        Dim h As New Host()
+        h.AddFiling(plan)
+        h.AddPage(Pages.FormTypes.SystemForms, 2).PageHeader = StrDup(300, "H"c)
+
+        Assert.True(h.RunJob(JobType.PrintOnly, True, Outcome.SpooledToPrinter))
+
+        Dim printed = h.PrintoutImages(plan)
+        Assert.Equal(3, printed.Count)
+        Assert.True(Host.HasInk(printed(2), New Rectangle(0, printed(2).Height - 3100, 100, 500)))
+    End Sub
+
     ' An unknown printer name ends the job with its outcome and message.
     <Fact>
     Public Sub UnknownPrinter()
