@@ -213,8 +213,9 @@ Partial Public NotInheritable Class EFASTPrint2008
 
             For Each CurrentField In _Pages.Item(PageIndex).Fields(myEFAST_DS)
                 Dim sTemp As String
-                ' Empty values and FixedData fields are skipped entirely: no format, font or draw.
-                If CurrentField.Value.Length > 0 And CurrentField.FixedData = False Then
+                ' Empty or Nothing values and FixedData fields are skipped entirely: no format,
+                ' font or draw.
+                If Len(CurrentField.Value) > 0 And CurrentField.FixedData = False Then
 
                     ' myFormat is shared by all fields on the page, so the alignment is set again
                     ' for every field. Otherwise it would keep the previous field's value.

@@ -172,6 +172,30 @@ Public Class PrintTests
         Assert.True(Host.HasInk(printed(2), New Rectangle(0, printed(2).Height - 3100, 100, 500)))
     End Sub
 
+    ' A system form field whose value is Nothing is left blank, and the rest of the page (here
+    ' its header) is still drawn.
+    <Fact>
+    Public Sub SaveFieldWithoutValue()
+        Dim h As New Host()
+        h.AddFiling()
+        Dim notice = h.AddPage(Pages.FormTypes.SystemForms, 1)
+        notice.Fields(h.Filing.TheEFAST_DS).Add(New Field("NOTICE-TEXT", 200, "Alphanumeric", "", False, 0, 300, 600, 2200, 900, "Courier New", 10, 1, False, 200, "WRAP", ""))
+        h.SetValue(notice, "NOTICE-TEXT", Nothing)
+        notice.PageHeader = "NOTICE"
+        h.Filing.ImageLocation = h.Dir
+        h.Filing.ThePrintWithOptionsJobTypeSaveImages = True
+        h.Filing.TheELFOption = EFASTPrint2008.eELF.NoELF
+
+        Assert.True(h.RunJob(JobType.PrintWithOptions, False, Outcome.FilingSaved))
+
+        Using image = System.Drawing.Image.FromFile(Path.Combine(h.Dir, "Job TESTFIL.TIF"))
+            image.SelectActiveFrame(Imaging.FrameDimension.Page, 2)
+            Using page As New Bitmap(image)
+                Assert.True(Host.HasInk(page, New Rectangle(20, 80, 2510, 50)))
+            End Using
+        End Using
+    End Sub
+
     ' An unknown printer name ends the job with its outcome and message.
     <Fact>
     Public Sub UnknownPrinter()
