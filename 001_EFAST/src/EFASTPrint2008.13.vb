@@ -97,7 +97,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                         End If
                         strSpecialPrevFieldData = ""
                     End If
-                ElseIf specSkip = 2 Then
+                ElseIf specSkip = 2 Or specSkip = -1 Then
                     'Fields is excluded from output
                     strNextString = strNextString & strSpecialPrevFieldData
                     strSpecialPrevFieldData = ""
@@ -213,8 +213,8 @@ Partial Public NotInheritable Class EFASTPrint2008
             End If
         Next x
 
-        ' Any group or special value still open after the last field is written here. A pending
-        ' special value is written only when no repeating group was open.
+        ' Any group or special value still open after the last field is written here, the
+        ' repeating group first.
         If blnGroupBusy = True Then
             If Right(Trim(strCurrentFieldValue), 1) = "]" Then
                 strCurrentFieldValue = ""
@@ -224,23 +224,22 @@ Partial Public NotInheritable Class EFASTPrint2008
                 strCurrentFieldValue = ""
             End If
             blnGroupBusy = False
-        Else
-            If Not gstrSpecialFieldValue = "" Then
-                If InStr(gstrSpecialFieldValue, "]") = Len(gstrSpecialFieldValue) Then
-                    gstrSpecialFieldValue = ""
+        End If
+        If Not gstrSpecialFieldValue = "" Then
+            If InStr(gstrSpecialFieldValue, "]") = Len(gstrSpecialFieldValue) Then
+                gstrSpecialFieldValue = ""
+            Else
+                If MyPage.FormID <> Pages.FormTypes.ScheduleR Then
+                    strNextString = strNextString & gstrSpecialFieldValue
                 Else
-                    If MyPage.FormID <> Pages.FormTypes.ScheduleR Then
+                    If gstrSpecialFieldValue.Substring(0, 6) = "[0250]" Or gstrSpecialFieldValue.Substring(0, 6) = "[0260]" Then	 'Don't truncate if it's coming from one of the specific checkboxes
                         strNextString = strNextString & gstrSpecialFieldValue
                     Else
-                        If gstrSpecialFieldValue.Substring(0, 6) = "[0250]" Or gstrSpecialFieldValue.Substring(0, 6) = "[0260]" Then	 'Don't truncate if it's coming from one of the specific checkboxes
-                            strNextString = strNextString & gstrSpecialFieldValue
-                        Else
-                            If Len(gstrSpecialFieldValue) > 6 Then gstrSpecialFieldValue = Left(gstrSpecialFieldValue, 7)
-                            strNextString = strNextString & gstrSpecialFieldValue
-                        End If
+                        If Len(gstrSpecialFieldValue) > 6 Then gstrSpecialFieldValue = Left(gstrSpecialFieldValue, 7)
+                        strNextString = strNextString & gstrSpecialFieldValue
                     End If
-                    gstrSpecialFieldValue = ""
                 End If
+                gstrSpecialFieldValue = ""
             End If
         End If
 

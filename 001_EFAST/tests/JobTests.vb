@@ -185,6 +185,25 @@ Public Class JobTests
         Assert.Equal(written, File.ReadAllText(dolFile))
     End Sub
 
+    ' Job 3: a choice group after a repeating group at the end of a schedule page is written in
+    ' that page's record, after the group.
+    <Fact>
+    Public Sub ChoiceAfterGroupEndsPage()
+        Dim h As New Host()
+        h.AddFiling()
+        Dim sa = h.Filing.Pages(1)
+        Dim fields = sa.Fields(h.Filing.TheEFAST_DS)
+        fields.Add(New Field("INS-NOTE1", 35, "Alphanumeric", "", False, 105, 300, 1500, 1200, 1550, "Courier New", 10, 6, True, 35, "", ""))
+        fields.Add(New Field("INS-KIND-IND1", 1, "selectone", "", False, 106, 300, 1600, 350, 1650, "Courier New", 10, 7, True, 1, "X", ""))
+        fields.Add(New Field("INS-KIND-IND2", 1, "selectone", "", False, 106, 400, 1600, 450, 1650, "Courier New", 10, 8, True, 1, "X", ""))
+        h.SetValue(sa, "INS-NOTE1", "note")
+        h.SetValue(sa, "INS-KIND-IND2", "X")
+
+        Assert.Equal(0, h.Filing.CreateELF(1, False))
+
+        Assert.Contains("[0105]NOTE[0106]2#", h.ReadElf(".FIL"))
+    End Sub
+
     ' Job 5: the barcode text of a page: the system lines, then one line per field or group.
     <Fact>
     Public Sub BarcodeString()
