@@ -453,7 +453,8 @@ Partial Public NotInheritable Class EFASTPrint2008
                 pixeldata(index) = CType(PixValGrayND, Byte)
 
             Next
-            If width < height Then pixPos += 2
+            ' Each source row is padded to its stride.
+            pixPos += m_RowSizeBytes - width * 3
         Next
 
         'Copies the byte array to the locked bitmap data.
