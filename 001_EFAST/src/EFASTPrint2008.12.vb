@@ -139,8 +139,8 @@ ErrorHandler:
 
         For x = 0 To MyPage.Fields(myEFAST_DS).Count - 1
             ' Ret 3 takes its text from gstrSpecialFieldValue, which is cleared right after so it
-            ' is not appended twice. Ret 1 and Ret 2 both append Y, but only Ret 2 goes on to the
-            ' normal handling below.
+            ' is not appended twice. Ret 1, Ret 2 and Ret -1 (an error) append Y, but only Ret 2
+            ' and Ret -1 go on to the normal handling below.
             Ret = Handle_Special_Fields(MyPage.Fields(myEFAST_DS).ItemByIndex(x), Y)
 
             If Ret = 3 Then
@@ -151,7 +151,7 @@ ErrorHandler:
                     TmpStr = TmpStr & Y
                     Y = ""
                 End If
-            ElseIf Ret = 2 Then
+            ElseIf Ret = 2 Or Ret = -1 Then
                 If Y <> "" Then
                     TmpStr = TmpStr & Y
                     Y = ""
@@ -267,8 +267,8 @@ ErrorHandler:
 
         Next x
 
-        ' This flushes the last open group after the loop. A leftover special value is dropped
-        ' when its first "]" is its last character, as in "[0040]".
+        ' This flushes the last open group after the loop, then any leftover special value. That
+        ' value is dropped when its first "]" is its last character, as in "[0040]".
         If blnInDelimiters Then
             If Right(Trim(DelineatedTextFieldValue), 1) = "]" Then
                 DelineatedTextFieldValue = ""
@@ -277,16 +277,14 @@ ErrorHandler:
                 DelineatedTextFieldValue = ""
             End If
             blnInDelimiters = False
-        Else
-            If gstrSpecialFieldValue <> "" Then
-                If InStr(gstrSpecialFieldValue, "]") = Len(gstrSpecialFieldValue) Then
-                    gstrSpecialFieldValue = ""
-                Else
-                    TmpStr = TmpStr & gstrSpecialFieldValue & ""
-                    gstrSpecialFieldValue = ""
-                End If
+        End If
+        If gstrSpecialFieldValue <> "" Then
+            If InStr(gstrSpecialFieldValue, "]") = Len(gstrSpecialFieldValue) Then
+                gstrSpecialFieldValue = ""
+            Else
+                TmpStr = TmpStr & gstrSpecialFieldValue & ""
+                gstrSpecialFieldValue = ""
             End If
-
         End If
 
         ''''''''''''''''''''''''''''''''

@@ -204,6 +204,24 @@ Public Class JobTests
         Assert.Contains("[0105]NOTE[0106]2#", h.ReadElf(".FIL"))
     End Sub
 
+    ' Job 3: the same on a Form 5500 page.
+    <Fact>
+    Public Sub ChoiceAfterGroupEndsFormPage()
+        Dim h As New Host()
+        h.AddFiling()
+        Dim p1 = h.Filing.Pages(0)
+        Dim fields = p1.Fields(h.Filing.TheEFAST_DS)
+        fields.Add(New Field("PLAN-NOTE1", 35, "Alphanumeric", "", False, 11, 300, 1500, 1200, 1550, "Courier New", 10, 15, True, 35, "", ""))
+        fields.Add(New Field("PLAN-KIND-IND1", 1, "selectone", "", False, 12, 300, 1600, 350, 1650, "Courier New", 10, 16, True, 1, "X", ""))
+        fields.Add(New Field("PLAN-KIND-IND2", 1, "selectone", "", False, 12, 400, 1600, 450, 1650, "Courier New", 10, 17, True, 1, "X", ""))
+        h.SetValue(p1, "PLAN-NOTE1", "note")
+        h.SetValue(p1, "PLAN-KIND-IND2", "X")
+
+        Assert.Equal(0, h.Filing.CreateELF(1, False))
+
+        Assert.Contains("[0011]NOTE[0012]2#", h.ReadElf(".FIL"))
+    End Sub
+
     ' Job 5: the barcode text of a page: the system lines, then one line per field or group.
     <Fact>
     Public Sub BarcodeString()
