@@ -76,11 +76,15 @@ Partial Public NotInheritable Class EFASTPrint2008
         End If
 
         If myImgPreLoad Is Nothing Then
-            ' With no stored image, a white 2550 x 3300 page stands in, so the offscreen bitmap
-            ' still gets a full-page background.
-            myImgPreLoad = New Bitmap(2550, 3300)
+            ' With no stored image, a white 2550 x 3300 page (3300 x 2550 for the landscape form
+            ' 32 page 2) stands in, so the offscreen bitmap still gets a full-page background.
+            If _Pages(PRINT_PAGEINDEX).FormID = 32 And _Pages(PRINT_PAGEINDEX).PageNumber = 2 Then
+                myImgPreLoad = New Bitmap(3300, 2550)
+            Else
+                myImgPreLoad = New Bitmap(2550, 3300)
+            End If
             'does not have an image for a standard page so add a blank image to vector graphics
-            Dim rec1 As New Rectangle(0, 0, 2550, 3300)
+            Dim rec1 As New Rectangle(0, 0, myImgPreLoad.Width, myImgPreLoad.Height)
             Dim myTempGraph As Graphics = Graphics.FromImage(myImgPreLoad)
             myTempGraph.FillRectangle(Brushes.White, rec1)
             myTempGraph.Dispose()
@@ -100,9 +104,9 @@ Partial Public NotInheritable Class EFASTPrint2008
         'metafile object at the target resolution and dpi), so preview will appear
         'as though all statics have been output as vector information and pixel
         'information has been lost
-        ImgOffScreen = New Bitmap(2550, 3300)
+        ImgOffScreen = New Bitmap(myImgPreLoad.Width, myImgPreLoad.Height)
         ' 300 dpi matches GraphicsUnit.Document (1/300 inch), so one document unit is one pixel.
-        ' The 2550 x 3300 bitmap is therefore exactly 8.5 x 11 inches.
+        ' A 2550 x 3300 bitmap is therefore exactly 8.5 x 11 inches.
         ImgOffScreen.SetResolution(300, 300)
         ImgGraphicPrintFast = ImgOffScreen
         myImgGraphicPrintFast = Graphics.FromImage(ImgGraphicPrintFast)
