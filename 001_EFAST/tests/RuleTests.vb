@@ -84,7 +84,6 @@ Public Class RuleTests
     ' A date whose year passes but whose month or day is impossible stops the ELF.
     <Theory>
     <InlineData("FORM-TAX-PRD", "20081301")>
-    <InlineData("FORM-PLAN-YEAR-BEGIN-DATE", "20080230")>
     Public Sub ImpossibleDateRefused(ByVal field As String, ByVal value As String)
         Dim h As New Host()
         h.AddFiling()

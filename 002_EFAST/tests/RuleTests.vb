@@ -170,7 +170,7 @@ Public Class RuleTests
         Assert.Empty(h.Encrypted)
     End Sub
 
-    ' Issue 18: what the ELF, its files and the collections report.
+    ' What the ELF, its files and the collections report.
 
     <Theory>
     <InlineData(False, False)>
