@@ -113,29 +113,18 @@ Public Class Host
     ''' since the host began (its PDF in ~/PDF, then removed), or Nothing when none came within
     ''' a minute.</summary>
     Public Function Printout(ByVal planName As String) As List(Of String())
-        Dim outbox = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "PDF")
-        Dim seen As New HashSet(Of String)
-        Dim limit = Now.AddSeconds(60)
-        Do While Now < limit
-            For Each pdf In If(Directory.Exists(outbox), Directory.GetFiles(outbox, "*.pdf"), New String() {})
-                If seen.Contains(pdf) OrElse File.GetLastWriteTime(pdf) < Began OrElse Run("pdfinfo", pdf) Is Nothing Then Continue For
-                seen.Add(pdf)
-                Dim prefix = NewPrefix()
-                Run("pdftoppm", "-r", "300", "-png", pdf, prefix)
-                Dim pages = PageBarcodes(prefix)
-                If pages.Any(Function(p) p.Any(Function(b) b.Contains(planName))) Then
-                    File.Delete(pdf)
-                    Return pages
-                End If
-            Next
-            Thread.Sleep(500)
-        Loop
-        Return Nothing
+        Dim pages = PrintedPages(planName)
+        Return If(pages Is Nothing, Nothing, pages.Select(Function(p) p.Codes).ToList())
     End Function
 
-    ''' <summary>The page images (300 dpi) that the PDF printer wrote for the filing of this plan,
-    ''' found as Printout finds them (its PDF then removed), or Nothing.</summary>
+    ''' <summary>The page images (300 dpi) of that same printout, or Nothing.</summary>
     Public Function PrintoutImages(ByVal planName As String) As List(Of Bitmap)
+        Dim pages = PrintedPages(planName)
+        Return If(pages Is Nothing, Nothing, pages.Select(Function(p) p.Image).ToList())
+    End Function
+
+    ' Each page image of the printout of this plan, with its barcodes, as Printout describes.
+    Private Function PrintedPages(ByVal planName As String) As List(Of (Image As Bitmap, Codes As String()))
         Dim outbox = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "PDF")
         Dim seen As New HashSet(Of String)
         Dim limit = Now.AddSeconds(60)
@@ -145,14 +134,8 @@ Public Class Host
                 seen.Add(pdf)
                 Dim prefix = NewPrefix()
                 Run("pdftoppm", "-r", "300", "-png", pdf, prefix)
-                Dim pages As New List(Of Bitmap)
-                For Each png In PageFiles(prefix)
-                    Using page As New Bitmap(png)
-                        pages.Add(New Bitmap(page))
-                    End Using
-                    File.Delete(png)
-                Next
-                If pages.Any(Function(p) Barcodes(p).Any(Function(b) b.Contains(planName))) Then
+                Dim pages = PageImages(prefix).Select(Function(p) (Image:=p, Codes:=Barcodes(p))).ToList()
+                If pages.Any(Function(p) p.Codes.Any(Function(b) b.Contains(planName))) Then
                     File.Delete(pdf)
                     Return pages
                 End If
@@ -166,14 +149,7 @@ Public Class Host
     Public Shared Function PostScriptPages(ByVal psFile As String) As List(Of Bitmap)
         Dim prefix = NewPrefix()
         Run("gs", "-q", "-dSAFER", "-dNOPAUSE", "-dBATCH", "-sDEVICE=pnggray", "-r300", "-sOutputFile=" & prefix & "-%d.png", psFile)
-        Dim pages As New List(Of Bitmap)
-        For Each png In PageFiles(prefix)
-            Using page As New Bitmap(png)
-                pages.Add(New Bitmap(page))
-            End Using
-            File.Delete(png)
-        Next
-        Return pages
+        Return PageImages(prefix)
     End Function
 
     ''' <summary>Whether a pixel in the area (300 dpi page pixels) is dark.</summary>
@@ -184,6 +160,14 @@ Public Class Host
             Next
         Next
         Return False
+    End Function
+
+    ''' <summary>Page index of the TIFF that a job of this host saved in Dir.</summary>
+    Public Function SavedPage(ByVal index As Integer) As Bitmap
+        Using image = System.Drawing.Image.FromFile(Path.Combine(Dir, "Job TESTFIL.TIF"))
+            image.SelectActiveFrame(Imaging.FrameDimension.Page, index)
+            Return New Bitmap(image)
+        End Using
     End Function
 
     ''' <summary>The barcodes on each page of a multi-page image file.</summary>
@@ -210,12 +194,12 @@ Public Class Host
         Return pngs.OrderBy(Function(f) f.Length).ThenBy(Function(f) f)
     End Function
 
-    ' Decodes the page images in page order, and removes them.
-    Private Shared Function PageBarcodes(ByVal prefix As String) As List(Of String())
-        Dim pages As New List(Of String())
+    ' Reads the page images in page order, and removes their files.
+    Private Shared Function PageImages(ByVal prefix As String) As List(Of Bitmap)
+        Dim pages As New List(Of Bitmap)
         For Each png In PageFiles(prefix)
             Using page As New Bitmap(png)
-                pages.Add(Barcodes(page))
+                pages.Add(New Bitmap(page))
             End Using
             File.Delete(png)
         Next

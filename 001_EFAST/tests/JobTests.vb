@@ -185,41 +185,25 @@ Public Class JobTests
         Assert.Equal(written, File.ReadAllText(dolFile))
     End Sub
 
-    ' Job 3: a choice group after a repeating group at the end of a schedule page is written in
-    ' that page's record, after the group.
-    <Fact>
-    Public Sub ChoiceAfterGroupEndsPage()
+    ' Job 3: a choice group after a repeating group at the end of a page is written in that
+    ' page's record, after the group: on a schedule page and on a Form 5500 page.
+    <Theory>
+    <InlineData(1, "INS", 105, 6, "[0105]NOTE[0106]2#")>
+    <InlineData(0, "PLAN", 11, 15, "[0011]NOTE[0012]2#")>
+    Public Sub ChoiceAfterGroupEndsPage(ByVal pageIndex As Integer, ByVal prefix As String, ByVal elf As Integer, ByVal seq As Integer, ByVal expected As String)
         Dim h As New Host()
         h.AddFiling()
-        Dim sa = h.Filing.Pages(1)
-        Dim fields = sa.Fields(h.Filing.TheEFAST_DS)
-        fields.Add(New Field("INS-NOTE1", 35, "Alphanumeric", "", False, 105, 300, 1500, 1200, 1550, "Courier New", 10, 6, True, 35, "", ""))
-        fields.Add(New Field("INS-KIND-IND1", 1, "selectone", "", False, 106, 300, 1600, 350, 1650, "Courier New", 10, 7, True, 1, "X", ""))
-        fields.Add(New Field("INS-KIND-IND2", 1, "selectone", "", False, 106, 400, 1600, 450, 1650, "Courier New", 10, 8, True, 1, "X", ""))
-        h.SetValue(sa, "INS-NOTE1", "note")
-        h.SetValue(sa, "INS-KIND-IND2", "X")
+        Dim page = h.Filing.Pages(pageIndex)
+        Dim fields = page.Fields(h.Filing.TheEFAST_DS)
+        fields.Add(New Field(prefix & "-NOTE1", 35, "Alphanumeric", "", False, elf, 300, 1500, 1200, 1550, "Courier New", 10, seq, True, 35, "", ""))
+        fields.Add(New Field(prefix & "-KIND-IND1", 1, "selectone", "", False, elf + 1, 300, 1600, 350, 1650, "Courier New", 10, seq + 1, True, 1, "X", ""))
+        fields.Add(New Field(prefix & "-KIND-IND2", 1, "selectone", "", False, elf + 1, 400, 1600, 450, 1650, "Courier New", 10, seq + 2, True, 1, "X", ""))
+        h.SetValue(page, prefix & "-NOTE1", "note")
+        h.SetValue(page, prefix & "-KIND-IND2", "X")
 
         Assert.Equal(0, h.Filing.CreateELF(1, False))
 
-        Assert.Contains("[0105]NOTE[0106]2#", h.ReadElf(".FIL"))
-    End Sub
-
-    ' Job 3: the same on a Form 5500 page.
-    <Fact>
-    Public Sub ChoiceAfterGroupEndsFormPage()
-        Dim h As New Host()
-        h.AddFiling()
-        Dim p1 = h.Filing.Pages(0)
-        Dim fields = p1.Fields(h.Filing.TheEFAST_DS)
-        fields.Add(New Field("PLAN-NOTE1", 35, "Alphanumeric", "", False, 11, 300, 1500, 1200, 1550, "Courier New", 10, 15, True, 35, "", ""))
-        fields.Add(New Field("PLAN-KIND-IND1", 1, "selectone", "", False, 12, 300, 1600, 350, 1650, "Courier New", 10, 16, True, 1, "X", ""))
-        fields.Add(New Field("PLAN-KIND-IND2", 1, "selectone", "", False, 12, 400, 1600, 450, 1650, "Courier New", 10, 17, True, 1, "X", ""))
-        h.SetValue(p1, "PLAN-NOTE1", "note")
-        h.SetValue(p1, "PLAN-KIND-IND2", "X")
-
-        Assert.Equal(0, h.Filing.CreateELF(1, False))
-
-        Assert.Contains("[0011]NOTE[0012]2#", h.ReadElf(".FIL"))
+        Assert.Contains(expected, h.ReadElf(".FIL"))
     End Sub
 
     ' Job 5: the barcode text of a page: the system lines, then one line per field or group.

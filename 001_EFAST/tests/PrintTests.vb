@@ -147,12 +147,9 @@ Public Class PrintTests
 
         Assert.True(h.RunJob(JobType.PrintWithOptions, False, Outcome.FilingSaved))
 
-        Using image = System.Drawing.Image.FromFile(Path.Combine(h.Dir, "Job TESTFIL.TIF"))
-            image.SelectActiveFrame(Imaging.FrameDimension.Page, 2)
-            Using page As New Bitmap(image)
-                Assert.Equal(New Size(3300, 2550), page.Size)
-                Assert.False(Host.HasInk(page, New Rectangle(2600, 200, 650, 1900)))
-            End Using
+        Using page = h.SavedPage(2)
+            Assert.Equal(New Size(3300, 2550), page.Size)
+            Assert.False(Host.HasInk(page, New Rectangle(2600, 200, 650, 1900)))
         End Using
     End Sub
 
@@ -188,11 +185,8 @@ Public Class PrintTests
 
         Assert.True(h.RunJob(JobType.PrintWithOptions, False, Outcome.FilingSaved))
 
-        Using image = System.Drawing.Image.FromFile(Path.Combine(h.Dir, "Job TESTFIL.TIF"))
-            image.SelectActiveFrame(Imaging.FrameDimension.Page, 2)
-            Using page As New Bitmap(image)
-                Assert.True(Host.HasInk(page, New Rectangle(20, 80, 2510, 50)))
-            End Using
+        Using page = h.SavedPage(2)
+            Assert.True(Host.HasInk(page, New Rectangle(20, 80, 2510, 50)))
         End Using
     End Sub
 
