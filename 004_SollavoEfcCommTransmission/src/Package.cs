@@ -173,7 +173,7 @@ namespace Sollavo.Efc.Comm.Transmission
 		{			
 			Sollavo.Efc.WebServiceComms.ReturnBundle manifest = new Sollavo.Efc.WebServiceComms.ReturnBundle();
             manifest.ClientReturnId = int.Parse(((IReturnBundleParams)this.adaptorParams).ClientReturnId);
-			((IPackageParams)adaptorParams).Populate( manifest );
+			adaptorParams.Populate( manifest );
 			((IReturnBundleParams)this.adaptorParams).PopulateReturnDetail(manifest);
 
 			//add the items
