@@ -181,14 +181,14 @@ namespace Sollavo.Efc.Comm.Transmission
 			foreach (PackageItem item in ItemsInPackage )
 			{				
 				
-				var itemType = item.ToReturnBundleItemManifest();
+				var itemManifest = item.ToReturnBundleItemManifest();
 
-				switch (itemType.GetType().Name)
+				switch (itemManifest.GetType().Name)
 				{
 					case "TransmissionManifestReturnBundleReturnExport":
 						{
                             if (manifest.ReturnExport == null)
-                                manifest.ReturnExport = (TransmissionManifestReturnBundleReturnExport)itemType;
+                                manifest.ReturnExport = (TransmissionManifestReturnBundleReturnExport)itemManifest;
                             else
                                 throw new Exception("Multiple return exports defined");
 							break;
@@ -196,19 +196,19 @@ namespace Sollavo.Efc.Comm.Transmission
 
 					case "TransmissionManifestReturnBundleEFileBankApp":
 						{
-							manifest.EfileBankApps.Add((TransmissionManifestReturnBundleEFileBankApp)itemType);
+							manifest.EfileBankApps.Add((TransmissionManifestReturnBundleEFileBankApp)itemManifest);
 							break;
 						}
 
 					case "TransmissionManifestReturnBundleJFile":
 						{
-							manifest.JFile=(TransmissionManifestReturnBundleJFile)itemType;
+							manifest.JFile=(TransmissionManifestReturnBundleJFile)itemManifest;
 							break;
 						}
 
 					case "TransmissionManifestReturnBundleEFileAttachment":
 						{
-							manifest.EFileAttachment=(TransmissionManifestReturnBundleEFileAttachment)itemType;
+							manifest.EFileAttachment=(TransmissionManifestReturnBundleEFileAttachment)itemManifest;
 							break;
 						}
 
