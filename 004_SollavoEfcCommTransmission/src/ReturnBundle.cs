@@ -313,9 +313,9 @@ namespace Sollavo.Efc.Comm.Transmission
 		[Obsolete("Use for COM compatibility, otherwise use ProcessingDirective property")]
 		public void SetProcessingDirective(String procDir)
 		{
-			ProcessingDirective t = ProcessingDirective.ParseName(procDir);
-			if (t == ProcessingDirective.Null) throw new ArgumentException(string.Format("Invalid processing directive string ({0}).",procDir));
-			ProcessingDirective = t;
+			ProcessingDirective directive = ProcessingDirective.ParseName(procDir);
+			if (directive == ProcessingDirective.Null) throw new ArgumentException(string.Format("Invalid processing directive string ({0}).",procDir));
+			ProcessingDirective = directive;
 		}
 
 		/// <summary> The entire bundle must have the same tax year</summary>
