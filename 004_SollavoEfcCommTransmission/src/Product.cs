@@ -160,10 +160,10 @@ namespace Sollavo.Efc.Comm.Transmission
         /// <returns>The associated enumerated value if a a match is found; otherwise, returns Unknown.</returns>
         public static Product ParseEfcName(string type)
         {
-            Product juType;
-            if (_lookupByEfcType.TryGetValue(type, out juType))
+            Product product;
+            if (_lookupByEfcType.TryGetValue(type, out product))
             {
-                return juType;
+                return product;
             }
             return Null;
         }
