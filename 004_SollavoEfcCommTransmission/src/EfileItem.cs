@@ -355,8 +355,8 @@ namespace Sollavo.Efc.Comm.Transmission
         internal override void AddFileToArchive(IArchiveBuilderWrapper archive)
 		{
 			base.AddFileToArchive (archive);
-			foreach(PackageItem i in packageItems)
-				archive.Add(i.ArchiveFilename, i.ItemData);
+			foreach(PackageItem item in packageItems)
+				archive.Add(item.ArchiveFilename, item.ItemData);
 		}
 		#endregion
 
