@@ -17,11 +17,11 @@ namespace Sollavo.Efc.Comm.Transmission
         {
             if (destEFINs.Count == 0)
                 throw new Exception("MailItem must contain at least one EFIN to send mail to (ToEFIN property)");
-            destEFINs.TrueForAll(delegate(string val)
+            destEFINs.TrueForAll(delegate(string efin)
                 {
-                    int i;
-                    if (!int.TryParse(val, out i))
-                        throw new Exception("Non numeric EFIN found in send to list: " + val);
+                    int number;
+                    if (!int.TryParse(efin, out number))
+                        throw new Exception("Non numeric EFIN found in send to list: " + efin);
                     return true;
                 });
         }
