@@ -73,13 +73,13 @@ namespace Common.UI
                 return true;
             }
 
-            frmProgress w = new frmProgress();
-            w.progressBar.Maximum = nCount * 100;
-            w.ShowInTaskbar = true;
-            w.bCanceled = false;
-            w.StartPosition = FormStartPosition.CenterScreen;
-            w.timerEstimation.Enabled = true;
-            w.Show();
+            frmProgress progressForm = new frmProgress();
+            progressForm.progressBar.Maximum = nCount * 100;
+            progressForm.ShowInTaskbar = true;
+            progressForm.bCanceled = false;
+            progressForm.StartPosition = FormStartPosition.CenterScreen;
+            progressForm.timerEstimation.Enabled = true;
+            progressForm.Show();
 
             nCount = 0;
 
@@ -99,14 +99,14 @@ namespace Common.UI
                     nIndex++;
 
                     Log.WriteLine("\nSending EFile for SSN: {0}",(string)dr[0]);
-                    w.lbID.Text = dr[3].ToString();
-                    w.lbName.Text = (string)dr[4];
-                    w.lbSSN.Text = (string)dr[0];
+                    progressForm.lbID.Text = dr[3].ToString();
+                    progressForm.lbName.Text = (string)dr[4];
+                    progressForm.lbSSN.Text = (string)dr[0];
                     
                     Application.DoEvents();
 
                     nCount += 100;
-                    w.progressBar.Value = nCount;
+                    progressForm.progressBar.Value = nCount;
 
                     Response rs = null;
                     nStopFlag = SendEfile(etie, dr, out rs);
@@ -114,7 +114,7 @@ namespace Common.UI
                     switch (nStopFlag)
                     {
                         case ERROR_LOGIN: // login failed, stop everything
-                            w.bCanceled = true;
+                            progressForm.bCanceled = true;
                             break;
                         case ERROR_STOP_CONTINUE: // stop only upload
                             bFoundErrors = true;
@@ -130,15 +130,15 @@ namespace Common.UI
                         ETIESendErrorLog.Add((String)dr[0]+", "+(String)dr[4], rs.ResponseCode, rs.ResponseMessage);
                     }
                     Application.DoEvents();
-                    if (w.bCanceled)
+                    if (progressForm.bCanceled)
                     {
                         break;
                     }
                 }
             }
-            w.Close();
-            Boolean bCanceled = w.bCanceled;
-            w.Dispose();
+            progressForm.Close();
+            Boolean bCanceled = progressForm.bCanceled;
+            progressForm.Dispose();
 
             if (!bCanceled)
             {
