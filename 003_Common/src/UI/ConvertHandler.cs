@@ -283,17 +283,17 @@ namespace Common.UI
         {
             try
             {
-                String sConfirmationNumber, sEIN_ID, sELSTER_ID;
+                String sConfirmationNumber, sEIN_ID, sEPOSTMARK_ID;
                 sConfirmationNumber = dr[12].ToString();
                 sEIN_ID = dr[0].ToString();
 
                 DateTime now = System.DateTime.Now;
-                sELSTER_ID = now.ToString("yyyy'-'MM'-'dd'T'HH':'mm':'sszzz");
+                sEPOSTMARK_ID = now.ToString("yyyy'-'MM'-'dd'T'HH':'mm':'sszzz");
 
 
                 String sAckTemplate = ConvertHelper.cfg.AckTemplate;
                 sAckTemplate = sAckTemplate.Replace("{{[EIN_ID_0xPREF]}}", sEIN_ID);
-                sAckTemplate = sAckTemplate.Replace("{{[EPOSTMARK_ID_0xPREF]}}", sELSTER_ID);
+                sAckTemplate = sAckTemplate.Replace("{{[EPOSTMARK_ID_0xPREF]}}", sEPOSTMARK_ID);
                 sAckTemplate = sAckTemplate.Replace("{{[CONFNO_ID_0xPREF]}}", sConfirmationNumber);
 
                 StreamWriter sw;
