@@ -96,12 +96,12 @@ namespace Common.ConvertClasses
 
         private String gv(XmlDocument doc, String Path)
         {
-            XmlNode a = doc.SelectSingleNode(Path);
-            if (a == null)
+            XmlNode node = doc.SelectSingleNode(Path);
+            if (node == null)
             {
                 return "";
             }
-            return a.InnerText.Trim();
+            return node.InnerText.Trim();
         }
     }
 }

@@ -29,15 +29,15 @@ namespace Common.ConvertClasses
             {
                 return DefaultValue;
             }
-            XmlNode a;
+            XmlNode node;
             try
             {
-                a = parent.SelectSingleNode(Path);
-                if (a == null)
+                node = parent.SelectSingleNode(Path);
+                if (node == null)
                 {
                     return DefaultValue;
                 }
-                return a.InnerText;
+                return node.InnerText;
             }
             catch
             {
@@ -138,13 +138,13 @@ namespace Common.ConvertClasses
             {
                 return DefaultValue;
             }
-            XmlNode a;
-            a = parent.SelectSingleNode(Path);
-            if (a == null)
+            XmlNode node;
+            node = parent.SelectSingleNode(Path);
+            if (node == null)
             {
                 return DefaultValue;
             }
-            return a.InnerText;
+            return node.InnerText;
         }
         public void Load()
         {
