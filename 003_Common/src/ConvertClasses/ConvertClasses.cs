@@ -185,10 +185,10 @@ namespace Common.ConvertClasses
 
                     for (Int32 i = 0; i < n; i++)
                     {
-                        TSoftwareAuthenticationParameters t = new TSoftwareAuthenticationParameters();
-                        t.CopyFrom(SAP_Default);
-                        t.LoadFromNode(nod.ChildNodes[i]);
-                        SAP_List[i] = t;
+                        TSoftwareAuthenticationParameters sap = new TSoftwareAuthenticationParameters();
+                        sap.CopyFrom(SAP_Default);
+                        sap.LoadFromNode(nod.ChildNodes[i]);
+                        SAP_List[i] = sap;
                     }
                 }
                 
