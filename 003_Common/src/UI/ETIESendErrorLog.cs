@@ -31,13 +31,13 @@ namespace Common.UI
 
         public static void Add(String SSN, String ErrorCode, String ErrorText)
         {
-            String[] array;
-            array = new String[3];
-            array[0] = SSN;
-            array[1] = ErrorCode;
-            array[2] = ErrorText;
+            String[] entry;
+            entry = new String[3];
+            entry[0] = SSN;
+            entry[1] = ErrorCode;
+            entry[2] = ErrorText;
 
-            al.Add(array);
+            al.Add(entry);
         }
     }
 }
