@@ -526,8 +526,7 @@ Confirmation Number:\cf3  \cf5\b\f1 [[VAR10]]\cf3\b0\f0\par
 				}
 			}
 
-			object tempobj = dr[3];
-			if( tempobj == System.DBNull.Value )
+			if( dr[3] == System.DBNull.Value )
 			{ // If has no blob, is unusable!
 				lvi.Checked = false;
 				dr[2] = "0";
