@@ -162,15 +162,15 @@ namespace Common
             Common.DebugClasses.ISSLog.LogSetup();
 
             String[] sResourceNames = Assembly.GetCallingAssembly().GetManifestResourceNames();
-            string sR;
+            string sUpperName;
             sIconResourceName = "";
             sStringResourceName = "";
             foreach (String n in sResourceNames)
             {
-                sR = n.ToUpper();
-                if (sR.IndexOf(".ICO") > 0)
+                sUpperName = n.ToUpper();
+                if (sUpperName.IndexOf(".ICO") > 0)
                 {
-                    if (sR.IndexOf(".APP.") > 0)
+                    if (sUpperName.IndexOf(".APP.") > 0)
                     {
                         sIconResourceName = n;
                         break;
@@ -179,10 +179,10 @@ namespace Common
             }
             foreach (String n in sResourceNames)
             {
-                sR = n.ToUpper();
-                if (sR.IndexOf(".CONVERTRES") > 0)
+                sUpperName = n.ToUpper();
+                if (sUpperName.IndexOf(".CONVERTRES") > 0)
                 {
-                    sStringResourceName = n.Substring(0, sR.IndexOf(".RESOURCES"));
+                    sStringResourceName = n.Substring(0, sUpperName.IndexOf(".RESOURCES"));
                     break;
                 }
             }
