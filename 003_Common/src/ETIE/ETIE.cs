@@ -73,12 +73,12 @@ namespace Common.ETIE
         // null when the service can't be reached.
         public ServiceTicket Login(SpecialistLogin login)
         {
-            ServiceTicket t = new ServiceTicket();
+            ServiceTicket ticket = new ServiceTicket();
             if (sap == null)
             {
-                t.ResponseCode = -999;
-                t.ResponseMessage = "No software authentication parameters in PREF_Config.cfg for the EFile's SoftwareID.";
-                return t;
+                ticket.ResponseCode = -999;
+                ticket.ResponseMessage = "No software authentication parameters in PREF_Config.cfg for the EFile's SoftwareID.";
+                return ticket;
             }
             try
             {
@@ -94,30 +94,30 @@ namespace Common.ETIE
             }
             catch (Exception e)
             {
-                t.ResponseCode = -999;
-                t.ResponseMessage = "Login: " + Reason(e);
-                return t;
+                ticket.ResponseCode = -999;
+                ticket.ResponseMessage = "Login: " + Reason(e);
+                return ticket;
             }
         }
 
         public Response Upload(ServiceTicket ticket)
         {
-            Response r;
+            Response response;
             try
             {
-                r = (Response)Post("Upload", typeof(Response), "Upload", "SessionKey", ticket.SessionKey, "EFile", sXML);
+                response = (Response)Post("Upload", typeof(Response), "Upload", "SessionKey", ticket.SessionKey, "EFile", sXML);
             }
             catch (Exception e)
             {
-                r = new Response();
-                r.ResponseCode = "-999";
-                r.ResponseMessage = "Upload: " + Reason(e);
+                response = new Response();
+                response.ResponseCode = "-999";
+                response.ResponseMessage = "Upload: " + Reason(e);
             }
-            if (r.ReceiptNumber == null)
+            if (response.ReceiptNumber == null)
             {
-                r.ReceiptNumber = "";
+                response.ReceiptNumber = "";
             }
-            return r;
+            return response;
         }
 
         // Posts <root> with the elements named by the path, value pairs (one level of nesting) and reads the answer as type.
