@@ -185,7 +185,7 @@ namespace StandIn.ETIE
         // The return's checks; each fault found gives {code, message}.
         private List<String[]> Check(String efile, String form, out String ssn)
         {
-            List<String[]> e = new List<String[]>();
+            List<String[]> errors = new List<String[]>();
             ssn = "";
             XmlDocument doc = new XmlDocument();
             try
@@ -194,72 +194,72 @@ namespace StandIn.ETIE
             }
             catch (XmlException x)
             {
-                e.Add(new String[] { "301", "The EFile is not well-formed XML: " + x.Message });
-                return e;
+                errors.Add(new String[] { "301", "The EFile is not well-formed XML: " + x.Message });
+                return errors;
             }
             XmlElement r = doc.DocumentElement;
             if (r.Name != "PR_1040")
             {
-                e.Add(new String[] { "302", "The EFile is not a PR_1040 return but <" + r.Name + ">." });
-                return e;
+                errors.Add(new String[] { "302", "The EFile is not a PR_1040 return but <" + r.Name + ">." });
+                return errors;
             }
 
             String year = Text(settings, "/ETIE_Settings/TaxYear");
             if (Text(r, "TaxYear") != year)
             {
-                e.Add(new String[] { "303", "Tax year \"" + Text(r, "TaxYear") + "\" is not received here; this service receives " + year + " returns." });
+                errors.Add(new String[] { "303", "Tax year \"" + Text(r, "TaxYear") + "\" is not received here; this service receives " + year + " returns." });
             }
             ssn = Text(r, "Taxpayer/SSN");
             if (!NineDigits(ssn))
             {
-                e.Add(new String[] { "304", "The taxpayer's SSN \"" + ssn + "\" is not 9 digits." });
+                errors.Add(new String[] { "304", "The taxpayer's SSN \"" + ssn + "\" is not 9 digits." });
             }
             if (Text(r, "Taxpayer/Name").Trim().Length == 0)
             {
-                e.Add(new String[] { "305", "The taxpayer's name is missing." });
+                errors.Add(new String[] { "305", "The taxpayer's name is missing." });
             }
             String jointly = Text(r, "FilingJointly"), spouse = Text(r, "Spouse/SSN");
             if (jointly != "Y" && jointly != "N")
             {
-                e.Add(new String[] { "306", "FilingJointly is \"" + jointly + "\"; it must be Y or N." });
+                errors.Add(new String[] { "306", "FilingJointly is \"" + jointly + "\"; it must be Y or N." });
             }
             if (jointly == "Y" || spouse.Length > 0)
             {
                 if (!NineDigits(spouse) || spouse == ssn)
                 {
-                    e.Add(new String[] { "307", "The spouse's SSN \"" + spouse + "\" is not 9 digits or is the taxpayer's." });
+                    errors.Add(new String[] { "307", "The spouse's SSN \"" + spouse + "\" is not 9 digits or is the taxpayer's." });
                 }
                 if (Text(r, "Spouse/Name").Trim().Length == 0)
                 {
-                    e.Add(new String[] { "307", "The spouse's name is missing." });
+                    errors.Add(new String[] { "307", "The spouse's name is missing." });
                 }
             }
             if (Text(r, "Form") != form)
             {
-                e.Add(new String[] { "308", "The return is form \"" + Text(r, "Form") + "\", but the session's certificate is for form \"" + form + "\"." });
+                errors.Add(new String[] { "308", "The return is form \"" + Text(r, "Form") + "\", but the session's certificate is for form \"" + form + "\"." });
             }
 
             Decimal income, withheld;
-            Boolean a = Amount(r, "Income", e, out income), b = Amount(r, "TaxWithheld", e, out withheld);
-            if (a && b && withheld > income)
+            Boolean haveIncome = Amount(r, "Income", errors, out income), haveWithheld = Amount(r, "TaxWithheld", errors, out withheld);
+            if (haveIncome && haveWithheld && withheld > income)
             {
-                e.Add(new String[] { "310", "Tax withheld " + withheld.ToString(CultureInfo.InvariantCulture) + " exceeds the income " + income.ToString(CultureInfo.InvariantCulture) + "." });
+                errors.Add(new String[] { "310", "Tax withheld " + withheld.ToString(CultureInfo.InvariantCulture) + " exceeds the income " + income.ToString(CultureInfo.InvariantCulture) + "." });
             }
 
             String number;
             if (accepted.TryGetValue(ssn, out number))
             {
-                e.Add(new String[] { "311", "A return for SSN " + ssn + " was already accepted, confirmation number " + number + "." });
+                errors.Add(new String[] { "311", "A return for SSN " + ssn + " was already accepted, confirmation number " + number + "." });
             }
-            return e;
+            return errors;
         }
 
-        private static Boolean Amount(XmlElement r, String name, List<String[]> e, out Decimal v)
+        private static Boolean Amount(XmlElement r, String name, List<String[]> errors, out Decimal v)
         {
             String s = Text(r, name);
             if (!Decimal.TryParse(s, NumberStyles.AllowDecimalPoint, CultureInfo.InvariantCulture, out v))
             {
-                e.Add(new String[] { "309", name + " \"" + s + "\" is not an amount (digits with an optional decimal point)." });
+                errors.Add(new String[] { "309", name + " \"" + s + "\" is not an amount (digits with an optional decimal point)." });
                 return false;
             }
             return true;
