@@ -12,7 +12,7 @@ using Xunit;
 
 namespace Common.Tests
 {
-    // Sending (issue 5), against the ETIE stand-in (stubs/ETIE) run in this process on a free loopback port.
+    // Sending, against the ETIE stand-in (stubs/ETIE) run in this process on a free loopback port.
     public partial class EFileSendTests
     {
         private StandIn.ETIE.Service service;
