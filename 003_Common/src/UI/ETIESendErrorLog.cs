@@ -5,28 +5,28 @@ namespace Common.UI
 {
     public class ETIESendErrorLog
     {
-        private static ArrayList al;
+        private static ArrayList entries;
 
         public static void Init()
         {
-            al = new ArrayList();
+            entries = new ArrayList();
         }
 
         public static void Clear()
         {
-            al.Clear();
+            entries.Clear();
         }
 
         public static void View()
         {
-            frmSendReport f = new frmSendReport(al);
+            frmSendReport f = new frmSendReport(entries);
             f.ShowDialog();
             f.Dispose();
         }
 
         public static Int32 Count()
         {
-            return al.Count;
+            return entries.Count;
         }
 
         public static void Add(String SSN, String ErrorCode, String ErrorText)
@@ -37,7 +37,7 @@ namespace Common.UI
             entry[1] = ErrorCode;
             entry[2] = ErrorText;
 
-            al.Add(entry);
+            entries.Add(entry);
         }
     }
 }

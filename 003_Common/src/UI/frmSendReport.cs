@@ -13,7 +13,7 @@ namespace Common.UI
 		private System.Windows.Forms.ColumnHeader columnHeader3;
 		private System.Windows.Forms.Button btClose;
 
-		public frmSendReport(ArrayList al)
+		public frmSendReport(ArrayList entries)
 		{
 			InitializeComponent();
 
@@ -22,7 +22,7 @@ namespace Common.UI
 			}
 			catch {}
 
-			foreach( String[] entry in al )
+			foreach( String[] entry in entries )
 			{
 				ListViewItem lvi = new ListViewItem(entry[0]);
 				lvi.SubItems.Add(entry[1]);
