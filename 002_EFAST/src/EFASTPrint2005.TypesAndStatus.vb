@@ -7,9 +7,8 @@ Imports System.Threading
 Imports System.Windows.Forms
 
 ''' <summary>
-''' Members the 2005 class calls and does not declare elsewhere: the event delegates, the ELF
-''' option, the form enumerations of the ELF export, the form image holder and the status,
-''' vendor key, ASCII check, DOL read and image folder routines.
+''' The event delegates, the ELF option, the form enumerations of the ELF export, the form image
+''' holder and the status, vendor key, ASCII check, DOL read and image folder routines.
 ''' </summary>
 Partial Public NotInheritable Class EFASTPrint2005
 

@@ -208,7 +208,7 @@ Public Class JobTests
         Assert.NotNull(Host.FindPrintout(marker, since))
     End Sub
 
-    ' Issue 10: a modem DOL, encrypted with the filer's key through efcryp32.
+    ' A modem DOL, encrypted with the filer's key through efcryp32.
 
     <Fact>
     Public Sub ModemDOLIsEncryptedWithItsAttachments()
