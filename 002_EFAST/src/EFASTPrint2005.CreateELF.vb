@@ -109,9 +109,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                         CreateELF = CInt(CONST_ERROR_20002(0))
                         Exit Function
                     End If
-                    ' CONST_DESIRED_LEFT_MARGIN holds 25, which here is the start position of the
-                    ' 9-character EIN.
-                    If mstrEIN <> VB.Mid(strSummary, CONST_DESIRED_LEFT_MARGIN, 9) Then
+                    If mstrEIN <> VB.Mid(strSummary, 25, 9) Then
 
                         'Error: The EIN (Employer Identification Number) in the 42 byte header does not match the EIN in the EFAST profile
                         'created by the FILENET application for the current filing.
@@ -290,9 +288,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                 mint5500FilingCount = mint5500FilingCount + CInt(Mid(strDOL_Recap, 34, 6))
                 mint5500EZFilingCount = mint5500EZFilingCount + CInt(Mid(strDOL_Recap, 40, 6))
                 mintCount_UAI = mintCount_UAI + CInt(Mid(strDOL_Recap, 46, 4))
-                ' DC_BINNAMES holds 12 and is used here as the width of the record count at
-                ' positions 50-61.
-                mintRecordCount = mintRecordCount + CInt(Mid(strDOL_Recap, 50, DC_BINNAMES))
+                mintRecordCount = mintRecordCount + CInt(Mid(strDOL_Recap, 50, 12))
             End If            'End debug of recap - tracking counts from prior DOL
 
             strSummary = Create_Recap()

@@ -571,13 +571,11 @@ On_Error:
                     '****
                     'FILING ID key will be blank for TEXT attachments
                     strAttachmentHeading = strAttachmentHeading & "****"
-                    ' The gap after this tag is CONST_DESIRED_TOP_MARGIN (60) spaces, so changing
-                    ' that constant moves every later UAT column.
                     strAttachmentHeading = strAttachmentHeading & "[UAT  "
 
                     '****
                     'Add 60 spaces before ATT-TYPE-CODE-TEXT
-                    strAttachmentHeading = strAttachmentHeading & Space(CONST_DESIRED_TOP_MARGIN)
+                    strAttachmentHeading = strAttachmentHeading & Space(60)
 
                     '****
                     ' now add attachment type
@@ -613,7 +611,7 @@ On_Error:
 
                     '****
                     'Add 60 spaces before ATT-TYPE-CODE-TEXT
-                    strAttachmentHeading = strAttachmentHeading & Space(CONST_DESIRED_TOP_MARGIN)
+                    strAttachmentHeading = strAttachmentHeading & Space(60)
 
                     '****
                     ' now add attachment type
@@ -650,7 +648,7 @@ On_Error:
 
                     '****
                     'Add 60 spaces before ATT-TYPE-CODE-TEXT
-                    strAttachmentHeading = strAttachmentHeading & Space(CONST_DESIRED_TOP_MARGIN)
+                    strAttachmentHeading = strAttachmentHeading & Space(60)
 
                     '****
                     ' now add attachment type
@@ -684,7 +682,7 @@ On_Error:
 
                     '****
                     'Add 60 spaces before ATT-TYPE-CODE-TEXT
-                    strAttachmentHeading = strAttachmentHeading & Space(CONST_DESIRED_TOP_MARGIN)
+                    strAttachmentHeading = strAttachmentHeading & Space(60)
 
                     '****
                     ' now add attachment type
@@ -715,7 +713,7 @@ On_Error:
                 intTemp = 1
                 ' add the current 80 character line of the attachment to form a row on the ELF file
                 Do While Len(strTempAttachText) > 80 And intTemp <> 41
-                    strAttachmentHeading = strAttachmentHeading & BLnSTART_SQ_BRACE & ((intTemp - 1) * m_def_DraftFontSize + 100) & "]"
+                    strAttachmentHeading = strAttachmentHeading & BLnSTART_SQ_BRACE & ((intTemp - 1) * 10 + 100) & "]"
                     strAttachmentHeading = strAttachmentHeading & Mid(strTempAttachText, 1, 80)
                     strTempAttachText = Mid(strTempAttachText, 81)
                     intTemp = intTemp + 1
@@ -724,7 +722,7 @@ On_Error:
                 ' Text of exactly 80 characters skips the loop and is written here as line
                 ' "[100]". Empty text writes no lines, only the "#".
                 If Len(strTempAttachText) > 0 And intTemp <> 41 Then
-                    strAttachmentHeading = strAttachmentHeading & BLnSTART_SQ_BRACE & ((intTemp - 1) * m_def_DraftFontSize + 100) & "]"
+                    strAttachmentHeading = strAttachmentHeading & BLnSTART_SQ_BRACE & ((intTemp - 1) * 10 + 100) & "]"
                     strAttachmentHeading = strAttachmentHeading & strTempAttachText
                 End If
                 strAttachmentHeading = strAttachmentHeading & "#"
@@ -1064,9 +1062,7 @@ Err_Create:
         strTransRecord = strTransRecord & Format(CInt(mstrEIN), "000000000")
         strTransRecord = strTransRecord & " "
         strTransRecord = strTransRecord & msTransTypes(mintTransType)
-        ' DC_BINNAMES is used here only as a 12-space width, so changing it changes this record's
-        ' length.
-        strTransRecord = strTransRecord & "OCX 2005" & Space(DC_BINNAMES)
+        strTransRecord = strTransRecord & "OCX 2005" & Space(12)
         strTransRecord = strTransRecord & Space(8) 'STATE
         strTransRecord = strTransRecord & "#"
 

@@ -304,7 +304,7 @@ Partial Public NotInheritable Class EFASTPrint2005
 
             'setting printer parameters
             PRINTER_LeftMargin = CONST_DESIRED_LEFT_MARGIN
-            PRINTER_TopMargin = mciFormCount
+            PRINTER_TopMargin = 15
 
             'now back to printing
             PRINT_PAGEINDEX = 0

@@ -210,7 +210,7 @@ Partial Public NotInheritable Class EFASTPrint2005
         '  wait for printing to complete
         '
         Do While myPrintSeparatorPageComplete = False
-            Thread.Sleep(m_def_DraftFontSize)
+            Thread.Sleep(10)
         Loop
 
         '
