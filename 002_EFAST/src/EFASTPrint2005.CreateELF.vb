@@ -345,7 +345,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                         lngLastError = EFCryp32.EFAST_EncryptDOL(m_strEncryptionKey, m_ELFTempCreateLocation, m_ELFCreateLocation, m_FilingName & ".DOL")
                         ' A return value of zero from EFAST_EncryptDOL means the encryption
                         ' succeeded.
-                        If lngLastError = 0 Then
+                        If lngLastError = giCRYPTO_SUCCESS Then
                             'Move the files: the DOL and its attachments
                             Kill(m_ELFTempCreateLocation & m_FilingName & ".*")
                             'Create .RDY File

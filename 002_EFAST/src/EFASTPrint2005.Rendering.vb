@@ -254,7 +254,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                             File.Move(m_ELFCreateLocation & m_FilingName & fileExtension, m_ELFTempCreateLocation & m_FilingName & fileExtension)
 
                             lngStatus = EFCryp32.EFAST_EncryptDOL(m_strEncryptionKey, m_ELFTempCreateLocation, m_ELFCreateLocation, m_FilingName & fileExtension)
-                            If lngStatus = 0 Then
+                            If lngStatus = giCRYPTO_SUCCESS Then
                                 ' Deletes every FilingName.* file in the temp folder.
                                 Kill(m_ELFTempCreateLocation & m_FilingName & ".*")
                                 streamW = New StreamWriter(m_ELFCreateLocation & m_FilingName & ".RDY")
