@@ -176,7 +176,7 @@
         Dim ConnectChar As String
         If MyBase.BaseGet(value.Key) Is Nothing Then
             Key = value.FileName
-            ConnectChar = CStr("-")
+            ConnectChar = "-"
             Key &= ConnectChar & value.PageIndex.ToString
             Key &= MyBase.Count.ToString
             MyBase.BaseAdd(Key, value)

@@ -140,7 +140,7 @@ Public Class Page
         End Get
         Set(ByVal Value As EFASTPrint2005)
             Try
-                _Parent = CType(Value, EFASTPrint2005)
+                _Parent = Value
             Catch ex As Exception
                 Parent.RaiseProcessStatusEvent(Parent.ThePrintJobNumber, Parent.ThePrintJobName, "Parent of Fields class is not of type EFASTPrint2005", Now.ToString, EFASTPrint2005.ePrintJobOutcome.InValidParentForFieldsClass)
             End Try

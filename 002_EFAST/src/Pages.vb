@@ -252,7 +252,7 @@ Public Class Pages
 
         'lets get the tempatelateindex here incase we need it back when we create the page
         '   as part of the key
-        oRow = myEFAST_DS.Tables("tblTemplates").Rows.Find(CStr("F" & CStr(FormID) & "P" & PageNumber.ToString))
+        oRow = myEFAST_DS.Tables("tblTemplates").Rows.Find("F" & CStr(FormID) & "P" & PageNumber.ToString)
         If Not oRow Is Nothing Then
             intTemplateIndex = CShort(oRow.Item("TemplateIndex"))
         End If
@@ -264,9 +264,9 @@ Public Class Pages
     End Function
     Friend Function InsertPage(ByVal NewPage As Page, ByVal AtIndex As Int32)
         If AtIndex > 0 Then
-            _Insert(AtIndex, CType(NewPage, Object))
+            _Insert(AtIndex, NewPage)
         ElseIf AtIndex = 0 And MyBase.Count > 0 Then
-            _Insert(AtIndex, CType(NewPage, Object))
+            _Insert(AtIndex, NewPage)
         ElseIf AtIndex = 0 And MyBase.Count = 0 Then
             Add(NewPage)
         End If
