@@ -451,9 +451,7 @@ Partial Public NotInheritable Class EFASTPrint2005
         ' Only FormIDs below 32 have preloaded images. The key is built like "F5P2" for form 5,
         ' page 2.
         If iFormID < 32 Then
-            Dim myKey As String
-            myKey = "F" & iFormID.ToString & "P" & iPageNum.ToString
-            Return GetBitmap(myKey)
+            Return GetBitmap("F" & iFormID.ToString & "P" & iPageNum.ToString)
         End If
         Return Nothing
     End Function

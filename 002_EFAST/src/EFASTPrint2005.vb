@@ -322,7 +322,6 @@ Partial Public NotInheritable Class EFASTPrint2005
 #End Region
 
     Public Sub New()
-        Dim myBarcode As TalBar.clsTalBarClass
         Try
             If Not SetTheDataSet(Me) Then
                 Debug.Assert(False)
@@ -330,8 +329,7 @@ Partial Public NotInheritable Class EFASTPrint2005
             If Not SetDefaultImageLocation() Then
                 Debug.Assert(False)
             End If
-            myBarcode = _Barcode
-            With myBarcode
+            With _Barcode
                 .BarWidthReduction = 20
                 .PDFMaxRows = 42
                 .PDFMaxCols = 29
