@@ -224,7 +224,7 @@ Partial Public NotInheritable Class EFASTPrint2005
         Dim blnEncrypt As Boolean
         Dim strFileContent As String
         Dim lngStatus As Long
-        Dim getFirstAttachFilename As String
+        Dim strTransRecord As String
         Dim streamW As StreamWriter
         Dim fileExtension As String
 
@@ -235,7 +235,7 @@ Partial Public NotInheritable Class EFASTPrint2005
             If ReadfromFile(theJobNumber, m_ELFCreateLocation & m_FilingName & fileExtension, blnEncrypt, strFileContent) Then
                 If Not blnEncrypt Then
                     If Len(strFileContent) > 0 Then
-                        getFirstAttachFilename = Left$(strFileContent, 64)
+                        strTransRecord = Left$(strFileContent, 64)
                     Else
                         RaiseMessage(CONST_ERROR_20011)
                         RaiseProcessStatusEvent(theJobNumber.ToString(), ThePrintJobName, CONST_ERROR_20011(1), Now.ToString(), ePrintJobOutcome.UnableToEncryptFiling)
@@ -243,7 +243,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                     End If
 
                     ' The transmission type (position 35 of the TRANS record) must be Modem.
-                    If UCase$(Mid(getFirstAttachFilename, 35, 1)) = "M" Then
+                    If UCase$(Mid(strTransRecord, 35, 1)) = "M" Then
                         If Dir(Mid(m_ELFTempCreateLocation, 1, Len(m_ELFTempCreateLocation) - 1), FileAttribute.Directory) = "" Then
                             MkDir(Mid(m_ELFTempCreateLocation, 1, Len(m_ELFTempCreateLocation) - 1))
                         End If
