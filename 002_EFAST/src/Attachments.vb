@@ -73,19 +73,19 @@
     ''' If the same object sits at several positions, the last position is returned.
     ''' </summary>
     Public Function IndexOf(ByVal value As Object) As Integer
-        Dim glblIndex As Integer = -1
+        Dim intIndex As Integer = -1
         Try
             If Me.ISValidType(value) Then
                 For i As Integer = 0 To MyBase.BaseGetAllValues.Length - 1
                     If MyBase.BaseGetAllValues.GetValue(i) Is value Then
-                        glblIndex = i
+                        intIndex = i
                     End If
                 Next
             End If
         Catch ex As Exception
-            glblIndex = -1
+            intIndex = -1
         End Try
-        Return glblIndex
+        Return intIndex
     End Function
     Private Function System_Collections_IList_Add(ByVal value As Object) As Integer Implements IList.Add
         If ISValidType(value) Then

@@ -225,7 +225,7 @@ Partial Public Class Schedules
 
     Public Overloads Function IndexOf(ByVal value As Object) As Integer
 
-        Dim intI As Integer = -1
+        Dim intIndex As Integer = -1
         Try
             ' ISValidType throws on Nothing or a non-Schedule. The Catch turns both into -1.
             If ISValidType(value) Then
@@ -233,14 +233,14 @@ Partial Public Class Schedules
                     ' Matches by reference, not by equal contents. If the same object is stored
                     ' twice, the last position wins.
                     If BaseGetAllValues()(i) Is value Then
-                        intI = i
+                        intIndex = i
                     End If
                 Next
             End If
         Catch ex As Exception
-            intI = -1
+            intIndex = -1
         End Try
-        Return intI
+        Return intIndex
     End Function
 
 
