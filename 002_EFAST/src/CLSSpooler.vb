@@ -423,11 +423,11 @@ Partial Public Class Schedules
         Next i
         Return intMax
     End Function
-    Private Function GetMaxPageOccur(ByVal intFormID As Integer, ByVal lngSchOccur As Long, ByVal lngPageNum As String) As Long
+    Private Function GetMaxPageOccur(ByVal intFormID As Integer, ByVal lngSchOccur As Long, ByVal strPageNum As String) As Long
         Dim intMax As Long = 0
         For i As Long = 0 To Me.Count - 1
             ' PageNumber is compared as text, so "2" and "02" count as different pages.
-            If Me.Item(i).FormID = intFormID And Me.Item(i).Schedule_Occurrence = lngSchOccur AndAlso Me.Item(i).PageNumber = lngPageNum AndAlso Me.Item(i).Page_Occurrence > intMax Then
+            If Me.Item(i).FormID = intFormID And Me.Item(i).Schedule_Occurrence = lngSchOccur AndAlso Me.Item(i).PageNumber = strPageNum AndAlso Me.Item(i).Page_Occurrence > intMax Then
                 intMax = Me.Item(CInt(i)).Page_Occurrence
             End If
         Next i
