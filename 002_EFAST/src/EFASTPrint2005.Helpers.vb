@@ -20,7 +20,7 @@ Partial Public NotInheritable Class EFASTPrint2005
     Private Function SysInfo() As String
         ' The fallback keeps the heading's multi-line pipe layout, because this routine feeds the
         ' log header and cannot log its own failure.
-        Dim _ReturnString As String = "|||||" & vbNewLine & "||" & vbNewLine & vbNewLine & vbNewLine
+        Dim sFallback As String = "|||||" & vbNewLine & "||" & vbNewLine & vbNewLine & vbNewLine
         Dim ulngMemory As UInt64
 
         Try
@@ -127,7 +127,7 @@ Partial Public NotInheritable Class EFASTPrint2005
             Return strSysInfo
         Catch ex As Exception
             'Cannot log this at this time as this routine is needed to generate log file heading
-            Return _ReturnString
+            Return sFallback
         End Try
 
     End Function
