@@ -528,20 +528,20 @@ ERROR_CreateEFILE:
     Private Function Create_Recap() As String
         On Error GoTo Create_Recap_Error
 
-        Dim mstrDOL_Recap As String = ""
+        Dim strDOL_Recap As String = ""
 
-        mstrDOL_Recap = mstrDOL_Recap & "0064"
-        mstrDOL_Recap = mstrDOL_Recap & "****RECAP"
-        mstrDOL_Recap = mstrDOL_Recap & msRecordTypes(CInt(mintRecordTypeIND))
-        mstrDOL_Recap = mstrDOL_Recap & Format(CInt(mstrEFIN), "000000")
-        mstrDOL_Recap = mstrDOL_Recap & Format(CInt(mstrEIN), "000000000")
-        mstrDOL_Recap = mstrDOL_Recap & Format(mint5500FilingCount, "000000")
-        mstrDOL_Recap = mstrDOL_Recap & Format(mint5500EZFilingCount, "000000")
-        mstrDOL_Recap = mstrDOL_Recap & Format(mintCount_UAI, "0000")  'Bug in DOL process - Should be detail record count minus Summary record (No adjustment)
-        mstrDOL_Recap = mstrDOL_Recap & Format(mintRecordCount, "000000000000") ' 6 detail record count, and 6 schedule counts
-        mstrDOL_Recap = mstrDOL_Recap & "  "
-        mstrDOL_Recap = mstrDOL_Recap & "#"
-        Create_Recap = mstrDOL_Recap
+        strDOL_Recap = strDOL_Recap & "0064"
+        strDOL_Recap = strDOL_Recap & "****RECAP"
+        strDOL_Recap = strDOL_Recap & msRecordTypes(CInt(mintRecordTypeIND))
+        strDOL_Recap = strDOL_Recap & Format(CInt(mstrEFIN), "000000")
+        strDOL_Recap = strDOL_Recap & Format(CInt(mstrEIN), "000000000")
+        strDOL_Recap = strDOL_Recap & Format(mint5500FilingCount, "000000")
+        strDOL_Recap = strDOL_Recap & Format(mint5500EZFilingCount, "000000")
+        strDOL_Recap = strDOL_Recap & Format(mintCount_UAI, "0000")  'Bug in DOL process - Should be detail record count minus Summary record (No adjustment)
+        strDOL_Recap = strDOL_Recap & Format(mintRecordCount, "000000000000") ' 6 detail record count, and 6 schedule counts
+        strDOL_Recap = strDOL_Recap & "  "
+        strDOL_Recap = strDOL_Recap & "#"
+        Create_Recap = strDOL_Recap
 
         Exit Function
 
