@@ -546,7 +546,7 @@ On_Error:
         Dim strTempAttachText As String
         Dim lngLoopCounter As Long
         Dim tLength As Integer
-        Dim intTemp As Integer
+        Dim intLine As Integer
 
         Const BLnSTART_SQ_BRACE As String = "["
 
@@ -710,19 +710,19 @@ On_Error:
                 ' The text is written as 80-character lines, each with a "[nnn]" tag. At most 40
                 ' lines are written (3200 characters), and anything beyond that is left out.
                 strTempAttachText = Me.Attachments.Item(lngLoopCounter).AttText
-                intTemp = 1
+                intLine = 1
                 ' add the current 80 character line of the attachment to form a row on the ELF file
-                Do While Len(strTempAttachText) > 80 And intTemp <> 41
-                    strAttachmentHeading = strAttachmentHeading & BLnSTART_SQ_BRACE & ((intTemp - 1) * 10 + 100) & "]"
+                Do While Len(strTempAttachText) > 80 And intLine <> 41
+                    strAttachmentHeading = strAttachmentHeading & BLnSTART_SQ_BRACE & ((intLine - 1) * 10 + 100) & "]"
                     strAttachmentHeading = strAttachmentHeading & Mid(strTempAttachText, 1, 80)
                     strTempAttachText = Mid(strTempAttachText, 81)
-                    intTemp = intTemp + 1
+                    intLine = intLine + 1
                 Loop
 
                 ' Text of exactly 80 characters skips the loop and is written here as line
                 ' "[100]". Empty text writes no lines, only the "#".
-                If Len(strTempAttachText) > 0 And intTemp <> 41 Then
-                    strAttachmentHeading = strAttachmentHeading & BLnSTART_SQ_BRACE & ((intTemp - 1) * 10 + 100) & "]"
+                If Len(strTempAttachText) > 0 And intLine <> 41 Then
+                    strAttachmentHeading = strAttachmentHeading & BLnSTART_SQ_BRACE & ((intLine - 1) * 10 + 100) & "]"
                     strAttachmentHeading = strAttachmentHeading & strTempAttachText
                 End If
                 strAttachmentHeading = strAttachmentHeading & "#"
