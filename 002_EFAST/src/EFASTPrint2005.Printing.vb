@@ -201,7 +201,7 @@ Partial Public NotInheritable Class EFASTPrint2005
     ''' </summary>
     Private Function GenerateBarcodeString(ByVal PageIndex As Integer) As String
         Dim strBarcode As String
-        Dim strStatic As String
+        Dim strSeparator As String
         Dim strTempValue As String
         Dim strPrevFldName As String
         Dim strNewSchedAValue As String
@@ -211,7 +211,7 @@ Partial Public NotInheritable Class EFASTPrint2005
         Dim myPage As Page
 
         strBarcode = ""
-        strStatic = ""
+        strSeparator = ""
         strPrevFldName = ""
 
         myPage = _Pages(PageIndex)
@@ -249,17 +249,17 @@ Partial Public NotInheritable Class EFASTPrint2005
                     If strPrevFldName = "" Then
                         ' A group whose first field name ends in "0" joins values with a trailing
                         ' space. Any other group is treated as checkboxes.
-                        If Strings.Right(myPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, 1) = "0" Then strStatic = " " Else strStatic = ""
+                        If Strings.Right(myPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, 1) = "0" Then strSeparator = " " Else strSeparator = ""
                         strPrevFldName = myPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName
 
 
                     End If
-                    If strStatic = "" Then
+                    If strSeparator = "" Then
                         ' A checked box ("1" or "X") adds its FieldFormat, or else the last
                         ' character of its name. For example, ticking A2 among A1..A3 gives "2".
                         If myPage.Fields(myEFAST_DS).ItemByIndex(i).Value = "1" Or UCase(myPage.Fields(myEFAST_DS).ItemByIndex(i).Value) = "X" Then
                             If myPage.Fields(myEFAST_DS).ItemByIndex(i).FieldFormat <> "" Then
-                                strBarcode = strBarcode & myPage.Fields(myEFAST_DS).ItemByIndex(i).FieldFormat & strStatic
+                                strBarcode = strBarcode & myPage.Fields(myEFAST_DS).ItemByIndex(i).FieldFormat & strSeparator
                             Else
                                 strBarcode = strBarcode & Strings.Right(myPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, 1)
 
@@ -310,9 +310,9 @@ Partial Public NotInheritable Class EFASTPrint2005
                             ' Skips the day and year fields. VB's For honours the changed counter.
                             i = i + 2
                             strPrevFldName = ""
-                            strStatic = ""
+                            strSeparator = ""
                         Else
-                            strBarcode = strBarcode & myPage.Fields(myEFAST_DS).ItemByIndex(i).Value & strStatic
+                            strBarcode = strBarcode & myPage.Fields(myEFAST_DS).ItemByIndex(i).Value & strSeparator
 
 
                         End If
