@@ -458,7 +458,7 @@ ErrHandler:
                                             ' characters at most, with the last one replaced by
                                             ' zero: "1234" and "123456" give "1230", and "12"
                                             ' gives "10".
-                                            Call GetSchedBPageEFIN2295Fields(strELFValue, str2295Barcode, str2295FormNumber, str2295DOLData)
+                                            Call GetSchedBPageEFIN2295Fields(strELFValue, str2295FormNumber, str2295Barcode, str2295DOLData)
                                             'Use the 4 digit Form Number instead of 2 characters of Barcode field
                                             ExportSCHData = ExportSCHData & "[" & Format(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldELFNumber, "0000") & "]" & str2295DOLData & ""
                                         Else

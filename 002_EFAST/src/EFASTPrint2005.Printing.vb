@@ -56,7 +56,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                     Else
                         If Not theField Is Nothing Then
 
-                            ' For ELF field 2295, only the strState part that
+                            ' For ELF field 2295, only the form number part that
                             ' GetSchedBPageEFIN2295Fields extracts from the value is drawn.
                             If theField.FieldELFNumber <> "2295" Then
                                 If Not theField.Value Is Nothing Then
@@ -70,14 +70,14 @@ Partial Public NotInheritable Class EFASTPrint2005
 
 
                             Else
-                                Dim strBusName As String
-                                Dim strCity As String
-                                Dim strState As String
-                                Dim strNewSchedAValue As String
+                                Dim str2295DOLData As String
+                                Dim str2295Barcode As String
+                                Dim str2295FormNumber As String
+                                Dim strELFValue As String
 
-                                strNewSchedAValue = theField.Value
-                                GetSchedBPageEFIN2295Fields(strNewSchedAValue, strState, strCity, strBusName)
-                                strTextToDraw = EPFormat(strState, _
+                                strELFValue = theField.Value
+                                GetSchedBPageEFIN2295Fields(strELFValue, str2295FormNumber, str2295Barcode, str2295DOLData)
+                                strTextToDraw = EPFormat(str2295FormNumber, _
                                         theField.DisplayFormat, theField.DisplayLength, theField.FieldLength, theFontAlign, theField.FieldFormat)
                             End If
 
@@ -204,10 +204,10 @@ Partial Public NotInheritable Class EFASTPrint2005
         Dim strSeparator As String
         Dim strTempValue As String
         Dim strPrevFldName As String
-        Dim strNewSchedAValue As String
-        Dim strState As String
-        Dim strCity As String
-        Dim strBusName As String
+        Dim strELFValue As String
+        Dim str2295FormNumber As String
+        Dim str2295Barcode As String
+        Dim str2295DOLData As String
         Dim myPage As Page
 
         strBarcode = ""
@@ -375,9 +375,9 @@ Partial Public NotInheritable Class EFASTPrint2005
 
                             strBarcode = strBarcode & myPage.Fields(myEFAST_DS).ItemByIndex(i).Value & vbCrLf
                         Else
-                            strNewSchedAValue = myPage.Fields(myEFAST_DS).ItemByIndex(i).Value
-                            GetSchedBPageEFIN2295Fields(strNewSchedAValue, strCity, strState, strBusName)
-                            strBarcode = strBarcode & strState & vbCrLf
+                            strELFValue = myPage.Fields(myEFAST_DS).ItemByIndex(i).Value
+                            GetSchedBPageEFIN2295Fields(strELFValue, str2295FormNumber, str2295Barcode, str2295DOLData)
+                            strBarcode = strBarcode & str2295Barcode & vbCrLf
                         End If
 
                     Else
