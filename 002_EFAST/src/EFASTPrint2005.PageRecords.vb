@@ -29,7 +29,7 @@ Partial Public NotInheritable Class EFASTPrint2005
         Dim j As Integer
         Dim lngDataLength As Long
         Dim boolIsHoldingValue As Boolean
-        Dim strFieldname As String
+        Dim strPreviousFieldData As String
         Dim strPrevious11_9FieldName As String
         Dim strTemp As String
         Dim strTempFieldName As String
@@ -55,20 +55,20 @@ Partial Public NotInheritable Class EFASTPrint2005
             ' A result of 3 writes the pending special value and 1 writes the returned text, and
             ' both skip the generic handling below. A result of 2 writes the returned text and
             ' still runs the generic handling. Any other result runs only the generic handling.
-            j = Handle_Special_Fields(MyPage.Fields(myEFAST_DS).ItemByIndex(i), strFieldname)
+            j = Handle_Special_Fields(MyPage.Fields(myEFAST_DS).ItemByIndex(i), strPreviousFieldData)
 
             If j = 3 Then
                 ExportFILData = ExportFILData & gstrSpecialFieldValue
                 gstrSpecialFieldValue = ""
             ElseIf j = 1 Then
-                If Not strFieldname = "" Then
-                    ExportFILData = ExportFILData & strFieldname
-                    strFieldname = ""
+                If Not strPreviousFieldData = "" Then
+                    ExportFILData = ExportFILData & strPreviousFieldData
+                    strPreviousFieldData = ""
                 End If
             ElseIf j = 2 Then
-                If Not strFieldname = "" Then
-                    ExportFILData = ExportFILData & strFieldname
-                    strFieldname = ""
+                If Not strPreviousFieldData = "" Then
+                    ExportFILData = ExportFILData & strPreviousFieldData
+                    strPreviousFieldData = ""
                 End If
 
             End If
@@ -290,7 +290,7 @@ ErrHandler:
         Dim j As Integer
         Dim lngDataLength As Long
         Dim boolIsHoldingValue As Boolean
-        Dim strFieldName As String
+        Dim strPreviousFieldData As String
         Dim strPrevious11_9FieldName As String
         Dim strTemp As String
         Dim strTempFieldName As String
@@ -347,32 +347,32 @@ ErrHandler:
             ' grouping.
             If MyPage.Fields(myEFAST_DS).ItemByIndex(i).InBarcode = True Then
 
-                j = Handle_Special_Fields(MyPage.Fields(myEFAST_DS).ItemByIndex(i), strFieldName)
+                j = Handle_Special_Fields(MyPage.Fields(myEFAST_DS).ItemByIndex(i), strPreviousFieldData)
                 If j = 3 Then
                     ExportSCHData = ExportSCHData & gstrSpecialFieldValue
                     gstrSpecialFieldValue = ""
                 ElseIf j = 1 Then
-                    If Not strFieldName = "" Then
+                    If Not strPreviousFieldData = "" Then
                         ' On schedule R, special text tagged [0250] or [0260] keeps the tag and
                         ' only the first character of its value.
                         If MyPage.FormID = ePageFormId.eA5500SchRData Then
-                            If (strFieldName.Substring(0, 6) = "[0250]" Or strFieldName.Substring(0, 6) = "[0260]") Then
-                                If Len(strFieldName) > 6 Then
-                                    strFieldName = Left(strFieldName, 7)
+                            If (strPreviousFieldData.Substring(0, 6) = "[0250]" Or strPreviousFieldData.Substring(0, 6) = "[0260]") Then
+                                If Len(strPreviousFieldData) > 6 Then
+                                    strPreviousFieldData = Left(strPreviousFieldData, 7)
                                 End If
-                                ExportSCHData = ExportSCHData & strFieldName
+                                ExportSCHData = ExportSCHData & strPreviousFieldData
                             Else
-                                ExportSCHData = ExportSCHData & strFieldName
+                                ExportSCHData = ExportSCHData & strPreviousFieldData
                             End If
                         Else
-                            ExportSCHData = ExportSCHData & strFieldName
+                            ExportSCHData = ExportSCHData & strPreviousFieldData
                         End If
-                        strFieldName = ""
+                        strPreviousFieldData = ""
                     End If
                 ElseIf j = 2 Then
                     ' Result 2 also goes on to the generic handling below.
-                    ExportSCHData = ExportSCHData & strFieldName
-                    strFieldName = ""
+                    ExportSCHData = ExportSCHData & strPreviousFieldData
+                    strPreviousFieldData = ""
                 End If
                 If j <> 3 And j <> 1 Then
 
