@@ -30,7 +30,7 @@ Partial Public NotInheritable Class EFASTPrint2005
         Dim lngDataLength As Long
         Dim boolIsHoldingValue As Boolean
         Dim strPreviousFieldData As String
-        Dim strPrevious11_9FieldName As String
+        Dim strPrevFieldPrefix As String
         Dim strTemp As String
         Dim strTempFieldName As String
         Dim strHoldingData As String
@@ -85,7 +85,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                     If IsNumeric(Right(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, 2)) Then
 
                         ' Multi Occurance Data fields occur in pairs of numerics such as 01 02 etc.
-                        If strPrevious11_9FieldName = Left(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, Len(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName) - 2) Then
+                        If strPrevFieldPrefix = Left(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, Len(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName) - 2) Then
 
                             ' Empty parts are skipped so they add no stray spaces. Non-empty parts
                             ' are joined with a single space.
@@ -117,7 +117,7 @@ Partial Public NotInheritable Class EFASTPrint2005
 
                         ' A single-digit suffix is compared without that one digit, so LINE1 and
                         ' LINE2 share LINE.
-                        If strPrevious11_9FieldName = Left(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, Len(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName) - 1) Then
+                        If strPrevFieldPrefix = Left(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, Len(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName) - 1) Then
                             If Not MyPage.Fields(myEFAST_DS).ItemByIndex(i).Value = "" Then
                                 strMultiOccurData = strMultiOccurData & " " & MyPage.Fields(myEFAST_DS).ItemByIndex(i).Value
                             End If
@@ -185,13 +185,13 @@ Partial Public NotInheritable Class EFASTPrint2005
 
             ' Every field, special ones included, sets the name the next field is compared with,
             ' stripped of up to two trailing digits. AMT12 and AMT1 both become AMT.
-            strPrevious11_9FieldName = MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName
+            strPrevFieldPrefix = MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName
 
-            If IsNumeric(Right(strPrevious11_9FieldName, 1)) Then
-                strPrevious11_9FieldName = Left(strPrevious11_9FieldName, Len(strPrevious11_9FieldName) - 1)
+            If IsNumeric(Right(strPrevFieldPrefix, 1)) Then
+                strPrevFieldPrefix = Left(strPrevFieldPrefix, Len(strPrevFieldPrefix) - 1)
 
-                If IsNumeric(Right(strPrevious11_9FieldName, 1)) Then
-                    strPrevious11_9FieldName = Left(strPrevious11_9FieldName, Len(strPrevious11_9FieldName) - 1)
+                If IsNumeric(Right(strPrevFieldPrefix, 1)) Then
+                    strPrevFieldPrefix = Left(strPrevFieldPrefix, Len(strPrevFieldPrefix) - 1)
                 End If
 
             End If
@@ -291,7 +291,7 @@ ErrHandler:
         Dim lngDataLength As Long
         Dim boolIsHoldingValue As Boolean
         Dim strPreviousFieldData As String
-        Dim strPrevious11_9FieldName As String
+        Dim strPrevFieldPrefix As String
         Dim strTemp As String
         Dim strTempFieldName As String
         Dim strHoldingData As String
@@ -381,7 +381,7 @@ ErrHandler:
                         If IsNumeric(Right(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, 2)) Then
 
                             ' Multi Occurance Data fields occur in pairs of numerics such as 01 02 etc.
-                            If strPrevious11_9FieldName = Left(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, Len(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName) - 2) Or strPrevious11_9FieldName = Left(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, Len(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName) - 1) Then
+                            If strPrevFieldPrefix = Left(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, Len(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName) - 2) Or strPrevFieldPrefix = Left(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, Len(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName) - 1) Then
 
                                 strMultiOccurData = strMultiOccurData & " " & MyPage.Fields(myEFAST_DS).ItemByIndex(i).Value
                                 boolIsHoldingValue = True
@@ -402,7 +402,7 @@ ErrHandler:
 
                         Else
 
-                            If strPrevious11_9FieldName = Left(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, Len(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName) - 1) Then
+                            If strPrevFieldPrefix = Left(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName, Len(MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName) - 1) Then
                                 strMultiOccurData = strMultiOccurData & " " & MyPage.Fields(myEFAST_DS).ItemByIndex(i).Value
                                 boolIsHoldingValue = True
                             Else
@@ -473,11 +473,11 @@ ErrHandler:
 
                 End If
 
-                strPrevious11_9FieldName = MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName
-                If IsNumeric(Right(strPrevious11_9FieldName, 1)) Then
-                    strPrevious11_9FieldName = Left(strPrevious11_9FieldName, Len(strPrevious11_9FieldName) - 1)
-                    If IsNumeric(Right(strPrevious11_9FieldName, 1)) Then
-                        strPrevious11_9FieldName = Left(strPrevious11_9FieldName, Len(strPrevious11_9FieldName) - 1)
+                strPrevFieldPrefix = MyPage.Fields(myEFAST_DS).ItemByIndex(i).FieldName
+                If IsNumeric(Right(strPrevFieldPrefix, 1)) Then
+                    strPrevFieldPrefix = Left(strPrevFieldPrefix, Len(strPrevFieldPrefix) - 1)
+                    If IsNumeric(Right(strPrevFieldPrefix, 1)) Then
+                        strPrevFieldPrefix = Left(strPrevFieldPrefix, Len(strPrevFieldPrefix) - 1)
                     End If
                 End If
             End If
