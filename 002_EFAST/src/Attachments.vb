@@ -87,12 +87,12 @@
         End Try
         Return intIndex
     End Function
-    Private Function System_Collections_IList_Add(ByVal value As Object) As Integer Implements IList.Add
+    Private Function IList_Add(ByVal value As Object) As Integer Implements IList.Add
         If ISValidType(value) Then
             Return Add(GetStrongType(value))
         End If
     End Function
-    Private Function System_Collections_IList_Contains(ByVal value As Object) As Boolean Implements IList.Contains
+    Private Function IList_Contains(ByVal value As Object) As Boolean Implements IList.Contains
         Try
             If (Me.ISValidType(value)) Then
                 Return Contains(Me.GetStrongType(value))
@@ -101,7 +101,7 @@
             Return False
         End Try
     End Function
-    Private Function System_Collections_IList_IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
+    Private Function IList_IndexOf(ByVal value As Object) As Integer Implements IList.IndexOf
         Try
             If (Me.ISValidType(value)) Then
                 Return IndexOf(Me.GetStrongType(value))
@@ -111,7 +111,7 @@
         End Try
     End Function
 
-    Private Property System_Collections_IList_Item(ByVal index As Integer) As Object Implements IList.Item
+    Private Property IList_Item(ByVal index As Integer) As Object Implements IList.Item
         Get
             Return Me.Item(index)
         End Get
@@ -124,7 +124,7 @@
     Private Sub IList_Clear() Implements IList.Clear
         Clear()
     End Sub
-    Private Sub System_Collections_IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
+    Private Sub IList_Insert(ByVal index As Integer, ByVal value As Object) Implements IList.Insert
         If ISValidType(value) Then
             Add(GetStrongType(value))
             ' Add appends; the entries from index on then move behind it, each keeping its key.
@@ -136,12 +136,12 @@
             Next
         End If
     End Sub
-    Private ReadOnly Property System_Collections_IList_IsFixedSize() As Boolean Implements IList.IsFixedSize
+    Private ReadOnly Property IList_IsFixedSize() As Boolean Implements IList.IsFixedSize
         Get
             Return MyBase.BaseGetAllValues.IsFixedSize
         End Get
     End Property
-    Private ReadOnly Property System_Collections_IList_IsReadOnly() As Boolean Implements IList.IsReadOnly
+    Private ReadOnly Property IList_IsReadOnly() As Boolean Implements IList.IsReadOnly
         Get
             Return Me.IsReadOnly
         End Get
@@ -149,7 +149,7 @@
     ''' <summary>
     ''' Nothing or a non-Attachment throws here. An Attachment not in the collection is ignored.
     ''' </summary>
-    Private Sub System_Collections_IList_Remove(ByVal value As Object) Implements IList.Remove
+    Private Sub IList_Remove(ByVal value As Object) Implements IList.Remove
         If Me.ISValidType(value) Then
             Dim index As Integer = Me.IndexOf(value)
             If index <> -1 Then
@@ -157,7 +157,7 @@
             End If
         End If
     End Sub
-    Private Sub System_Collections_IList_RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
+    Private Sub IList_RemoveAt(ByVal index As Integer) Implements IList.RemoveAt
         Me._RemoveAt(index)
     End Sub
     Private Sub _RemoveAt(ByVal index As Integer)
