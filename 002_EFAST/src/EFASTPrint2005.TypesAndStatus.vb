@@ -219,7 +219,7 @@ Partial Public NotInheritable Class EFASTPrint2005
 
     'Return the file content of the file read from the file if the file exists
     Private Function ReadfromFile(ByVal theJobNumber As Integer, ByVal strFilename As String, ByRef blnEncrypt As Boolean, ByRef strFileContent As String) As Boolean
-        Dim srFirstAttach As StreamReader
+        Dim srFile As StreamReader
 
         Try
             If Not File.Exists(strFilename) Then
@@ -228,13 +228,13 @@ Partial Public NotInheritable Class EFASTPrint2005
                 Return False
             End If
 
-            srFirstAttach = New StreamReader(File.OpenRead(strFilename))
-            strFileContent = srFirstAttach.ReadToEnd()
+            srFile = New StreamReader(File.OpenRead(strFilename))
+            strFileContent = srFile.ReadToEnd()
 
             ' An encrypted DOL holds the CRYPT record; the marker is case-sensitive.
             blnEncrypt = InStr(1, strFileContent, "0040****CRYPT", CompareMethod.Binary) > 0
 
-            srFirstAttach.Close()
+            srFile.Close()
             Return True
 
         Catch ex As Exception
