@@ -178,12 +178,12 @@ Partial Public NotInheritable Class EFASTPrint2005
             Exit Sub
         End If
         Dim myTimeLoopCounter As Integer = 0
-        Dim myTimeLoopLimit As Integer = 25 'milliseconds
+        Dim myTimeLoopInterval As Integer = 25 'milliseconds
         Do While myStatusIsUpdated = False
             myTimeLoopCounter += 1
-            Thread.Sleep(myTimeLoopLimit)
+            Thread.Sleep(myTimeLoopInterval)
             If myWaitForStatusUpdateTimeOutInterval > 0 AndAlso _
-                                        (myTimeLoopCounter * myTimeLoopLimit) >= _
+                                        (myTimeLoopCounter * myTimeLoopInterval) >= _
                                         myWaitForStatusUpdateTimeOutInterval Then
                 Exit Sub
             End If
