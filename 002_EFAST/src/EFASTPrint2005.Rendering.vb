@@ -20,7 +20,7 @@ Partial Public NotInheritable Class EFASTPrint2005
     ''' </summary>
     Private Function DrawPage(ByVal theJobNumber As Integer, ByVal CompressImage As Boolean, ByVal PageIndex As Integer, _
             ByVal PrintPaper As Boolean, ByVal SaveImage As Boolean, ByVal g As Graphics) As Boolean
-        Dim FormID, ActPageNumber, FormDocID As Integer
+        Dim FormID, ActPageNumber, TemplateIndex As Integer
         Dim lRet As Integer
         Dim MyBitmap As New Bitmap(2550, 3300)
 
@@ -32,7 +32,7 @@ Partial Public NotInheritable Class EFASTPrint2005
         Dim HMargin As System.Int16 = -(PRINTER_LeftMargin * 3)
         Dim VMargin As System.Int16 = -(PRINTER_TopMargin * 3)
 
-        Dim preloadedimage As Bitmap = GetPreLoadedFormImage(FormID, ActPageNumber, FormDocID)
+        Dim preloadedimage As Bitmap = GetPreLoadedFormImage(FormID, ActPageNumber, TemplateIndex)
 
         MyBitmap.SetResolution(300, 300)
         myImgGraphicPrintFast = Graphics.FromImage(MyBitmap)
@@ -44,7 +44,7 @@ Partial Public NotInheritable Class EFASTPrint2005
 
         ' Draft message support
         If m_strDraftMessage <> "" Then
-            Dim usesf As New StringFormat
+            Dim draftFormat As New StringFormat
             Dim drawfont As Font
             Try
                 drawfont = New Font(m_strDraftFontName, m_intDraftFontSize, If(m_blnDraftFontBold, FontStyle.Bold, FontStyle.Regular))
@@ -52,15 +52,15 @@ Partial Public NotInheritable Class EFASTPrint2005
                 drawfont = New Font(m_def_DraftFontName, 16)
             End Try
             If DraftAlignment = DraftAlignmentValues.Center Then
-                usesf.Alignment = StringAlignment.Center
+                draftFormat.Alignment = StringAlignment.Center
             ElseIf DraftAlignment = DraftAlignmentValues.RightJustify Then
-                usesf.Alignment = StringAlignment.Far
+                draftFormat.Alignment = StringAlignment.Far
             Else
-                usesf.Alignment = StringAlignment.Near
+                draftFormat.Alignment = StringAlignment.Near
             End If
-            usesf.FormatFlags = StringFormatFlags.NoClip
+            draftFormat.FormatFlags = StringFormatFlags.NoClip
             Using drawbrush As New SolidBrush(ColorTranslator.FromOle(m_intDraftFontColor))
-                myImgGraphicPrintFast.DrawString(m_strDraftMessage, drawfont, drawbrush, New RectangleF(180, 2500, 2190, 500), usesf)
+                myImgGraphicPrintFast.DrawString(m_strDraftMessage, drawfont, drawbrush, New RectangleF(180, 2500, 2190, 500), draftFormat)
             End Using
             drawfont.Dispose()
         Else
