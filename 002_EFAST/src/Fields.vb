@@ -85,8 +85,8 @@ Partial Public Class Fields
 
     ' Look for value by type-naive iteration. Non-trivial size collections could impose performance penalty
     Public Function IndexOf(ByVal value As Object) As Integer
-        Dim i As New Int32
-        i = -1
+        Dim intIndex As New Int32
+        intIndex = -1
         Try
             ' Matching is by reference (Is), so a distinct Field with equal contents is not found.
             ' A null or non-Field argument makes ISValidType throw, and the Catch turns that into
@@ -95,14 +95,14 @@ Partial Public Class Fields
                 Dim j As Integer
                 For j = 0 To Me.BaseGetAllValues.Length - 1
                     If Me.BaseGetAllValues.GetValue(j) Is value Then
-                        i = j
+                        intIndex = j
                     End If
                 Next
             End If
         Catch ex As Exception
-            i = -1
+            intIndex = -1
         End Try
-        Return i
+        Return intIndex
     End Function
 
     Private Function IList_Add(ByVal value As Object) As Integer Implements IList.Add
@@ -179,10 +179,10 @@ Partial Public Class Fields
 
     Private Sub IList_Remove(ByVal value As Object) Implements IList.Remove
         If Me.ISValidType(value) Then
-            Dim key As Integer
-            key = Me.IndexOf(value)
-            If key <> -1 Then
-                _RemoveAt(key)
+            Dim index As Integer
+            index = Me.IndexOf(value)
+            If index <> -1 Then
+                _RemoveAt(index)
             End If
             Return
         End If
