@@ -42,9 +42,9 @@ Partial Public NotInheritable Class EFASTPrint2005
                     End If
 
 
-                    ' On form 6, an NAIC field whose value is zero is drawn as "00000" and
+                    ' On Schedule A, an NAIC field whose value is zero is drawn as "00000" and
                     ' right-aligned instead of being formatted.
-                    If Me.Pages(PageIndex).FormID = 6 Then
+                    If Me.Pages(PageIndex).FormID = FormTypes.ScheduleA Then
                         If InStr(UCase(theField.FieldName), "NAIC") > 0 And GetVal(theField.Value) = 0 Then
                             strTextToDraw = "00000"
                             theFontAlign.Alignment = StringAlignment.Far
@@ -457,41 +457,41 @@ Partial Public NotInheritable Class EFASTPrint2005
     End Function
     Private Function GetTalBarErrString(ByVal ErrCode As Integer) As String
         Select Case ErrCode
-            Case 1
+            Case eTalBarErrCode.TALErr_UnknownError
                 Return "TALErr_UnknownError"
-            Case 2
+            Case eTalBarErrCode.TALErr_InvalidMsgLen
                 Return "TALErr_InvalidMsgLen"
-            Case 3
+            Case eTalBarErrCode.TALErr_InvalidCommentLen
                 Return "TALErr_InvalidCommentLen"
-            Case 4
+            Case eTalBarErrCode.TALErr_InvalidSupplement
                 Return "TALErr_InvalidSupplement"
-            Case 5
+            Case eTalBarErrCode.TALErr_InvalidSupplementLen
                 Return "TALErr_InvalidSupplementLen"
-            Case 6
+            Case eTalBarErrCode.TALErr_InvalidBarWidth
                 Return "TALErr_InvalidBarWidth"
-            Case 7
+            Case eTalBarErrCode.TALErr_InvalidBarWidthReduction
                 Return "TALErr_InvalidBarWidthReduction"
-            Case 8
+            Case eTalBarErrCode.TALErr_InvalidHeight
                 Return "TALErr_InvalidHeight"
-            Case 9
+            Case eTalBarErrCode.TALErr_InvalidColor
                 Return "TALErr_InvalidColor"
-            Case 10
+            Case eTalBarErrCode.TALErr_InvalidOrientation
                 Return "TALErr_InvalidOrientation"
-            Case 12
+            Case eTalBarErrCode.TALErr_InvalidNarrowToWideRatio
                 Return "TALErr_InvalidNarrowToWideRatio"
-            Case 13
+            Case eTalBarErrCode.TALErr_InvalidFontSize
                 Return "TALErr_InvalidFontSize"
-            Case 14
+            Case eTalBarErrCode.TALErr_BarCodeTooLarge
                 Return "TALErr_BarCodeTooLarge"
-            Case 15
+            Case eTalBarErrCode.TALErr_InvalidPrinterResolution
                 Return "TALErr_InvalidPrinterResolution"
-            Case 16
+            Case eTalBarErrCode.TALErr_MissingFileName
                 Return "TALErr_MissingFileName"
-            Case 17
+            Case eTalBarErrCode.TALErr_UnableToCreateMetafile
                 Return "TALErr_UnableToCreateMetafile"
-            Case 18
+            Case eTalBarErrCode.TALErr_InvalidDeviceContext
                 Return "TALErr_InvalidDeviceContext"
-            Case 19
+            Case eTalBarErrCode.TALErr_InvalidOutputOption
                 Return "TALErr_InvalidOutputOption"
             ' Codes 0, 11 and anything above 19 land here, which asserts in debug builds.
             Case Else
