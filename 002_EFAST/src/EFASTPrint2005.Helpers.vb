@@ -30,7 +30,7 @@ Partial Public NotInheritable Class EFASTPrint2005
             Dim objPrintDoc As New System.Drawing.Printing.PrintDocument
 
             With objPrintDoc
-                Dim ptrPrinter As System.Drawing.Printing.PaperSource
+                Dim objPaperSource As System.Drawing.Printing.PaperSource
                 Dim shtBin As Short
 
                 Dim objEnvironment As System.Environment
@@ -89,9 +89,9 @@ Partial Public NotInheritable Class EFASTPrint2005
                     shtBin = -1
                     ' shtBin becomes the zero-based position of the first source named like the
                     ' default. If none matches, it ends at the last index.
-                    For Each ptrPrinter In .PrinterSettings.PaperSources
+                    For Each objPaperSource In .PrinterSettings.PaperSources
                         shtBin = shtBin + 1
-                        If ptrPrinter.SourceName = .DefaultPageSettings.PaperSource.SourceName Then Exit For
+                        If objPaperSource.SourceName = .DefaultPageSettings.PaperSource.SourceName Then Exit For
                     Next
 
                     strSysInfo = strSysInfo & shtBin.ToString
@@ -121,7 +121,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                 objMOS.Dispose()
                 objMO.Dispose()
                 objPrintDoc.Dispose()
-                ptrPrinter = Nothing
+                objPaperSource = Nothing
             End With
 
             Return strSysInfo
