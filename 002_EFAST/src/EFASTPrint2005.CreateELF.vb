@@ -35,7 +35,7 @@ Partial Public NotInheritable Class EFASTPrint2005
         Dim oSchedule As Schedule
         Dim i As Integer
         Dim j As Integer
-        Dim lngSchedule_Occurrence As Integer
+        Dim lngAttStartIndex As Integer
         Dim str5500_Page1 As String
         Dim str5500_Page2 As String
         Dim str5500_Page3 As String
@@ -148,7 +148,7 @@ Partial Public NotInheritable Class EFASTPrint2005
                     ' Positions 46-49 of the prior recap give the starting offset for this
                     ' filing's attachment records and attachment file numbers, so their numbering
                     ' carries on from the existing file. Without a prior recap this stays 0.
-                    lngSchedule_Occurrence = CInt(Mid(strDOL_Recap, 46, 4))
+                    lngAttStartIndex = CInt(Mid(strDOL_Recap, 46, 4))
                     ' Filings already in the file are the 5500 count at 34-39 plus the 5500-EZ
                     ' count at 40-45. For example, 000012 and 000003 give 15.
                     mintFilings_Count = CInt(Mid(strDOL_Recap, 34, 6)) + CInt(Mid(strDOL_Recap, 40, 6))
@@ -267,9 +267,9 @@ Partial Public NotInheritable Class EFASTPrint2005
 
         Next i
 
-        ' Attachment records are numbered from lngSchedule_Occurrence, so on append they follow
+        ' Attachment records are numbered from lngAttStartIndex, so on append they follow
         ' those already in the file.
-        strDetailRecord = ExportATT(lngSchedule_Occurrence)
+        strDetailRecord = ExportATT(lngAttStartIndex)
 
         strFilingRecord = str5500_Page1 & sSchedules & strDetailRecord
 
@@ -304,7 +304,7 @@ Partial Public NotInheritable Class EFASTPrint2005
             End If
 
             'Now Append attachments if any
-            blnCopyStatus = Copy_Attachments(m_ELFCreateLocation, lngSchedule_Occurrence)
+            blnCopyStatus = Copy_Attachments(m_ELFCreateLocation, lngAttStartIndex)
 
         Else
             ' With m_bCreateDOL off, a .FIL file is written holding only the header, the records
