@@ -52,11 +52,11 @@ Partial Public NotInheritable Class EFASTPrint2008
 
         Dim bSucceeded As Boolean
 
-        Dim rX As Integer
-        Dim rZ As Integer
-        Dim mylong As Long
+        Dim intPageIndex As Integer
+        Dim intMBSBPageIndex As Integer
+        Dim lngEncryptResult As Long
         Dim rblnFilingError As Boolean
-        Dim myCurrentYear As Integer
+        Dim myPreviousUAICount As Integer
         Dim ptrThisSchedule As Schedule
 		Dim ptrTheseSchedules As Schedules
         ptrTheseSchedules = New Schedules(Me)
@@ -152,7 +152,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 						Return CONST_ERROR_20005(0)
 					End If
                     ' Inventory how many attachments have been previously processed for the impending DOLs
-                    myCurrentYear = CInt(Mid(sUAI_Variable, 46, 4))
+                    myPreviousUAICount = CInt(Mid(sUAI_Variable, 46, 4))
                     ' Sums the previous recap's 5500 (34-39) and 5500-EZ (40-45) filing counts.
                     ' For example, 400 + 600 = 1000 exceeds 999, so the append is refused.
                     mintFilings_Count = CInt(Mid(sUAI_Variable, 34, 6)) + CInt(Mid(sUAI_Variable, 40, 6))
@@ -181,68 +181,68 @@ Partial Public NotInheritable Class EFASTPrint2008
         End If
 
         ' Create the temporary images for MBSB
-        For rZ = 0 To _Pages.Count - 1
+        For intMBSBPageIndex = 0 To _Pages.Count - 1
 
             ' Create the rasterized images
-            If _Pages.Item(rZ).FormID = 50 Or _Pages.Item(rZ).FormID = 52 Then
+            If _Pages.Item(intMBSBPageIndex).FormID = 50 Or _Pages.Item(intMBSBPageIndex).FormID = 52 Then
                 SaveImageMBSB(theJobNumber)
             End If
 
-            ' Kept equal to rZ plus one after each page, and reset to 0 just before this loop.
+            ' Kept equal to intMBSBPageIndex plus one after each page, and reset to 0 just before this loop.
             PRINT_PAGEINDEX = CShort(PRINT_PAGEINDEX + 1)
 
         Next
 
         ' Create the filing objects, header, schedule QC and summary objects for each filing
-        For rX = 0 To Me.Pages.Count - 1
-            If Me.Pages.Item(rX).FormID = 2 Then
+        For intPageIndex = 0 To Me.Pages.Count - 1
+            If Me.Pages.Item(intPageIndex).FormID = 2 Then
                 ' Declare 5500 Page Count
                 mint5500_Page_Count = mint5500_Page_Count + 1
                 mstrELFFilingType = "55"
                 mint5500FilingCount = 1
 
                 ' Incase the first page is a filing, we need the first 3 filing pages before we can
-                If Me.Pages.Item(rX).PageNumber = 1 Then
-                    strFILData = ExportFILData(Me.Pages.Item(rX))
+                If Me.Pages.Item(intPageIndex).PageNumber = 1 Then
+                    strFILData = ExportFILData(Me.Pages.Item(intPageIndex))
                     strFILData = IsFILBlank(strFILData, mstrELFFilingType)
 
-                ElseIf Me.Pages.Item(rX).PageNumber = 2 Then
+                ElseIf Me.Pages.Item(intPageIndex).PageNumber = 2 Then
                     ' export the filing data here & flag page as blank if blank
-                    strCIFData = ExportFILData(Me.Pages.Item(rX))
+                    strCIFData = ExportFILData(Me.Pages.Item(intPageIndex))
                     strCIFData = IsFILBlank(strCIFData, mstrELFFilingType)
 
-                ElseIf Me.Pages.Item(rX).PageNumber = 3 Then
+                ElseIf Me.Pages.Item(intPageIndex).PageNumber = 3 Then
 
 
                     ' Export the CIF data here
-                    sCIF_Attached = ExportFILData(Me.Pages.Item(rX))
+                    sCIF_Attached = ExportFILData(Me.Pages.Item(intPageIndex))
                     ' flag page as Blank there is No data BEYOND the MS & AT fields - INCLUDES PageNumber+PageID+RecordCode+TransType = 33 Characters
                     sCIF_Attached = IsFILBlank(sCIF_Attached, mstrELFFilingType)
                     f5500EZAttached = True
                 End If
 
-            ElseIf Me.Pages.Item(rX).FormID = 4 Then
+            ElseIf Me.Pages.Item(intPageIndex).FormID = 4 Then
                 mint5500EZ_Page_Count = mint5500EZ_Page_Count + 1
                 mstrELFFilingType = "EZ"
                 mint5500EZFilingCount = 1
 
                 ' Incase the first page is a filing, we need the first 3 filing pages before we can
-                If Me.Pages.Item(rX).PageNumber = 1 Then
-                    strFILData = ExportFILData(Me.Pages.Item(rX))
+                If Me.Pages.Item(intPageIndex).PageNumber = 1 Then
+                    strFILData = ExportFILData(Me.Pages.Item(intPageIndex))
                     strFILData = IsFILBlank(strFILData, mstrELFFilingType)
 
-                ElseIf Me.Pages.Item(rX).PageNumber = 2 Then
+                ElseIf Me.Pages.Item(intPageIndex).PageNumber = 2 Then
                     ' export the filing data here & flag page as blank if blank
-                    strCIFData = ExportFILData(Me.Pages.Item(rX))
+                    strCIFData = ExportFILData(Me.Pages.Item(intPageIndex))
                     strCIFData = IsFILBlank(strCIFData, mstrELFFilingType)
 
-                ElseIf Me.Pages.Item(rX).PageNumber = 3 Then
+                ElseIf Me.Pages.Item(intPageIndex).PageNumber = 3 Then
 
-                    sCIF_Attached = ExportFILData(Me.Pages.Item(rX))
+                    sCIF_Attached = ExportFILData(Me.Pages.Item(intPageIndex))
                     sCIF_Attached = IsFILBlank(sCIF_Attached, mstrELFFilingType)
 
-                ElseIf Me.Pages.Item(rX).PageNumber = 4 Then
-                    strEZPage4Data = ExportFILData(Me.Pages.Item(rX))
+                ElseIf Me.Pages.Item(intPageIndex).PageNumber = 4 Then
+                    strEZPage4Data = ExportFILData(Me.Pages.Item(intPageIndex))
                     strEZPage4Data = IsFILBlank(strEZPage4Data, mstrELFFilingType)
                     f5500EZAttached = True
                 End If
@@ -266,18 +266,18 @@ Partial Public NotInheritable Class EFASTPrint2008
             End If
         End If
 
-        For rX = 0 To Me.Pages.Count - 1
+        For intPageIndex = 0 To Me.Pages.Count - 1
 
             ' Forms 2 and 4 were handled as filing pages, and forms 50 and 52 as MBSB images, so
             ' only the remaining forms are exported as schedules here.
-            If Me.Pages.Item(rX).FormID <> 2 And Me.Pages.Item(rX).FormID <> 4 And Me.Pages.Item(rX).FormID <> 50 And Me.Pages.Item(rX).FormID <> 52 Then
+            If Me.Pages.Item(intPageIndex).FormID <> 2 And Me.Pages.Item(intPageIndex).FormID <> 4 And Me.Pages.Item(intPageIndex).FormID <> 50 And Me.Pages.Item(intPageIndex).FormID <> 52 Then
 
-                ptrThisSchedule = ptrTheseSchedules.Item(ptrTheseSchedules.Add(New Schedule(Me.Pages.Item(rX).FormID, Me.Pages.Item(rX).PageNumber.ToString)))
+                ptrThisSchedule = ptrTheseSchedules.Item(ptrTheseSchedules.Add(New Schedule(Me.Pages.Item(intPageIndex).FormID, Me.Pages.Item(intPageIndex).PageNumber.ToString)))
 
-                Me.Pages.Item(rX).Schedule_Occurrence = CShort(ptrThisSchedule.Schedule_Occurrence)
-                Me.Pages.Item(rX).Page_Occurrence = CShort(ptrThisSchedule.Page_Occurrence)
+                Me.Pages.Item(intPageIndex).Schedule_Occurrence = CShort(ptrThisSchedule.Schedule_Occurrence)
+                Me.Pages.Item(intPageIndex).Page_Occurrence = CShort(ptrThisSchedule.Page_Occurrence)
                 ' call ExportSCHData once for each schedule found
-                strSCHData = ExportSCHData(Me.Pages.Item(rX), ptrThisSchedule.Schedule_Occurrence, ptrThisSchedule.Page_Occurrence)
+                strSCHData = ExportSCHData(Me.Pages.Item(intPageIndex), ptrThisSchedule.Schedule_Occurrence, ptrThisSchedule.Page_Occurrence)
 
                 ' A 33-character result holds only the prefix fields, so the page is dropped and
                 ' the record it added is taken back out of the count.
@@ -294,7 +294,7 @@ Partial Public NotInheritable Class EFASTPrint2008
         Next
 
         ' Create the ATT format
-        strCIFData = ExportATT(myCurrentYear)
+        strCIFData = ExportATT(myPreviousUAICount)
 
         ' Determine the sELF_Data collected for the UA(s).
         sELF_Data = strFILData & sELF_Data & strCIFData
@@ -336,7 +336,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 			End If
 
             ' Now copy the filing attachments to disk here
-            bSucceeded = Copy_Attachments(m_ELFCreateLocation, myCurrentYear)
+            bSucceeded = Copy_Attachments(m_ELFCreateLocation, myPreviousUAICount)
 
         Else
             If Not m_bCreateDOL Then
@@ -374,10 +374,10 @@ Partial Public NotInheritable Class EFASTPrint2008
 
                         If bSucceeded Then
 							' encrypt the DOL & rename (*.ETL)
-							mylong = EFCryp32.EFAST_EncryptDOL(m_strEncryptionKey, m_ELFTempCreateLocation, m_ELFCreateLocation, m_FilingName + ".DOL")
+							lngEncryptResult = EFCryp32.EFAST_EncryptDOL(m_strEncryptionKey, m_ELFTempCreateLocation, m_ELFCreateLocation, m_FilingName + ".DOL")
 							' Zero means EFAST_EncryptDOL succeeded. The plain temp files are then
 							' deleted, and a .RDY marker is written next to the encrypted output.
-							If CBool(mylong) = False Then
+							If CBool(lngEncryptResult) = False Then
 								' delete the temp files
 								Kill(m_ELFTempCreateLocation & m_FilingName & ".*")
 								' write the *.RDY document in the ELF create location
