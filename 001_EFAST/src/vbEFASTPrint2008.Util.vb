@@ -184,7 +184,7 @@ Partial Public NotInheritable Class EFASTPrint2008
         For intMBSBPageIndex = 0 To _Pages.Count - 1
 
             ' Create the rasterized images
-            If _Pages.Item(intMBSBPageIndex).FormID = 50 Or _Pages.Item(intMBSBPageIndex).FormID = 52 Then
+            If _Pages.Item(intMBSBPageIndex).FormID = Pages.FormTypes.ScheduleMB Or _Pages.Item(intMBSBPageIndex).FormID = Pages.FormTypes.ScheduleSB Then
                 SaveImageMBSB(theJobNumber)
             End If
 
@@ -195,7 +195,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 
         ' Create the filing objects, header, schedule QC and summary objects for each filing
         For intPageIndex = 0 To Me.Pages.Count - 1
-            If Me.Pages.Item(intPageIndex).FormID = 2 Then
+            If Me.Pages.Item(intPageIndex).FormID = Pages.FormTypes.Form5500 Then
                 ' Declare 5500 Page Count
                 mint5500_Page_Count = mint5500_Page_Count + 1
                 mstrELFFilingType = "55"
@@ -221,7 +221,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                     f5500EZAttached = True
                 End If
 
-            ElseIf Me.Pages.Item(intPageIndex).FormID = 4 Then
+            ElseIf Me.Pages.Item(intPageIndex).FormID = Pages.FormTypes.Form5500EZ Then
                 mint5500EZ_Page_Count = mint5500EZ_Page_Count + 1
                 mstrELFFilingType = "EZ"
                 mint5500EZFilingCount = 1
@@ -270,7 +270,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 
             ' Forms 2 and 4 were handled as filing pages, and forms 50 and 52 as MBSB images, so
             ' only the remaining forms are exported as schedules here.
-            If Me.Pages.Item(intPageIndex).FormID <> 2 And Me.Pages.Item(intPageIndex).FormID <> 4 And Me.Pages.Item(intPageIndex).FormID <> 50 And Me.Pages.Item(intPageIndex).FormID <> 52 Then
+            If Me.Pages.Item(intPageIndex).FormID <> Pages.FormTypes.Form5500 And Me.Pages.Item(intPageIndex).FormID <> Pages.FormTypes.Form5500EZ And Me.Pages.Item(intPageIndex).FormID <> Pages.FormTypes.ScheduleMB And Me.Pages.Item(intPageIndex).FormID <> Pages.FormTypes.ScheduleSB Then
 
                 ptrThisSchedule = ptrTheseSchedules.Item(ptrTheseSchedules.Add(New Schedule(Me.Pages.Item(intPageIndex).FormID, Me.Pages.Item(intPageIndex).PageNumber.ToString)))
 
@@ -470,67 +470,67 @@ HandleError:
     ''' </summary>
     Private Sub Update_Schedule_Counts(ByVal oSchedule As Schedule)
         Select Case oSchedule.FormID
-            Case 2 '   5500
+            Case Pages.FormTypes.Form5500
 
-            Case 4 '   5500EZ
+            Case Pages.FormTypes.Form5500EZ
 
-            Case 6 '   SCHEDULE_A
+            Case Pages.FormTypes.ScheduleA
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHA Then mintCount_SCHA = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 8 '   SCHEDULE_B
+            Case Pages.FormTypes.ScheduleB
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHB Then mintCount_SCHB = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 10 '   SCHEDULE_C
+            Case Pages.FormTypes.ScheduleC
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHC Then mintCount_SCHC = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 12 '   SCHEDULE_D
+            Case Pages.FormTypes.ScheduleD
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHD Then mintCount_SCHD = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 14 '   SCHEDULE_E
+            Case Pages.FormTypes.ScheduleE
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHE Then mintCount_SCHE = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 16 '   SCHEDULE_F
+            Case Pages.FormTypes.ScheduleF
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHF Then mintCount_SCHF = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 18 '   SCHEDULE_H
+            Case Pages.FormTypes.ScheduleH
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHH Then mintCount_SCHH = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 20 '   SCHEDULE_I
+            Case Pages.FormTypes.ScheduleI
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHI Then mintCount_SCHI = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 22 '   SCHEDULE_R
+            Case Pages.FormTypes.ScheduleR
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHR Then mintCount_SCHR = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 24 '   SCHEDULE_G
+            Case Pages.FormTypes.ScheduleG
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHG Then mintCount_SCHG = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 26 '   SCHEDULE_P
+            Case Pages.FormTypes.ScheduleP
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHP Then mintCount_SCHP = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 28 '   SCHEDULE_T
+            Case Pages.FormTypes.ScheduleT
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHT Then mintCount_SCHT = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 30 '   SCHEDULE_SSA
+            Case Pages.FormTypes.ScheduleSSA
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHSSA Then mintCount_SCHSSA = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 50 '	SCHEDULE_MB
+            Case Pages.FormTypes.ScheduleMB
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHMB Then mintCount_SCHMB = CInt(oSchedule.Schedule_Occurrence)
 
-            Case 52 '	SCHEDULE_SB
+            Case Pages.FormTypes.ScheduleSB
                 mintSchedule_Page_Count = mintSchedule_Page_Count + 1
                 If oSchedule.Schedule_Occurrence > mintCount_SCHSB Then mintCount_SCHSB = CInt(oSchedule.Schedule_Occurrence)
 
