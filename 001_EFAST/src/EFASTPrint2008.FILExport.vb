@@ -34,8 +34,8 @@ Partial Public NotInheritable Class EFASTPrint2008
                     ' copied files advance the number. With lngStartIndex = 0, the tenth copied
                     ' file gets "A", which is padded to "00A" and named m_FilingName & ".00A".
                     strFilename = Hex(NumberOfDL1Statements + lngStartIndex)
-                    strFilename = CStr(Mid$("000", 1, 3 - Len(strFilename))) & strFilename
-                    strFilename = CStr(m_FilingName & "." & strFilename)
+                    strFilename = Mid$("000", 1, 3 - Len(strFilename)) & strFilename
+                    strFilename = m_FilingName & "." & strFilename
 
                     intstep = 3
                     ' strLocation is joined to the file name with nothing in between, so it must

@@ -46,7 +46,7 @@ Partial Public Class EFASTPrint2008
             Case "ZIP"
                 If Len(sFieldText) > 0 Then
                     If Len(sFieldText) > 5 Then
-                        sFieldText = Mid(sFieldText, 1, 5) & "-" & CStr(Mid(sFieldText, 6, Len(sFieldText) - 5))
+                        sFieldText = Mid(sFieldText, 1, 5) & "-" & Mid(sFieldText, 6, Len(sFieldText) - 5)
                     End If
                 End If
             Case "X"

@@ -84,11 +84,11 @@ Partial Public NotInheritable Class EFASTPrint2008
             myFormat.Alignment = StringAlignment.Near
             ' Three bands at Y 400, 1200 and 2000, each 2550 units wide, in the same coordinates
             ' the fields use.
-            myRectf = New RectangleF(200, 400, CInt(2550), CInt(myf.Height + 500))
+            myRectf = New RectangleF(200, 400, 2550, myf.Height + 500)
             e.DrawString("COPY  ONLY", myf, myhatch, myRectf, myFormat)
-            myRectf = New RectangleF(200, 1200, CInt(2550), CInt(myf.Height + 500))
+            myRectf = New RectangleF(200, 1200, 2550, myf.Height + 500)
             e.DrawString("COPY ONLY", myf, myhatch, myRectf, myFormat)
-            myRectf = New RectangleF(200, 2000, CInt(2550), CInt(myf.Height + 500))
+            myRectf = New RectangleF(200, 2000, 2550, myf.Height + 500)
             e.DrawString("COPY ONLY", myf, myhatch, myRectf, myFormat)
             myf.Dispose()
             myFormat.Dispose()

@@ -206,11 +206,11 @@ Partial Public NotInheritable Class EFASTPrint2008
                     talBarError = GetTalBarErrString(res)
 
                     RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, talBarError, Now.ToString, ePrintJobOutcome.UnableToRender2DBarcodeSave)
-                    LogThis("Unable to print bar code to file:" & Format(CInt(FormNumber), "00") & Format(CInt(pageNumber), "00") & "_" & Format(CInt(PRINT_PAGEINDEX), "0000") & "  Error: " & "Unable to print 2 D barcode top file: " & talBarError)
+                    LogThis("Unable to print bar code to file:" & Format(FormNumber, "00") & Format(pageNumber, "00") & "_" & Format(CInt(PRINT_PAGEINDEX), "0000") & "  Error: " & "Unable to print 2 D barcode top file: " & talBarError)
                     If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                         Dim st As StackTrace = New StackTrace(True)
                         Dim sf As StackFrame = st.GetFrame(0)
-                        TraceWrapper.TracePrintCom("UnableToRender2DBarcodeSave: \" & Format(CInt(FormNumber), "00") & Format(CInt(pageNumber), "00") & "_" & Format(CInt(PRINT_PAGEINDEX), "0000") & "  Error: " & "Unable to print to file 2 D barcode: " & talBarError, TraceLevel.Warning, sf.GetMethod.Name)
+                        TraceWrapper.TracePrintCom("UnableToRender2DBarcodeSave: \" & Format(FormNumber, "00") & Format(pageNumber, "00") & "_" & Format(CInt(PRINT_PAGEINDEX), "0000") & "  Error: " & "Unable to print to file 2 D barcode: " & talBarError, TraceLevel.Warning, sf.GetMethod.Name)
                     End If
 
                 End If
@@ -228,7 +228,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 '===============================================================================
                 'BEGIN: 1D BARCODE
                 'Add the new formid + year + vendorid + page
-                barCodeString = CStr(Format(CInt(FormNumber), "00")) & CStr(Mid(CStr(VALID_YEAR), 3, 2)) & _VendorID & CStr(Format(CInt(pageNumber), "00")) & "0"
+                barCodeString = Format(FormNumber, "00") & Mid(CStr(VALID_YEAR), 3, 2) & _VendorID & Format(pageNumber, "00") & "0"
                 ' The checksum is applied to the form, year, vendor and page string. Form 5, page
                 ' 3 and VALID_YEAR 2008 give "0508" & _VendorID & "03" & "0" before the checksum.
                 barCodeString = GenerateChecksum(barCodeString)
@@ -250,7 +250,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                     If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                         Dim st As StackTrace = New StackTrace(True)
                         Dim sf As StackFrame = st.GetFrame(0)
-                        TraceWrapper.TracePrintCom("Unable to print to file 1D bar code: " & Format(CInt(FormNumber), "00") & Format(CInt(pageNumber), "00") & "_" & Format(CInt(PRINT_PAGEINDEX), "0000") & "  Error: " & "Unable to print to file 1D barcode: " & talBarError, TraceLevel.Warning, sf.GetMethod.Name)
+                        TraceWrapper.TracePrintCom("Unable to print to file 1D bar code: " & Format(FormNumber, "00") & Format(pageNumber, "00") & "_" & Format(CInt(PRINT_PAGEINDEX), "0000") & "  Error: " & "Unable to print to file 1D barcode: " & talBarError, TraceLevel.Warning, sf.GetMethod.Name)
                     End If
 
 

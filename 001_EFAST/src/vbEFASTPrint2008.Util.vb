@@ -559,10 +559,10 @@ HandleError:
         strResponse = strResponse & Format(CInt(mstrEFIN), "000000") 'CHANGED FOR VARIABLE EFIN LENGTH
         strResponse = strResponse & Format(CInt(mstrEIN), "000000000")
 
-		strResponse = strResponse & Format(CInt(mint5500FilingCount), "000000")
-		strResponse = strResponse & Format(CInt(mint5500EZFilingCount), "000000")
-		strResponse = strResponse & Format(CInt(mintCount_UAI), "0000")
-		strResponse = strResponse & Format(CInt(mintRecordCount), "000000000000")
+		strResponse = strResponse & Format(mint5500FilingCount, "000000")
+		strResponse = strResponse & Format(mint5500EZFilingCount, "000000")
+		strResponse = strResponse & Format(mintCount_UAI, "0000")
+		strResponse = strResponse & Format(mintRecordCount, "000000000000")
         'Blanks added for next year's version of DOL construction
         strResponse = strResponse & "  "
         strResponse = strResponse & "#"
