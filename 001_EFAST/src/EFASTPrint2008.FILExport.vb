@@ -116,7 +116,7 @@ ErrorHandler:
 
         Dim blnInDelimiters As Boolean
         Dim PreviousFieldName As String
-        Dim Y As String
+        Dim strSpecialPrevFieldData As String
         Dim DelineatedTextFieldValue As String
         Dim x As Integer
         Dim Ret As Integer
@@ -139,22 +139,22 @@ ErrorHandler:
 
         For x = 0 To MyPage.Fields(myEFAST_DS).Count - 1
             ' Ret 3 takes its text from gstrSpecialFieldValue, which is cleared right after so it
-            ' is not appended twice. Ret 1, Ret 2 and Ret -1 (an error) append Y, but only Ret 2
+            ' is not appended twice. Ret 1, Ret 2 and Ret -1 (an error) append strSpecialPrevFieldData, but only Ret 2
             ' and Ret -1 go on to the normal handling below.
-            Ret = Handle_Special_Fields(MyPage.Fields(myEFAST_DS).ItemByIndex(x), Y)
+            Ret = Handle_Special_Fields(MyPage.Fields(myEFAST_DS).ItemByIndex(x), strSpecialPrevFieldData)
 
             If Ret = 3 Then
                 TmpStr = TmpStr & gstrSpecialFieldValue
                 gstrSpecialFieldValue = ""
             ElseIf Ret = 1 Then
-                If Y <> "" Then
-                    TmpStr = TmpStr & Y
-                    Y = ""
+                If strSpecialPrevFieldData <> "" Then
+                    TmpStr = TmpStr & strSpecialPrevFieldData
+                    strSpecialPrevFieldData = ""
                 End If
             ElseIf Ret = 2 Or Ret = -1 Then
-                If Y <> "" Then
-                    TmpStr = TmpStr & Y
-                    Y = ""
+                If strSpecialPrevFieldData <> "" Then
+                    TmpStr = TmpStr & strSpecialPrevFieldData
+                    strSpecialPrevFieldData = ""
                 End If
             End If
 

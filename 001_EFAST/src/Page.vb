@@ -71,11 +71,11 @@ Partial Public Class Page
                 If aDS Is Nothing Then
                     If Tracewrapper.DoTrace(TraceLevel.[Error]) Then
 
-                        Dim sf As New StackTrace(True)
+                        Dim st As New StackTrace(True)
                         Dim stackFrame As StackFrame
                         ' Frame 0 is the method that built the StackTrace, so the traced name is
                         ' this accessor.
-                        stackFrame = sf.GetFrame(0)
+                        stackFrame = st.GetFrame(0)
                         Dim theMethod As System.Reflection.MethodBase
                         theMethod = stackFrame.GetMethod
                         Tracewrapper.tracePrintCom("DA trace error: DS is nothing", TraceLevel.[Error], theMethod.Name)
@@ -94,9 +94,9 @@ Partial Public Class Page
                     Parent.RaiseProcessStatusEvent(Parent.ThePrintJobNumber, Parent.ThePrintJobName, CONST_ERROR_10015(1), Now.ToString, EFASTPrint2008.ePrintJobOutcome.UnabletoLoadFieldsClass)
                     If Tracewrapper.DoTrace(TraceLevel.[Error]) Then
 
-                        Dim sf As New StackTrace(True)
+                        Dim st As New StackTrace(True)
                         Dim stackFrame As StackFrame
-                        stackFrame = sf.GetFrame(0)
+                        stackFrame = st.GetFrame(0)
                         Dim theMethod As System.Reflection.MethodBase
                         theMethod = stackFrame.GetMethod
                         Tracewrapper.tracePrintCom("Unable to load fields.", TraceLevel.[Error], theMethod.Name)
@@ -198,9 +198,9 @@ Partial Public Class Page
                 Parent.RaiseProcessStatusEvent(Parent.ThePrintJobNumber, Parent.ThePrintJobName, "Parent of Fields class is not of type EFASTPrint2008", Now.ToString, EFASTPrint2008.ePrintJobOutcome.InValidParentForFieldsClass)
                 If Tracewrapper.DoTrace(TraceLevel.[Error]) Then
 
-                    Dim sf As New StackTrace(True)
+                    Dim st As New StackTrace(True)
                     Dim stackFrame As StackFrame
-                    stackFrame = sf.GetFrame(0)
+                    stackFrame = st.GetFrame(0)
                     Dim theMethod As System.Reflection.MethodBase
                     theMethod = stackFrame.GetMethod
                     Tracewrapper.tracePrintCom("Unable to get parent of the page.", TraceLevel.[Error], theMethod.Name)
@@ -239,9 +239,9 @@ Partial Public Class Page
             If aDS Is Nothing Then
                 If Tracewrapper.DoTrace(TraceLevel.[Error]) Then
 
-                    Dim sf As New StackTrace(True)
+                    Dim st As New StackTrace(True)
 
-                    stackFrame = sf.GetFrame(0)
+                    stackFrame = st.GetFrame(0)
                     Dim theMethod As System.Reflection.MethodBase
                     theMethod = stackFrame.GetMethod
                     Tracewrapper.tracePrintCom("DA trace error: DS is nothing", TraceLevel.[Error], theMethod.Name)
@@ -293,9 +293,9 @@ Partial Public Class Page
             ' tblFields.
             If Tracewrapper.DoTrace(TraceLevel.[Error]) Then
 
-                Dim sf As New StackTrace(True)
+                Dim st As New StackTrace(True)
 
-                stackFrame = sf.GetFrame(0)
+                stackFrame = st.GetFrame(0)
                 Dim theMethod As System.Reflection.MethodBase
                 theMethod = stackFrame.GetMethod
                 Tracewrapper.tracePrintCom("Unable to load fields: (" & FormID & "," & PageNumber & ") " & e.Message, TraceLevel.[Error], theMethod.Name)
