@@ -337,63 +337,63 @@ Partial Public NotInheritable Class EFASTPrint2008
         ' set up and print the title of the form
         '
         Dim mystring As String = "EFASTBridge"
-        ' The layout matches PrintSeparator, with every x scaled by d1 and every y by d2. For
+        ' The layout matches PrintSeparator, with every x scaled by xScale and every y by yScale. For
         ' example, the title goes at 300 × 3.0722892 ≈ 921.7 across and 50 × 3.3 = 165 down. Keep
         ' both routines in step when changing the layout.
-        Dim d1 As Single = 3.0722892
-        Dim d2 As Single = 3.3
-        Dim InchX As Single = 300 * d1
-        Dim InchY As Single = 50 * d2
+        Dim xScale As Single = 3.0722892
+        Dim yScale As Single = 3.3
+        Dim InchX As Single = 300 * xScale
+        Dim InchY As Single = 50 * yScale
         g.DrawString("EFASTBridge", f, Brushes.Black, InchX, InchY)
         f.Dispose()
 
         f = New Font(m_def_DraftFontName, 10, FontStyle.Bold)
-        InchX = 530 * d1
-        InchY = 45 * d2
+        InchX = 530 * xScale
+        InchY = 45 * yScale
         g.DrawString("TM", f, Brushes.Black, InchX, InchY)
         f.Dispose()
 
         f = New Font(m_def_DraftFontName, 26, FontStyle.Bold)
-        InchX = 240 * d1
-        InchY = 150 * d2
+        InchX = 240 * xScale
+        InchY = 150 * yScale
         g.DrawString("Filing Separator Page", f, Brushes.Black, InchX, InchY)
         '
         '  draw rectangle
         '
-        g.DrawRectangle(Pens.Black, 100 * d1, 250 * d2, 650 * d1, 400 * d2)
+        g.DrawRectangle(Pens.Black, 100 * xScale, 250 * yScale, 650 * xScale, 400 * yScale)
         f.Dispose()
         '
         '  start printing the EIN and PN and plan name
         '
         f = New Font(m_def_DraftFontName, 20, FontStyle.Bold)
-        InchX = 150 * d1
-        InchY = 300 * d2
+        InchX = 150 * xScale
+        InchY = 300 * yScale
         g.DrawString("EIN:", f, Brushes.Black, InchX, InchY)
-        InchX = 250 * d1
+        InchX = 250 * xScale
         ' Drawn as a single unbounded line, so a long EIN or plan number is not wrapped or
         ' clipped.
         g.DrawString(myEIN, f, Brushes.Black, InchX, InchY)
-        InchX = 150 * d1
-        InchY = 400 * d2
+        InchX = 150 * xScale
+        InchY = 400 * yScale
         g.DrawString("PN:", f, Brushes.Black, InchX, InchY)
-        InchX = 250 * d1
+        InchX = 250 * xScale
         g.DrawString(myPlanNumber, f, Brushes.Black, InchX, InchY)
         '
         '  start printing the plan name
         '
         Dim myDrawString As New RectangleF
         ' Unlike the EIN and PN lines, the plan name is drawn into a rectangle, so it wraps within
-        ' 350 × d1 units and is cut off below 200 × d2 units.
-        myDrawString.X = 150 * d1
-        myDrawString.Y = 500 * d2
-        myDrawString.Width = 100 * d1
-        myDrawString.Height = 200 * d2
+        ' 350 × xScale units and is cut off below 200 × yScale units.
+        myDrawString.X = 150 * xScale
+        myDrawString.Y = 500 * yScale
+        myDrawString.Width = 100 * xScale
+        myDrawString.Height = 200 * yScale
 
         g.DrawString("Plan Name:", f, Brushes.Black, myDrawString)
-        myDrawString.X = 250 * d1
-        myDrawString.Y = 500 * d2
-        myDrawString.Width = 350 * d1
-        myDrawString.Height = 200 * d2
+        myDrawString.X = 250 * xScale
+        myDrawString.Y = 500 * yScale
+        myDrawString.Width = 350 * xScale
+        myDrawString.Height = 200 * yScale
         g.DrawString(myPlanName, f, Brushes.Black, myDrawString)
 
         ' Set only after everything is drawn. The Nothing-bitmap path returns before this point.
