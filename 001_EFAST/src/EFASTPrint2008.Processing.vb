@@ -124,12 +124,12 @@ Partial Public NotInheritable Class EFASTPrint2008
     ''' below the default resolution. If a printer tray is set and page by page paper source is not used,
     ''' the paper source with the tray's name is set; if none is found set up fails.</remarks>
     Private Function SetUpForPrintingPaper(ByVal theJobNumber As Integer) As Boolean
-        Dim myDate3 As Date
+        Dim myEventTime As Date
         Dim PrinterResolution As PrinterResolution
         Dim isSourceSet As Boolean
 
 
-        myDate3 = Now
+        myEventTime = Now
 
         myPD = New Printing.PrintDocument()
         ' StandardPrintController prints without the progress dialog that the default controller
@@ -149,9 +149,9 @@ Partial Public NotInheritable Class EFASTPrint2008
             End Try
 
             If Not myPD.PrinterSettings.IsValid Then
-                myDate3 = System.DateTime.Now
+                myEventTime = System.DateTime.Now
                 RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "", _
-                myDate3.ToString, ePrintJobOutcome.InvalidPrinterSettings)
+                myEventTime.ToString, ePrintJobOutcome.InvalidPrinterSettings)
                 RaiseMessage(CONST_ERROR_10006)
                 If DoTrace(TraceLevel.Error) Then Call TracePrintCom( _
                               "Printer settings invalid. Printer name: " & PrinterName, _
@@ -194,9 +194,9 @@ Partial Public NotInheritable Class EFASTPrint2008
         ' Changing the resolution can make the settings invalid. This check only reports the
         ' status, and setup continues.
         If Not myPD.PrinterSettings.IsValid Then
-            myDate3 = System.DateTime.Now
+            myEventTime = System.DateTime.Now
             RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "", _
-            myDate3.ToString, ePrintJobOutcome.InvalidPrinterSettings)
+            myEventTime.ToString, ePrintJobOutcome.InvalidPrinterSettings)
             If DoTrace(TraceLevel.Error) Then Call TracePrintCom( _
                     "Printer settings invalid (Second check). Printer name: " & PrinterName, _
                     TraceLevel.Error, _
@@ -235,9 +235,9 @@ Partial Public NotInheritable Class EFASTPrint2008
 
 
                 If Not isSourceSet Then
-                    myDate3 = System.DateTime.Now
+                    myEventTime = System.DateTime.Now
                     RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "", _
-                    myDate3.ToString, ePrintJobOutcome.PaperSourceNotFound)
+                    myEventTime.ToString, ePrintJobOutcome.PaperSourceNotFound)
                     RaiseMessage(CONST_ERROR_10008)
                     If DoTrace(TraceLevel.Error) Then Call TracePrintCom( _
                         "Printer settings invalid (Fifth check). Invalid paper source. Printer name: " & _
@@ -262,9 +262,9 @@ Partial Public NotInheritable Class EFASTPrint2008
                                              ByVal ELFActivityToFollow As Boolean, _
                                              ByVal SaveImage As Boolean) As Boolean
 
-        Dim myDate3 As Date
+        Dim myEventTime As Date
 
-        myDate3 = Now
+        myEventTime = Now
         myRLECompress.PrintJobName = ThePrintJobName
 
         'We need to pass the printer name for non-default settings for the firing.
@@ -281,14 +281,14 @@ Partial Public NotInheritable Class EFASTPrint2008
             If Not (SaveImage) Then
                 If Not (ELFActivityToFollow) Then
                     RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "", _
-                    myDate3.ToString, ePrintJobOutcome.SpooledToPrinter)
+                    myEventTime.ToString, ePrintJobOutcome.SpooledToPrinter)
                 Else
                     RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "", _
-                    myDate3.ToString, ePrintJobOutcome.SpooledNowELF)
+                    myEventTime.ToString, ePrintJobOutcome.SpooledNowELF)
                 End If
             Else
                 RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "", _
-                myDate3.ToString, ePrintJobOutcome.SpooledNowSaving)
+                myEventTime.ToString, ePrintJobOutcome.SpooledNowSaving)
             End If
             'This is for compression
             myRLECompress.EndDocumentPrinting()
@@ -297,14 +297,14 @@ Partial Public NotInheritable Class EFASTPrint2008
 
             If myRLECompress.FromHandleSucceeded Then
                 RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "Unable to compress image for printing", _
-                myDate3.ToString, ePrintJobOutcome.UnableToCompressImage)
+                myEventTime.ToString, ePrintJobOutcome.UnableToCompressImage)
                 If DoTrace(TraceLevel.Warning) Then Call TracePrintCom( _
                  "Unable to compress image for printing", _
                  TraceLevel.Warning, _
                  New System.Diagnostics.StackTrace(True).GetFrame(0).GetMethod.Name)
             Else
                 RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "Unable to get handle for GDI+ bitmap", _
-                myDate3.ToString, ePrintJobOutcome.UnableToCompressImage)
+                myEventTime.ToString, ePrintJobOutcome.UnableToCompressImage)
                 If DoTrace(TraceLevel.Warning) Then Call TracePrintCom( _
                  "Unable to get handle for GDI+ bitmap", _
                  TraceLevel.Warning, _
@@ -321,19 +321,19 @@ Partial Public NotInheritable Class EFASTPrint2008
               New System.Diagnostics.StackTrace(True).GetFrame(0).GetMethod.Name)
             ' The fallback outcome is stamped with the time after Print returns. The success
             ' branch uses the time captured at the start.
-            myDate3 = Now
+            myEventTime = Now
 
             If Not (SaveImage) Then
                 If Not (ELFActivityToFollow) Then
                     RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "", _
-                    myDate3.ToString, ePrintJobOutcome.SpooledToPrinter)
+                    myEventTime.ToString, ePrintJobOutcome.SpooledToPrinter)
                 Else
                     RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "", _
-                    myDate3.ToString, ePrintJobOutcome.SpooledNowELF)
+                    myEventTime.ToString, ePrintJobOutcome.SpooledNowELF)
                 End If
             Else
                 RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "", _
-                myDate3.ToString, ePrintJobOutcome.SpooledNowSaving)
+                myEventTime.ToString, ePrintJobOutcome.SpooledNowSaving)
             End If
 
         End If
