@@ -314,9 +314,9 @@ Partial Public NotInheritable Class EFASTPrint2008
                     End If
 
                     If Not oPage Is Nothing Then
-                        ' For the field with ELF number 2295, only the city part from
-                        ' GetSchedBPageEFIN2295Fields goes into the barcode. The country and state
-                        ' values are not written.
+                        ' For the field with ELF number 2295, only the barcode part from
+                        ' GetSchedBPageEFIN2295Fields goes into the barcode. The form and DOL file
+                        ' parts are not written.
                         If oPage.Fields(myEFAST_DS).ItemByIndex(iCount).FieldELFNumber <> Double.Parse("2295") Then
                             If oPage.Fields(myEFAST_DS).ItemByIndex(iCount).DisplayFormat = "0##" Then
                                 strTemp = Trim(oPage.Fields(myEFAST_DS).ItemByIndex(iCount).Value)
@@ -331,11 +331,11 @@ Partial Public NotInheritable Class EFASTPrint2008
                             strString = strString & strTemp & vbNewLine
                         Else
                             strTemp = oPage.Fields(myEFAST_DS).ItemByIndex(iCount).Value
-                            Dim strTemp_Country_code, strTemp_Foreign_state_code, strTemp_city As String
+                            Dim s2295Form, s2295DOLFile, s2295Barcode As String
 
 
-                            GetSchedBPageEFIN2295Fields(strTemp, strTemp_Country_code, strTemp_city, strTemp_Foreign_state_code)
-                            strString = strString & strTemp_city & vbNewLine
+                            GetSchedBPageEFIN2295Fields(strTemp, s2295Form, s2295Barcode, s2295DOLFile)
+                            strString = strString & s2295Barcode & vbNewLine
                         End If
                     Else
                         If oPage.Fields(myEFAST_DS).ItemByIndex(iCount).DisplayFormat = "0##" Then

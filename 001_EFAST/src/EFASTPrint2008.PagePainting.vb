@@ -264,12 +264,12 @@ Partial Public NotInheritable Class EFASTPrint2008
                             Else
                                 'Mantis 0004746: Use the embedded bit to determine what to display
                                 Dim myValue As String = CurrentField.Value
-                                Dim mysTemp1 As String = ""
-                                Dim mysTemp2 As String = ""
-                                Dim mysTemp3 As String = ""
+                                Dim s2295Form As String = ""
+                                Dim s2295Barcode As String = ""
+                                Dim s2295DOLFile As String = ""
 
-                                GetSchedBPageEFIN2295Fields(myValue, mysTemp1, mysTemp2, mysTemp3)
-                                sTemp = EPFormat(mysTemp1, CurrentField.DisplayFormat, CurrentField.DisplayLength, CurrentField.FieldLength, myFormat, CurrentField.FieldFormat)
+                                GetSchedBPageEFIN2295Fields(myValue, s2295Form, s2295Barcode, s2295DOLFile)
+                                sTemp = EPFormat(s2295Form, CurrentField.DisplayFormat, CurrentField.DisplayLength, CurrentField.FieldLength, myFormat, CurrentField.FieldFormat)
                             End If
                             If sTemp Is Nothing OrElse sTemp.Length = 0 Then
                                 If DoTrace(TraceLevel.Warning) Then

@@ -19,9 +19,9 @@ Partial Public NotInheritable Class EFASTPrint2008
 
         Dim specSkip As Integer 'Used for handling special case fields
         Dim strSpecialPrevFieldData As String
-        Dim vAmendmentIsNo As String
-        Dim vDateAmendOrIsAmend As String
-        Dim vDateTimeOrg As String
+        Dim s2295Barcode As String
+        Dim s2295DOLFile As String
+        Dim s2295Form As String
 
         ' Record header holds the schedule occurrence (3 digits), the schedule code, the page
         ' occurrence (4 digits) and the page number (3 digits). Codes are padded to three
@@ -193,8 +193,8 @@ Partial Public NotInheritable Class EFASTPrint2008
                                             strNextString = strNextString & "[" & Format(MyPage.Fields(myEFAST_DS).ItemByIndex(x).FieldELFNumber, "0000") & "]" & MyPage.Fields(myEFAST_DS).ItemByIndex(x).Value & ""
                                         Else
                                             Dim sVal As String = MyPage.Fields(myEFAST_DS).ItemByIndex(x).Value
-                                            GetSchedBPageEFIN2295Fields(sVal, vDateTimeOrg, vAmendmentIsNo, vDateAmendOrIsAmend)
-                                            strNextString = strNextString & "[" & Format(MyPage.Fields(myEFAST_DS).ItemByIndex(x).FieldELFNumber, "0000") & "]" & vDateAmendOrIsAmend & ""
+                                            GetSchedBPageEFIN2295Fields(sVal, s2295Form, s2295Barcode, s2295DOLFile)
+                                            strNextString = strNextString & "[" & Format(MyPage.Fields(myEFAST_DS).ItemByIndex(x).FieldELFNumber, "0000") & "]" & s2295DOLFile & ""
                                         End If
                                 End Select
                             End If
