@@ -317,7 +317,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                         ' For the field with ELF number 2295, only the barcode part from
                         ' GetSchedBPageEFIN2295Fields goes into the barcode. The form and DOL file
                         ' parts are not written.
-                        If oPage.Fields(myEFAST_DS).ItemByIndex(iCount).FieldELFNumber <> Double.Parse("2295") Then
+                        If oPage.Fields(myEFAST_DS).ItemByIndex(iCount).FieldELFNumber <> 2295 Then
                             If oPage.Fields(myEFAST_DS).ItemByIndex(iCount).DisplayFormat = "0##" Then
                                 strTemp = Trim(oPage.Fields(myEFAST_DS).ItemByIndex(iCount).Value)
                             ElseIf oPage.Fields(myEFAST_DS).ItemByIndex(iCount).DisplayFormat = "0#-#######" Then

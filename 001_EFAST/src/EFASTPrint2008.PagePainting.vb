@@ -249,7 +249,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                         If Not (CurrentField Is Nothing) Then
                             ' Field 2295 holds several parts in one value. Only the first part
                             ' returned by GetSchedBPageEFIN2295Fields is formatted and drawn.
-                            If Not (CurrentField.FieldELFNumber = "2295") Then
+                            If Not (CurrentField.FieldELFNumber = 2295) Then
                                 If Not (CurrentField.Value Is Nothing) Then
                                     sTemp = EPFormat(CurrentField.Value, CurrentField.DisplayFormat, CurrentField.DisplayLength, CurrentField.FieldLength, myFormat, CurrentField.FieldFormat)
                                 Else

@@ -189,7 +189,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                                         ' Element 2295 is written through
                                         ' GetSchedBPageEFIN2295Fields as its first three
                                         ' characters followed by "0".
-                                        If MyPage.Fields(myEFAST_DS).ItemByIndex(x).FieldELFNumber <> Double.Parse("2295") Then
+                                        If MyPage.Fields(myEFAST_DS).ItemByIndex(x).FieldELFNumber <> 2295 Then
                                             strNextString = strNextString & "[" & Format(MyPage.Fields(myEFAST_DS).ItemByIndex(x).FieldELFNumber, "0000") & "]" & MyPage.Fields(myEFAST_DS).ItemByIndex(x).Value & ""
                                         Else
                                             Dim sVal As String = MyPage.Fields(myEFAST_DS).ItemByIndex(x).Value
