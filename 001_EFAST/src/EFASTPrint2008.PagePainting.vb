@@ -173,12 +173,12 @@ Partial Public NotInheritable Class EFASTPrint2008
             Dim CurrentField As Field
             Dim myFont As Font
             Dim mytopmargin As Single
-            Dim mywidthfortopandbottommargins As Single
+            Dim myfootertop As Single
             Dim myFormat As StringFormat
             Dim myRectf As RectangleF
 
             myFormat = New StringFormat()
-            Dim myRedPen As Pen = New Pen(Brushes.Black)
+            Dim myBlackPen As Pen = New Pen(Brushes.Black)
 
             If DoTrace(TraceLevel.Info) Then
                 Dim st As New StackTrace(True)
@@ -376,20 +376,20 @@ Partial Public NotInheritable Class EFASTPrint2008
             End If
 
             ' Saved images and printed pages use different vertical positions.
-            ' mywidthfortopandbottommargins is the footer's Y coordinate, not a width.
+            ' myfootertop is the footer's Y coordinate.
             If gblnSaveImages Then
                 mytopmargin = 80
                 If myIsLandscapeOrientation Then
-                    mywidthfortopandbottommargins = 2250
+                    myfootertop = 2250
                 Else
-                    mywidthfortopandbottommargins = 3195
+                    myfootertop = 3195
                 End If
             Else
                 mytopmargin = 5
                 If myIsLandscapeOrientation Then
-                    mywidthfortopandbottommargins = 2250
+                    myfootertop = 2250
                 Else
-                    mywidthfortopandbottommargins = 3120
+                    myfootertop = 3120
                 End If
             End If
 
@@ -399,8 +399,8 @@ Partial Public NotInheritable Class EFASTPrint2008
 
             If myfooter(1) = "" Then
                 myFont = New Font("Courier New", 12)
-                myRectf = New RectangleF(20, mywidthfortopandbottommargins, CInt(tmpfooterwidth), 50)
-                KilroyTrace("myfooterbase " & mywidthfortopandbottommargins)
+                myRectf = New RectangleF(20, myfootertop, CInt(tmpfooterwidth), 50)
+                KilroyTrace("myfooterbase " & myfootertop)
                 KilroyTrace("tmpfooterwidth " & tmpfooterwidth)
                 KilroyTrace("near or far " & CInt(myFormat.Alignment))
                 e.DrawString(myfooter(0), myFont, Brushes.Black, myRectf, myFormat)
@@ -408,8 +408,8 @@ Partial Public NotInheritable Class EFASTPrint2008
                 ' Two-line footers use a 6-point font and start 6 units higher, so that both lines
                 ' fit where one 12-point line would go.
                 myFont = New Font("Courier New", 6)
-                myRectf = New RectangleF(20, mywidthfortopandbottommargins - 6, CInt(tmpfooterwidth), 50)
-                KilroyTrace("myfooterbase " & mywidthfortopandbottommargins)
+                myRectf = New RectangleF(20, myfootertop - 6, CInt(tmpfooterwidth), 50)
+                KilroyTrace("myfooterbase " & myfootertop)
                 KilroyTrace("tmpfooterwidth " & tmpfooterwidth)
                 KilroyTrace("near or far " & CInt(myFormat.Alignment))
                 e.DrawString(myfooter(0), myFont, Brushes.Black, myRectf, myFormat)
@@ -418,8 +418,8 @@ Partial Public NotInheritable Class EFASTPrint2008
                 tmphtlen = myFont.GetHeight(e)
                 ' The second line starts 0.75 of a line height below the first. With a height of
                 ' 20 it is 15 units lower.
-                myRectf = New RectangleF(20, CSng(mywidthfortopandbottommargins - 6 + tmphtlen * 0.75), CInt(tmpfooterwidth), 50)
-                KilroyTrace("myfooterbase " & mywidthfortopandbottommargins)
+                myRectf = New RectangleF(20, CSng(myfootertop - 6 + tmphtlen * 0.75), CInt(tmpfooterwidth), 50)
+                KilroyTrace("myfooterbase " & myfootertop)
                 KilroyTrace("tmpfooterwidth " & tmpfooterwidth)
                 KilroyTrace("near or far " & CInt(myFormat.Alignment))
                 e.DrawString(myfooter(1), myFont, Brushes.Black, myRectf, myFormat)

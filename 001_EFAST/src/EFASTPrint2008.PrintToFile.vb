@@ -84,9 +84,9 @@ Partial Public NotInheritable Class EFASTPrint2008
                 myImgPreLoad = New Bitmap(2550, 3300)
             End If
             'does not have an image for a standard page so add a blank image to vector graphics
-            Dim rec1 As New Rectangle(0, 0, myImgPreLoad.Width, myImgPreLoad.Height)
+            Dim myBlankRectangle As New Rectangle(0, 0, myImgPreLoad.Width, myImgPreLoad.Height)
             Dim myTempGraph As Graphics = Graphics.FromImage(myImgPreLoad)
-            myTempGraph.FillRectangle(Brushes.White, rec1)
+            myTempGraph.FillRectangle(Brushes.White, myBlankRectangle)
             myTempGraph.Dispose()
             ' Only a blank page created here is disposed at the end; an image returned by
             ' GetPreLoadedFormImage is never disposed by this method.
