@@ -486,7 +486,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             ' releases it.
             Dim bmphandle As System.IntPtr = aBitmapIn.GetHbitmap()
             'start of compression and printing
-            myRLECompress.RLECompressAndPrint(bmphandle, 0, mciFormCount)
+            myRLECompress.RLECompressAndPrint(bmphandle, 0, System.Drawing.Printing.PaperSourceKind.FormSource)
 
             'destroy the bitmap handle
             DeleteObject(bmphandle)
