@@ -135,8 +135,8 @@ Partial Public NotInheritable Class EFASTPrint2008
 
                 ' The length prefix counts its own four digits. For example, 96 characters of
                 ' content give "0100".
-                Dim strLegth As String = (Len(strTempContent) + 4).ToString()
-                strTempContent = strLegth.PadLeft(4, "0") & strTempContent
+                Dim strLength As String = (Len(strTempContent) + 4).ToString()
+                strTempContent = strLength.PadLeft(4, "0") & strTempContent
             Else
                 mintCount_UAI += 1
                 ' strTempContent is always empty here, so every UAI record starts with the literal
@@ -365,7 +365,7 @@ Proc_Err:
         Dim blnEncrypt As Boolean
         Dim strFileContent As String
         Dim lngStatus As Long
-        Dim getFirstAttachFilename As String
+        Dim strTransRecord As String
         Dim streamW As StreamWriter
         Dim fileExtension As String
 
@@ -377,7 +377,7 @@ Proc_Err:
                 If Not blnEncrypt Then
                     If Len(strFileContent) > 0 Then
                         ' Only the first 64 characters are checked.
-                        getFirstAttachFilename = Left$(strFileContent, 64)
+                        strTransRecord = Left$(strFileContent, 64)
                     Else
                         RaiseMessage(CONST_ERROR_20011)
                         RaiseProcessStatusEvent(theJobNumber.ToString(), ThePrintJobName, CONST_ERROR_20011(1), Now.ToString(), ePrintJobOutcome.UnableToEncryptFiling)
@@ -386,7 +386,7 @@ Proc_Err:
 
                     ' The 35th character must be "M". Any other value rejects the file with error
                     ' 20012.
-                    If UCase$(Mid(getFirstAttachFilename, 35, 1)) = "M" Then
+                    If UCase$(Mid(strTransRecord, 35, 1)) = "M" Then
                         ' The temp location ends with a separator, which is stripped for Dir and
                         ' MkDir. Dir returns "" when the folder does not exist.
                         If Dir(Mid(m_ELFTempCreateLocation, 1, Len(m_ELFTempCreateLocation) - 1), FileAttribute.Directory) = "" Then
@@ -467,7 +467,7 @@ Proc_Err:
 
     'Return the file content of the file read from the file if the file exists
     Private Function ReadfromFile(ByVal theJobNumber As Integer, ByVal strFilename As String, ByRef blnEncrypt As Boolean, ByRef strFileContent As String) As Boolean
-        Dim srFirstAttach As StreamReader
+        Dim srFile As StreamReader
 
         Try
             If Not File.Exists(strFilename) Then
@@ -476,8 +476,8 @@ Proc_Err:
                 Return False
             End If
 
-            srFirstAttach = New StreamReader(File.OpenRead(strFilename))
-            strFileContent = srFirstAttach.ReadToEnd()
+            srFile = New StreamReader(File.OpenRead(strFilename))
+            strFileContent = srFile.ReadToEnd()
 
             ' Set only after a successful read. On a missing file the caller's value is left
             ' unchanged.
@@ -493,7 +493,7 @@ Proc_Err:
                 End If
             End If
 
-            srFirstAttach.Close()
+            srFile.Close()
             Return True
 
         Catch ex As Exception

@@ -523,15 +523,15 @@ Partial Public NotInheritable Class EFASTPrint2008
         Try
             ' The static counter persists for the instance and rises only on print to file, giving
             ' testcompress0.bmp, testcompress1.bmp and so on. It never resets.
-            Static m_rleCompressReentrancy As Integer = 0
+            Static m_rleCompressFileNumber As Integer = 0
 
             Dim bmphandle As System.IntPtr = aBitmapIn.GetHbitmap()
             'start of compression and printing
 
             If myPrintToFile Then
-                myRLECompress.RLECompressOnly(bmphandle, "c:\testcompress" & m_rleCompressReentrancy.ToString & ".bmp")
+                myRLECompress.RLECompressOnly(bmphandle, "c:\testcompress" & m_rleCompressFileNumber.ToString & ".bmp")
                 DeleteObject(bmphandle)
-                m_rleCompressReentrancy = m_rleCompressReentrancy + 1
+                m_rleCompressFileNumber = m_rleCompressFileNumber + 1
             Else
                 ' The second argument is 1 for landscape and 0 for portrait. This test has to stay
                 ' in step with the landscape test in PrintPageWithCompression.
