@@ -298,7 +298,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 
         ' The count persists across calls on this instance, giving ELF_1, ELF_2 and so on. A
         ' new instance starts again at 1.
-        Static myABCount As Long
+        Static myAttFileCount As Long
         Dim myFormID As Int32
         Dim myFormPageNumber As Int32
         Dim myPageIndex As Int32
@@ -306,7 +306,7 @@ Partial Public NotInheritable Class EFASTPrint2008
         Dim newFilePath As String = GetAssemblyPath() & "ELFMBSB\"
         Dim myAttFile As String = ""
         Dim myImageFileName As String = ""
-        Dim PageHasBeenPreloaded As Boolean = False
+        Dim PageWasCreatedHere As Boolean = False
         Dim NewPage As Bitmap
         Dim NewGraphic As Graphics
         Dim BGBitMap As Bitmap
@@ -316,8 +316,8 @@ Partial Public NotInheritable Class EFASTPrint2008
         Dim F_imageSaved As Boolean
 
         If Not System.IO.Directory.Exists(newFilePath) Then System.IO.Directory.CreateDirectory(newFilePath)
-        myABCount += 1
-        myAttFile = newFilePath & "ELF_" & myABCount.ToString
+        myAttFileCount += 1
+        myAttFile = newFilePath & "ELF_" & myAttFileCount.ToString
 
         '***********************************
         'Create pdf file
@@ -354,7 +354,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             End With
             ' This marks myImage as created here, so Finally disposes it. A preloaded image is
             ' not disposed by this method.
-            PageHasBeenPreloaded = True
+            PageWasCreatedHere = True
 
         End If
 
@@ -473,7 +473,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             imageSaved = False
         Finally
 
-            If PageHasBeenPreloaded Then
+            If PageWasCreatedHere Then
                 myImage.Dispose()
             End If
 
