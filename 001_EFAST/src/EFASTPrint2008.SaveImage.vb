@@ -25,28 +25,28 @@ Partial Public NotInheritable Class EFASTPrint2008
     ''' saved, and False when myIsValidFormID is not set or the save fails.
     ''' </summary>
     Private Function SaveImageEx(ByRef MyGraphics As Graphics, ByVal theJobNumber As Integer, ByRef _Barcode As TalBar.clsTalBarClass) As Boolean
-        Dim myInt32PageNumber As Int32
+        Dim myInt32FormID As Int32
         Dim myInt32ImageIndex As Int32
-        Dim myInt32JobNumber As Int32
+        Dim myInt32PageNumber As Int32
 
         Dim myBitmap As Bitmap
         Dim myBitmapNew As Bitmap
         Dim g As Graphics
-        Dim myNeedToCreateBitmap As Boolean
+        Dim myBitmapCreatedHere As Boolean
 
-        myNeedToCreateBitmap = False
+        myBitmapCreatedHere = False
 
         ' The driver margin is scaled by 3 and negated so the form shifts up and left. A left
         ' margin of 10 gives -30.
-        Dim PrinterMarginY As Int16 = -(PRINTER_LeftMargin * 3)
+        Dim PrinterMarginX As Int16 = -(PRINTER_LeftMargin * 3)
         Dim lngReturnCode As Integer
         Dim strReturnCodeDescription As String
         Dim imgBarCode As Image
         Dim imgBarCode1D As Image
         Dim myImageBarCodeText As String
-        Dim PrinterMarginX As Int16 = -(PRINTER_TopMargin * 3)
+        Dim PrinterMarginY As Int16 = -(PRINTER_TopMargin * 3)
         ' Nothing here means no form image is available, and a blank white page is built below.
-        Dim myFormBitmap As Bitmap = GetPreLoadedFormImage(myInt32PageNumber, myInt32JobNumber, myInt32ImageIndex)
+        Dim myFormBitmap As Bitmap = GetPreLoadedFormImage(myInt32FormID, myInt32PageNumber, myInt32ImageIndex)
 
         ' This check runs before any drawing, so a cancelled job leaves no image file.
         If myIsValidFormID = False Then
@@ -71,12 +71,12 @@ Partial Public NotInheritable Class EFASTPrint2008
             End If
 
             Dim rect As New Rectangle(0, 0, myFormBitmap.Width, myFormBitmap.Height)
-            Dim gr2 As Graphics = Graphics.FromImage(myFormBitmap)
-            gr2.FillRectangle(Brushes.White, rect)
-            gr2.Dispose()
+            Dim grBlank As Graphics = Graphics.FromImage(myFormBitmap)
+            grBlank.FillRectangle(Brushes.White, rect)
+            grBlank.Dispose()
             ' This flag records that the blank bitmap was made here, so only that one is disposed
             ' at the end. A preloaded image is left undisposed.
-            myNeedToCreateBitmap = True
+            myBitmapCreatedHere = True
         End If
 
         ' Drawing goes onto a fresh copy, so the preloaded form image is never changed and can
@@ -88,8 +88,8 @@ Partial Public NotInheritable Class EFASTPrint2008
         myBitmap = myBitmapNew
         g = Graphics.FromImage(myBitmap)
         g.PageUnit = GraphicsUnit.Document
-        g.DrawImage(myFormBitmap, PrinterMarginY, PrinterMarginX)
-        PaintPage(theJobNumber, PRINT_PAGEINDEX, g, PrinterMarginY, PrinterMarginX, False)
+        g.DrawImage(myFormBitmap, PrinterMarginX, PrinterMarginY)
+        PaintPage(theJobNumber, PRINT_PAGEINDEX, g, PrinterMarginX, PrinterMarginY, False)
         ' Draft text and barcodes exclude each other, so a page with a draft message gets no
         ' barcodes.
         If m_strDraftMessage <> "" Then
@@ -125,7 +125,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             Application.DoEvents()
         Else
             'Print the 1D Barcode on the current Bitmap
-            If myInt32PageNumber <> 32 And myInt32PageNumber <> 50 And myInt32PageNumber <> 52 Then
+            If myInt32FormID <> 32 And myInt32FormID <> 50 And myInt32FormID <> 52 Then
                 ' Draw the 2D barcode
                 _Barcode.MessageBuffer2D = Left(BuildBarcodeString(PRINT_PAGEINDEX), 1325) & Chr(0)
                 ' The 2D message above is cut to 1325 characters. It and the output file names end
@@ -146,28 +146,28 @@ Partial Public NotInheritable Class EFASTPrint2008
                         g.DrawImage(imgBarCode, 225, 2505)
                     Catch exSaveIMG4 As Exception
                         RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, "Unable to load 2D Barcode image: " & exSaveIMG4.Message, Now.ToString, ePrintJobOutcome.UnableToRender2DBarcodeSave)
-                        LogThis("UnableToSaveImage 04: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to load 2D Barcode image: " & exSaveIMG4.Message)
+                        LogThis("UnableToSaveImage 04: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to load 2D Barcode image: " & exSaveIMG4.Message)
                         If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                             Dim myStackTrace As New StackTrace(True)
                             Dim myStackFrame As StackFrame = myStackTrace.GetFrame(0)
-                            TraceWrapper.TracePrintCom("UnableToSaveImage 04: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to load 2D Barcode image: " & exSaveIMG4.Message, TraceLevel.Warning, myStackFrame.GetMethod().Name)
+                            TraceWrapper.TracePrintCom("UnableToSaveImage 04: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to load 2D Barcode image: " & exSaveIMG4.Message, TraceLevel.Warning, myStackFrame.GetMethod().Name)
                         End If
                     End Try
                 Else
                     strReturnCodeDescription = GetTalBarErrString(lngReturnCode)
                     RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, strReturnCodeDescription, Now.ToString, ePrintJobOutcome.UnableToRender2DBarcodeSave)
-                    LogThis("UnableToSaveImage 05: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 2 D barcode: " & strReturnCodeDescription)
+                    LogThis("UnableToSaveImage 05: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 2 D barcode: " & strReturnCodeDescription)
 
                     If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                         Dim myStackTrace As New StackTrace(True)
                         Dim myStackFrame As StackFrame = myStackTrace.GetFrame(0)
-                        TraceWrapper.TracePrintCom("UnableToSaveImage 05: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 2 D barcode: " & strReturnCodeDescription, TraceLevel.Warning, myStackFrame.GetMethod().Name)
+                        TraceWrapper.TracePrintCom("UnableToSaveImage 05: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 2 D barcode: " & strReturnCodeDescription, TraceLevel.Warning, myStackFrame.GetMethod().Name)
                     End If
                 End If
-                ' The 1D text is a two-digit page number, "08" from VALID_YEAR, the vendor ID, a
-                ' two-digit job number and "0". Page 5, job 3 and vendor "AB" give "0508AB030"
+                ' The 1D text is a two-digit form ID, "08" from VALID_YEAR, the vendor ID, a
+                ' two-digit page number and "0". Form 5, page 3 and vendor "AB" give "0508AB030"
                 ' before the checksum.
-                myImageBarCodeText = Format(myInt32PageNumber, "00") & Mid(VALID_YEAR, 3, 2) & _VendorID & Format(myInt32JobNumber, "00") & "0"
+                myImageBarCodeText = Format(myInt32FormID, "00") & Mid(VALID_YEAR, 3, 2) & _VendorID & Format(myInt32PageNumber, "00") & "0"
                 myImageBarCodeText = GenerateChecksum(myImageBarCodeText)
                 _Barcode.MessageBuffer = myImageBarCodeText
                 _Barcode.OutputOption = 1 'sends output to a file
@@ -191,11 +191,11 @@ Partial Public NotInheritable Class EFASTPrint2008
                     Catch exSaveIMG5 As Exception
 
                         RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, exSaveIMG5.Message & " in DrawPage", Now.ToString, ePrintJobOutcome.UnableToRender1DBarcodeSave)
-                        LogThis("UnableToSaveImage 06: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to render to file img1DBarcode = Drawing.Image.FromFile: " & exSaveIMG5.Message)
+                        LogThis("UnableToSaveImage 06: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to render to file img1DBarcode = Drawing.Image.FromFile: " & exSaveIMG5.Message)
                         If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                             Dim myStackTrace As New StackTrace(True)
                             Dim myStackFrame As StackFrame = myStackTrace.GetFrame(0)
-                            TraceWrapper.TracePrintCom("UnableToSaveImage 06: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to render to file img1DBarcode = Drawing.Image.FromFile: " & exSaveIMG5.Message, TraceLevel.Warning, myStackFrame.GetMethod().Name)
+                            TraceWrapper.TracePrintCom("UnableToSaveImage 06: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to render to file img1DBarcode = Drawing.Image.FromFile: " & exSaveIMG5.Message, TraceLevel.Warning, myStackFrame.GetMethod().Name)
                         End If
                     End Try
                 Else
@@ -204,19 +204,19 @@ Partial Public NotInheritable Class EFASTPrint2008
                     If Len(strReturnCodeDescription) = 1 Then
                         strReturnCodeDescription = GetTalBarErrString(strReturnCodeDescription)
                         RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, strReturnCodeDescription, Now.ToString, ePrintJobOutcome.UnableToRender1DBarcodeSave)
-                        LogThis("UnableToSaveImage 07: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 1 D barcode: " & strReturnCodeDescription)
+                        LogThis("UnableToSaveImage 07: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 1 D barcode: " & strReturnCodeDescription)
                         If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                             Dim myStackTrace As New StackTrace(True)
                             Dim myStackFrame As StackFrame = myStackTrace.GetFrame(0)
-                            TraceWrapper.TracePrintCom("UnableToSaveImage 07: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 1 D barcode: " & strReturnCodeDescription, TraceLevel.Warning, myStackFrame.GetMethod().Name)
+                            TraceWrapper.TracePrintCom("UnableToSaveImage 07: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 1 D barcode: " & strReturnCodeDescription, TraceLevel.Warning, myStackFrame.GetMethod().Name)
                         End If
                     Else
                         RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, strReturnCodeDescription, Now.ToString, ePrintJobOutcome.UnableToRender1DBarcodeSave)
-                        LogThis("UnableToSaveImage 08: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 1 D barcode: " & strReturnCodeDescription)
+                        LogThis("UnableToSaveImage 08: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 1 D barcode: " & strReturnCodeDescription)
                         If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                             Dim myStackTrace As New StackTrace(True)
                             Dim myStackFrame As StackFrame = myStackTrace.GetFrame(0)
-                            TraceWrapper.TracePrintCom("UnableToSaveImage 08: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 1 D barcode: " & strReturnCodeDescription, TraceLevel.Warning, myStackFrame.GetMethod().Name)
+                            TraceWrapper.TracePrintCom("UnableToSaveImage 08: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save 1 D barcode: " & strReturnCodeDescription, TraceLevel.Warning, myStackFrame.GetMethod().Name)
                         End If
                     End If
                 End If
@@ -253,11 +253,11 @@ Partial Public NotInheritable Class EFASTPrint2008
                     Directory.CreateDirectory(m_strImageLocation)
                 Catch exSaveIMG7 As Exception
                     RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, exSaveIMG7.Message, Now.ToString, ePrintJobOutcome.UnableToSaveImage)
-                    LogThis("UnableToSaveImage 09: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save image file: " & exSaveIMG7.Message)
+                    LogThis("UnableToSaveImage 09: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save image file: " & exSaveIMG7.Message)
                     If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                         Dim myStackTrace As New StackTrace(True)
                         Dim myStackFrame As StackFrame = myStackTrace.GetFrame(0)
-                        TraceWrapper.TracePrintCom("UnableToSaveImage 09: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save image file: " & exSaveIMG7.Message, TraceLevel.Warning, myStackFrame.GetMethod().Name)
+                        TraceWrapper.TracePrintCom("UnableToSaveImage 09: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: Unable to save image file: " & exSaveIMG7.Message, TraceLevel.Warning, myStackFrame.GetMethod().Name)
                     End If
                 End Try
             End Try
@@ -268,34 +268,34 @@ Partial Public NotInheritable Class EFASTPrint2008
             ' caller.
             If SaveImageToCompressedTIFFile(myBitmap, m_strImageLocation) = True Then
                 SaveImageEx = True
-                LogThis("Saved Image: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & " " & Now.ToString)
+                LogThis("Saved Image: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & " " & Now.ToString)
                 If TraceWrapper.DoTrace(TraceLevel.Info) Then
                     Dim myStackTrace As New StackTrace(True)
                     Dim myStackFrame As StackFrame = myStackTrace.GetFrame(0)
-                    TraceWrapper.TracePrintCom("Saved Image: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & " " & Now.ToString, TraceLevel.Info, myStackFrame.GetMethod().Name)
+                    TraceWrapper.TracePrintCom("Saved Image: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & " " & Now.ToString, TraceLevel.Info, myStackFrame.GetMethod().Name)
                 End If
 
             Else
                 RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, strReturnCodeDescription, Now.ToString, ePrintJobOutcome.UnableToSaveImage)
-                LogThis("UnableToSaveImage 10: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000"))
+                LogThis("UnableToSaveImage 10: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000"))
                 If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                     Dim myStackTrace As New StackTrace(True)
                     Dim myStackFrame As StackFrame = myStackTrace.GetFrame(0)
-                    TraceWrapper.TracePrintCom("UnableToSaveImage 10: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000"), _
+                    TraceWrapper.TracePrintCom("UnableToSaveImage 10: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000"), _
                                                     TraceLevel.Warning, myStackFrame.GetMethod().Name)
                 End If
             End If
         Catch ex As Exception
             RaiseProcessStatusEvent(theJobNumber.ToString, ThePrintJobName, ex.Message, Now.ToString, ePrintJobOutcome.UnableToSaveImage)
-            LogThis("UnableToSaveImage 11: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: " & ex.Message)
+            LogThis("UnableToSaveImage 11: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: " & ex.Message)
             If TraceWrapper.DoTrace(TraceLevel.Warning) Then
                 Dim myStackTrace As New StackTrace(True)
                 Dim myStackFrame As StackFrame = myStackTrace.GetFrame(0)
-                TraceWrapper.TracePrintCom("UnableToSaveImage 11: " & m_strImageLocation & "\" & Format(myInt32PageNumber, "00") & Format(myInt32JobNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: " & ex.Message, TraceLevel.Warning, myStackFrame.GetMethod().Name)
+                TraceWrapper.TracePrintCom("UnableToSaveImage 11: " & m_strImageLocation & "\" & Format(myInt32FormID, "00") & Format(myInt32PageNumber, "00") & "_" & Format(PRINT_PAGEINDEX, "0000") & "  Error: " & ex.Message, TraceLevel.Warning, myStackFrame.GetMethod().Name)
             End If
         End Try
         ' Only a bitmap created in this function is disposed here.
-        If myNeedToCreateBitmap Then
+        If myBitmapCreatedHere Then
 
             myFormBitmap.Dispose()
         End If
