@@ -116,10 +116,10 @@ Partial Public NotInheritable Class EFASTPrint2008
                 strComment = Attachments.Item(I).AttText
                 J = 1
                 Do While Len(strComment) > 80 And J <> 41
-                    ' Segment tags start at 100 and step by m_def_DraftFontSize. With 10 the tags
+                    ' Segment tags start at 100 and step by 10, so the tags
                     ' run [100], [110], ... [490]. J stops at 41, so at most 40 segments of 80
                     ' characters (3200) are written and any text beyond that is dropped.
-                    strTempContent &= "[" & CStr(((J - 1) * m_def_DraftFontSize) + 100) & "]"
+                    strTempContent &= "[" & CStr(((J - 1) * 10) + 100) & "]"
                     strTempContent &= Mid(strComment, 1, 80)
                     strComment = Mid(strComment, 81)
                     J += 1
@@ -127,7 +127,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 
                 ' If all 40 segments were used, the remainder is not appended.
                 If Len(strComment) > 0 And J <> 41 Then
-                    strTempContent &= "[" & CStr(((J - 1) * m_def_DraftFontSize) + 100) & "]"
+                    strTempContent &= "[" & CStr(((J - 1) * 10) + 100) & "]"
                     strTempContent &= strComment
                 End If
 

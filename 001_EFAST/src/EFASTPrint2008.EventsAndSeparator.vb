@@ -527,9 +527,9 @@ Partial Public NotInheritable Class EFASTPrint2008
         '  wait for printing to complete
         '
         Do While myPrintSeparatorPageComplete = False
-            ' Sleeps m_def_DraftFontSize (10) milliseconds per pass. There is no timeout, so the
+            ' Sleeps 10 milliseconds per pass. There is no timeout, so the
             ' loop waits as long as the flag stays False.
-            Thread.Sleep(m_def_DraftFontSize)
+            Thread.Sleep(10)
         Loop
 
         If TraceWrapper.DoTrace(TraceLevel.Verbose) Then

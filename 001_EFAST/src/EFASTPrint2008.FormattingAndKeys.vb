@@ -126,7 +126,7 @@ Partial Public Class EFASTPrint2008
                     End If
                 End If
             Case Is = "###-###-####", "0##-###-####"
-                If Len(sFieldText) > 0 And Len(sFieldText) <= m_def_DraftFontSize Then
+                If Len(sFieldText) > 0 And Len(sFieldText) <= 10 Then
                     If Len(sFieldText) > 4 Then
                         If Len(sFieldText) > 7 Then
                             sFieldText = Mid(sFieldText, 1, Len(sFieldText) - 7) & "-" & _
@@ -144,7 +144,7 @@ Partial Public Class EFASTPrint2008
                         If Len(sFieldText) > 9 Then
                             sFieldText = Mid(sFieldText, 1, 2) & "-" & _
                                 Mid(sFieldText, 3, 7) & "-" & _
-                                Mid(sFieldText, m_def_DraftFontSize, Len(sFieldText) - 9)
+                                Mid(sFieldText, 10, Len(sFieldText) - 9)
                         Else
                             sFieldText = Mid(sFieldText, 1, 2) & "-" & _
                                 Mid(sFieldText, 3, Len(sFieldText) - 2)

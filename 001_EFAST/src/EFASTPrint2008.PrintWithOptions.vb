@@ -45,8 +45,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 
             '   Initialize form and margins
             PRINTER_LeftMargin = 25
-            ' The top margin takes the value of mciFormCount (15). The left margin is 25.
-            PRINTER_TopMargin = mciFormCount
+            PRINTER_TopMargin = 15
             PRINT_PAGEINDEX = 0
 
             Process_VendorKey()
