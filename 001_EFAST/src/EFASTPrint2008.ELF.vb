@@ -406,7 +406,7 @@ Proc_Err:
                             ' file under the same name in the create location. A nonzero status
                             ' means failure.
                             lngStatus = EFCryp32.EFAST_EncryptDOL(m_strEncryptionKey, m_ELFTempCreateLocation, m_ELFCreateLocation, m_FilingName & fileExtension)
-                            If lngStatus = 0 Then
+                            If lngStatus = giCRYPTO_SUCCESS Then
                                 ' Deletes every FilingName.* file in the temp folder, including
                                 ' the plain copy.
                                 Kill(m_ELFTempCreateLocation & m_FilingName & ".*")
