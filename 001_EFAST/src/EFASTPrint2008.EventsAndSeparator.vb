@@ -248,7 +248,7 @@ Partial Public NotInheritable Class EFASTPrint2008
         myStatusIsUpdated = False
 
         Dim theFullString As String = "Job name: " & thePrintJobName & ", Date Time: " & _
-            dt & ", ePrintJobOutcome: " & CType(anOutcome, ePrintJobOutcome).ToString & ", Comments: " & _
+            dt & ", ePrintJobOutcome: " & anOutcome.ToString & ", Comments: " & _
             theComments
 
         '
@@ -274,12 +274,11 @@ Partial Public NotInheritable Class EFASTPrint2008
         RaiseEvent EFASTProcessJobOutcome(Integer.Parse(theJobNumber), thePrintJobName, theComments, dt, anOutcome, myFolder, myPrinter)
 
         If TraceWrapper.DoTrace(st) Then
-            Dim aMsg As String = theFullString
             Dim sx As New StackTrace(True)
             Dim sf As StackFrame = sx.GetFrame(0)
             ' This event is the program's primary mechanism for
             ' tracking progress and finding errors.
-            TraceWrapper.TracePrintCom(aMsg, st, sf.GetMethod.Name)
+            TraceWrapper.TracePrintCom(theFullString, st, sf.GetMethod.Name)
         End If
 
         ' With waiting switched off, the caller returns as soon as the event and trace are done.
