@@ -260,12 +260,12 @@ Partial Public NotInheritable Class EFASTPrint2008
         ' outcome when handlers run.
         SetJobCompletionStatus(anOutcome, iserr)
 
-        Dim st As TraceLevel = TraceLevel.Info
+        Dim aTraceLevel As TraceLevel = TraceLevel.Info
         If iserr Then
 
             ' Error outcome
             LogErrorOutcomeEvent(theFullString)
-            st = TraceLevel.Warning
+            aTraceLevel = TraceLevel.Warning
         End If
 
         ' Integer.Parse throws on a Nothing or non-numeric job number, and then no event is raised
@@ -273,12 +273,12 @@ Partial Public NotInheritable Class EFASTPrint2008
         ' this thread polls.
         RaiseEvent EFASTProcessJobOutcome(Integer.Parse(theJobNumber), thePrintJobName, theComments, dt, anOutcome, myFolder, myPrinter)
 
-        If TraceWrapper.DoTrace(st) Then
-            Dim sx As New StackTrace(True)
-            Dim sf As StackFrame = sx.GetFrame(0)
+        If TraceWrapper.DoTrace(aTraceLevel) Then
+            Dim st As New StackTrace(True)
+            Dim sf As StackFrame = st.GetFrame(0)
             ' This event is the program's primary mechanism for
             ' tracking progress and finding errors.
-            TraceWrapper.TracePrintCom(theFullString, st, sf.GetMethod.Name)
+            TraceWrapper.TracePrintCom(theFullString, aTraceLevel, sf.GetMethod.Name)
         End If
 
         ' With waiting switched off, the caller returns as soon as the event and trace are done.
@@ -288,14 +288,14 @@ Partial Public NotInheritable Class EFASTPrint2008
         ' The loop polls every 25 ms until myStatusIsUpdated becomes True. Elapsed time is counted
         ' as passes times 25, and sleep overrun is ignored.
         Dim myTimeLoopCounter As Integer = 0
-        Dim myTimeLoopLimit As Integer = 25 'milliseconds
+        Dim myTimeLoopInterval As Integer = 25 'milliseconds
         Do While myStatusIsUpdated = False
             myTimeLoopCounter += 1
-            Thread.Sleep(myTimeLoopLimit)
+            Thread.Sleep(myTimeLoopInterval)
             ' A timeout of zero or less means wait with no limit. For example, a timeout of 1000
             ' ends the wait after 40 passes (40 × 25 = 1000).
             If myWaitForStatusUpdateTimeOutInterval > 0 AndAlso _
-                                        (myTimeLoopCounter * myTimeLoopLimit) >= _
+                                        (myTimeLoopCounter * myTimeLoopInterval) >= _
                                         myWaitForStatusUpdateTimeOutInterval Then
                 Exit Sub
             End If
