@@ -809,7 +809,7 @@ Partial Public NotInheritable Class EFASTPrint2008
     ''' </summary>
     Private Sub GenerateValidation_XML()
         Dim dsXML As DataSet
-        Dim dt1 As DataTable
+        Dim dtValidation As DataTable
 
         Dim strTemp As String
         Dim intCnt As Integer
@@ -817,7 +817,7 @@ Partial Public NotInheritable Class EFASTPrint2008
         Dim dt As DataTable = myEFAST_DS.Tables("tblFields")
         Dim dv As New DataView(dt)
         dsXML = New DataSet("Validation")
-        dt1 = New DataTable("tblFields")
+        dtValidation = New DataTable("tblFields")
 
         Try
             'Date field format
@@ -825,21 +825,21 @@ Partial Public NotInheritable Class EFASTPrint2008
             Dim dc As DataColumn
             Dim dr As DataRowView
             For Each dc In dt.Columns
-                dt1.Columns.Add(dc.ColumnName)
+                dtValidation.Columns.Add(dc.ColumnName)
             Next
             ' ValidationAction must be the last column. The copy loop below stops at Count -
             ' 2, and intCnt = Count - 1 then addresses this column.
-            dt1.Columns.Add("ValidationAction")
+            dtValidation.Columns.Add("ValidationAction")
 
-            dsXML.Tables.Add(dt1)
+            dsXML.Tables.Add(dtValidation)
             For Each dr In dv
-                Dim drNew As DataRow = dt1.NewRow()
-                ' Columns are copied by position, which relies on dt1 having the source
+                Dim drNew As DataRow = dtValidation.NewRow()
+                ' Columns are copied by position, which relies on dtValidation having the source
                 ' columns in the same order as dt.
-                For intCnt = 0 To dt1.Columns.Count - 2
+                For intCnt = 0 To dtValidation.Columns.Count - 2
                     drNew(intCnt) = dr(intCnt)
                 Next
-                intCnt = dt1.Columns.Count - 1
+                intCnt = dtValidation.Columns.Count - 1
                 If Not dr("DisplayFormat") Is Nothing Then
                     If CStr(dr("DisplayFormat")) = "0##" Then
                         If IsDBNull(drNew(intCnt)) Then
@@ -884,7 +884,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                     strTemp = strTemp & "Unknown:X:Unknown|"
                     drNew(intCnt) = strTemp
                 End If
-                dt1.Rows.Add(drNew)
+                dtValidation.Rows.Add(drNew)
             Next
             ' The output goes to the root of drive C:, not to the assembly folder that
             ' SetTheDataSet reads from.
