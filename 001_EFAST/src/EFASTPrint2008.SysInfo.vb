@@ -20,7 +20,7 @@ Partial Public NotInheritable Class EFASTPrint2008
     Private Function SysInfo() As String
         ' The fallback keeps the heading's multi-line pipe layout, because this routine feeds the
         ' log header and cannot log its own failure.
-        Dim _ReturnString As String = "|||||" & vbNewLine & "||" & vbNewLine & vbNewLine & vbNewLine
+        Dim strFallback As String = "|||||" & vbNewLine & "||" & vbNewLine & vbNewLine & vbNewLine
         Dim ulngMemory As UInt64
 
         Try
@@ -30,7 +30,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             Dim objPrintDoc As New System.Drawing.Printing.PrintDocument
 
             With objPrintDoc
-                Dim ptrPrinter As System.Drawing.Printing.PaperSource
+                Dim ptrPaperSource As System.Drawing.Printing.PaperSource
                 Dim shtBin As Short
 
                 Dim objEnvironment As System.Environment
@@ -89,9 +89,9 @@ Partial Public NotInheritable Class EFASTPrint2008
                     shtBin = -1
                     ' shtBin becomes the zero-based position of the first source named like the
                     ' default. If none matches, it ends at the last index.
-                    For Each ptrPrinter In .PrinterSettings.PaperSources
+                    For Each ptrPaperSource In .PrinterSettings.PaperSources
                         shtBin = shtBin + 1
-                        If ptrPrinter.SourceName = .DefaultPageSettings.PaperSource.SourceName Then Exit For
+                        If ptrPaperSource.SourceName = .DefaultPageSettings.PaperSource.SourceName Then Exit For
                     Next
 
                     strSysInfo = strSysInfo & shtBin.ToString
@@ -121,13 +121,13 @@ Partial Public NotInheritable Class EFASTPrint2008
                 objMOS.Dispose()
                 objMO.Dispose()
                 objPrintDoc.Dispose()
-                ptrPrinter = Nothing
+                ptrPaperSource = Nothing
             End With
 
             Return strSysInfo
         Catch ex As Exception
             'Cannot log this at this time as this routine is needed to generate log file heading
-            Return _ReturnString
+            Return strFallback
         End Try
 
     End Function
