@@ -54,13 +54,13 @@ Public Class Field
             If _Parent Is Nothing Then
                 Return False
             Else
-                Dim tmpsection As Page = _Parent
-                Return (tmpsection.FormID = Pages.FormTypes.SystemForms)
+                Dim tmpPage As Page = _Parent
+                Return (tmpPage.FormID = Pages.FormTypes.SystemForms)
             End If
         Catch ex As Exception
             If DoTrace(TraceLevel.Error) Then
-                Dim st2 As New StackTrace(True)
-                Dim sf As StackFrame = st2.GetFrame(0)
+                Dim st As New StackTrace(True)
+                Dim sf As StackFrame = st.GetFrame(0)
                 TracePrintCom("Unable to determine if is system form.", TraceLevel.Error, sf.GetMethod().Name)
             End If
             Return False
@@ -166,8 +166,8 @@ Public Class Field
                                 Dim sMessage As String = "Length of value, " & CStr(intOriginalLength) & ", exceeds maximum allowed length of " & _intFieldLength.ToString() & " for field " & Me._strFieldName & ". Field truncated to maximum length."
                                 MyParent.RaiseProcessStatusEvent(MyParent.ThePrintJobNumber, MyParent.ThePrintJobName, sMessage, Now().ToString(), EFASTPrint2008.ePrintJobOutcome.AlphanumericFieldTruncated)
                                 If DoTrace(TraceLevel.Info) Then
-                                    Dim st2 As New StackTrace(True)
-                                    Dim sf As StackFrame = st2.GetFrame(0)
+                                    Dim st As New StackTrace(True)
+                                    Dim sf As StackFrame = st.GetFrame(0)
                                     TracePrintCom(sMessage, TraceLevel.Info, sf.GetMethod().Name)
                                 End If
                                 _strValue = strLocalValue
@@ -182,8 +182,8 @@ Public Class Field
                                 MyParent.RaiseProcessStatusEvent(MyParent.ThePrintJobNumber, MyParent.ThePrintJobName, sMessage, Now().ToString(), EFASTPrint2008.ePrintJobOutcome.MaxFieldLengthExceeded)
 
                                 If DoTrace(TraceLevel.Error) Then
-                                    Dim st2 As New StackTrace(True)
-                                    Dim sf As StackFrame = st2.GetFrame(0)
+                                    Dim st As New StackTrace(True)
+                                    Dim sf As StackFrame = st.GetFrame(0)
                                     TracePrintCom(sMessage, TraceLevel.Error, sf.GetMethod().Name)
                                 End If
                                 IsFieldDataValid = False
@@ -296,8 +296,8 @@ Public Class Field
                                                 MyParent = CType(_Parent, Page).Parent
                                                 MyParent.RaiseProcessStatusEvent(MyParent.ThePrintJobNumber, MyParent.ThePrintJobName, Message, Now().ToString(), EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear)
                                                 If DoTrace(TraceLevel.Error) Then
-                                                    Dim st2 As New StackTrace(True)
-                                                    Dim sf As StackFrame = st2.GetFrame(0)
+                                                    Dim st As New StackTrace(True)
+                                                    Dim sf As StackFrame = st.GetFrame(0)
                                                     TracePrintCom(Message, TraceLevel.Error, sf.GetMethod().Name)
                                                 End If
                                                 Return False
@@ -330,8 +330,8 @@ Public Class Field
 ' field. The cleaned value is not stored.
 LocalError:
         If DoTrace(TraceLevel.Error) Then
-            Dim st2 As New StackTrace(True)
-            Dim sf As StackFrame = st2.GetFrame(0)
+            Dim st As New StackTrace(True)
+            Dim sf As StackFrame = st.GetFrame(0)
             TracePrintCom("Unknow field validation error.", TraceLevel.Error, sf.GetMethod().Name)
         End If
         CType(Me._Parent, Page).Parent.RaiseMessage(Err.Number, Err.Description)
@@ -462,8 +462,8 @@ LocalError:
 ' On an unexpected error nothing is stored and the field keeps its old value.
 LocalError:
             If DoTrace(TraceLevel.Warning) Then
-                Dim st2 As New StackTrace(True)
-                Dim sf As StackFrame = st2.GetFrame(0)
+                Dim st As New StackTrace(True)
+                Dim sf As StackFrame = st.GetFrame(0)
                 TracePrintCom("Unknown field validation error.", TraceLevel.Warning, sf.GetMethod().Name)
             End If
             CType(Me._Parent, Page).Parent.RaiseMessage(Err.Number, Err.Description)
@@ -486,8 +486,8 @@ LocalError:
 
         Dim strTemp As String
         Dim blnTryAgain As Boolean
-        Dim iLength1 As Integer = -1
-        Dim iLength2 As Integer = -1
+        Dim iLengthBefore As Integer = -1
+        Dim iLengthAfter As Integer = -1
         strTemp = value 'init this variable with value
 
         blnTryAgain = True
@@ -496,11 +496,11 @@ LocalError:
         ' shortens the string.
         While blnTryAgain
 
-            iLength1 = strTemp.Length
+            iLengthBefore = strTemp.Length
             strTemp = strTemp.Replace("  ", " ")
-            iLength2 = strTemp.Length
+            iLengthAfter = strTemp.Length
 
-            If iLength1 = iLength2 Then
+            If iLengthBefore = iLengthAfter Then
                 blnTryAgain = False
             End If
 
