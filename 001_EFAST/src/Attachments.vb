@@ -91,20 +91,20 @@ Partial Public Class Attachments
     ''' ISValidType throws for Nothing or a wrong type are turned into -1 here.
     ''' </summary>
     Public Shadows Function IndexOf(ByVal value As Object) As Integer
-        Dim v As Integer = -1
+        Dim foundIndex As Integer = -1
         Try
             If ISValidType(value) Then
                 Dim i As Integer
                 For i = 0 To Me.BaseGetAllValues.Length - 1
                     If Me.BaseGetAllValues.GetValue(i) Is value Then
-                        v = i
+                        foundIndex = i
                     End If
                 Next
             End If
         Catch ex As Exception
-            v = -1
+            foundIndex = -1
         End Try
-        Return v
+        Return foundIndex
     End Function
 
     Private Function IList_Add(ByVal value As Object) As Integer Implements IList.Add
@@ -188,15 +188,15 @@ Partial Public Class Attachments
 
 
     Public Overloads Function Add(ByVal value As Attachment) As Integer
-        Dim str As String
+        Dim strKey As String
         ' Parent is assigned before the duplicate check, so it changes even when Add throws.
         value.Parent = Parent
         ' If the key already exists in the list, don't add a duplicate
         If (Me.BaseGet(value.Key) Is Nothing) Then
             ' The stored key joins file name, page index and current count. File "a.pdf", page 2
             ' added when 3 entries exist gives "a.pdf-23".
-            str = value.FileName & "-" & value.PageIndex.ToString & MyBase.Count.ToString
-            Me.BaseAdd(str, value)
+            strKey = value.FileName & "-" & value.PageIndex.ToString & MyBase.Count.ToString
+            Me.BaseAdd(strKey, value)
             Return MyBase.Count - 1
         Else
             If TraceWrapper.DoTrace(TraceLevel.Error) Then Dim st As New System.Diagnostics.StackTrace(True), sf As System.Diagnostics.StackFrame = st.GetFrame(0) : TraceWrapper.TracePrintCom("The Key you are attempting to insert already exists in this collection.", TraceLevel.Error, sf.GetMethod.Name)
