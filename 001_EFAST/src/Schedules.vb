@@ -258,7 +258,7 @@ Partial Public Class Schedules
         'schedule and page occurrences, and returns the index of the
         'schedule object within the collection
 
-        Dim intKey As System.Int64
+        Dim schOcc As System.Int64
         Dim pageOcc As System.Int64
         Dim strKey As String
 
@@ -269,22 +269,22 @@ Partial Public Class Schedules
             ' Page 1 opens a new occurrence. For example, if form 7 already has occurrences 1
             ' and 2, a new page 1 gets 3.
             If value.PageNumber = 1 Then 'this schedule occurrence is the last schedule occurrence that is being opened
-                intKey = GetMaxSchOccur(value.FormID) + 1
+                schOcc = GetMaxSchOccur(value.FormID) + 1
             Else
                 'Get the sch occurrence of the last form occurrence with the same formID
-                intKey = GetMaxSchOccur(value.FormID)
+                schOcc = GetMaxSchOccur(value.FormID)
                 ' A later page with no earlier occurrence of its form starts at occurrence 1.
-                If intKey = 0 Then
-                    intKey = 1
+                If schOcc = 0 Then
+                    schOcc = 1
                 End If
             End If
-            value.Schedule_Occurrence = intKey
+            value.Schedule_Occurrence = schOcc
             'Get the page occurrence of the last schedule occurrence of the same page number for this form
-            pageOcc = GetMaxPageOccur(value.FormID, intKey, value.PageNumber) + 1
+            pageOcc = GetMaxPageOccur(value.FormID, schOcc, value.PageNumber) + 1
             value.Page_Occurrence = pageOcc
             ' The stored key is built from FormID, PageNumber and the two occurrences, which no
             ' held entry shares. For example, FormID 5, page 2, occurrences 1 and 3 give "5-2-1-3".
-            strKey = value.FormID.ToString & "-" & value.PageNumber.ToString & "-" & intKey.ToString & "-" & pageOcc.ToString
+            strKey = value.FormID.ToString & "-" & value.PageNumber.ToString & "-" & schOcc.ToString & "-" & pageOcc.ToString
 
             'Add in the schedule occurence
             MyBase.BaseAdd(strKey, value)
