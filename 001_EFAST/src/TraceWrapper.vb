@@ -97,7 +97,7 @@ Public NotInheritable Class TraceWrapper
                 TraceWrapper.myTextFileListener = New System.Diagnostics.TextWriterTraceListener(myTextLog)
                 ' The listener joins the process-wide Trace.Listeners, so plain Trace calls
                 ' elsewhere also reach the file.
-                System.Diagnostics.Trace.Listeners.Add(CType(myTextFileListener, TraceListener))
+                System.Diagnostics.Trace.Listeners.Add(myTextFileListener)
             End If
         End Set
     End Property
@@ -124,7 +124,7 @@ Public NotInheritable Class TraceWrapper
                 ' The one shared console listener is taken out before it is added, so it is
                 ' registered once however often a level above zero is set.
                 System.Diagnostics.Trace.Listeners.Remove(myConsoleListener)
-                System.Diagnostics.Trace.Listeners.Add(CType(myConsoleListener, TraceListener))
+                System.Diagnostics.Trace.Listeners.Add(myConsoleListener)
             End If
         End Set
     End Property
@@ -156,7 +156,7 @@ Public NotInheritable Class TraceWrapper
                 ' is the shared one, which the new listener goes on using.
                 If myEventLogListener IsNot Nothing Then System.Diagnostics.Trace.Listeners.Remove(myEventLogListener)
                 TraceWrapper.myEventLogListener = New System.Diagnostics.EventLogTraceListener(myEventLog)
-                System.Diagnostics.Trace.Listeners.Add(CType(myEventLogListener, TraceListener))
+                System.Diagnostics.Trace.Listeners.Add(myEventLogListener)
             End If
         End Set
     End Property
