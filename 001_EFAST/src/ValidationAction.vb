@@ -101,7 +101,7 @@ Friend Class ValidationAction
                 Return CInt(myDataRow("FieldSeq"))
             Catch ex As Exception
                 ' -1 means FieldSeq is missing or not numeric.
-                Return CInt(-1)
+                Return -1
             End Try
         End Get
     End Property
