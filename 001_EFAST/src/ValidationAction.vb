@@ -185,7 +185,7 @@ Friend Class ValidationAction
     ByVal sPYB_PYE As String, _
     ByRef sMessage As String, _
     ByRef didValidationFail As Boolean, _
-    ByRef e As EFASTPrint2008.ePrintJobOutcome) _
+    ByRef anOutcome As EFASTPrint2008.ePrintJobOutcome) _
      As ValidationAction
 
         didValidationFail = True
@@ -196,7 +196,7 @@ Friend Class ValidationAction
             Case ActionName.Unknown
                 didValidationFail = False
             Case ActionName.PYB_PYE
-                If Not ValidatePYB_PYE(sPYB_PYE, sMessage, didValidationFail, e) Then
+                If Not ValidatePYB_PYE(sPYB_PYE, sMessage, didValidationFail, anOutcome) Then
                     Return Nothing
                 End If
             Case Else
@@ -211,7 +211,7 @@ Friend Class ValidationAction
          ByVal sPYB_PYE As String, _
          ByRef sMessage As String, _
          ByRef didValidationFail As Boolean, _
-         ByRef e As EFASTPrint2008.ePrintJobOutcome _
+         ByRef anOutcome As EFASTPrint2008.ePrintJobOutcome _
     ) As Boolean
         Dim aDateFormat As DateFormat = TheDateFormat
         aDateFormat = DateFormat.YYYYMMDD
@@ -232,7 +232,7 @@ Friend Class ValidationAction
 
         If sPYB_PYE.Length <> 8 Then
             sMessage = "Validated dates must be eight characters in length if they are present"
-            e = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
+            anOutcome = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
             didValidationFail = True
             Return True
         End If
@@ -253,12 +253,12 @@ Friend Class ValidationAction
                 sMessage = "Validated dates must indicate a year greater than or equal to 1800"
                 ' didValidationFail keeps the True set by ValidateDataField, so this path reports
                 ' a failure.
-                e = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
+                anOutcome = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
                 Return True
             ElseIf Not Date.TryParseExact(sPYB_PYE, "yyyyMMdd", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, Nothing) Then
                 ' The month and day must make a real date, so "20081301" fails.
                 sMessage = "Validated dates must be valid dates in the form YYYYMMDD"
-                e = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
+                anOutcome = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
                 Return True
             Else
                 didValidationFail = False
@@ -267,7 +267,7 @@ Friend Class ValidationAction
         Catch ex As Exception
             ' Unparsable year text such as "19X5" ends here, and didValidationFail stays True.
             sMessage = "Validated dates must begin with a numeric year"
-            e = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
+            anOutcome = EFASTPrint2008.ePrintJobOutcome.InvalidPYB_PYEYear
             Return True
         End Try
 
