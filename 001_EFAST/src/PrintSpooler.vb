@@ -277,19 +277,19 @@ Public NotInheritable Class PrintSpooler
         Dim cancelledJobNumbers() As Integer
 
         SyncLock myPrintJobQueue.SyncRoot
-            For Each proc As Integer In jobNumbersToCancel
+            For Each jobNumberToCancel As Integer In jobNumbersToCancel
                 ' Matching stops at the first queued job with this number, so later jobs sharing
                 ' that number are left uncancelled. A number repeated in the request is matched
                 ' and reported again.
                 For Each aPrintJob As PrintJob In myPrintJobQueue
-                    If aPrintJob.TheJobNumber = proc Then
+                    If aPrintJob.TheJobNumber = jobNumberToCancel Then
                         aPrintJob.TheIsCancelled = True
                         ' The array grows by one per match. For example, three matches give three
                         ' ReDim calls and a final length of 3.
                         ReDim Preserve cancelledJobNumbers(indexOfCancelledJobs)
-                        cancelledJobNumbers(indexOfCancelledJobs) = proc
+                        cancelledJobNumbers(indexOfCancelledJobs) = jobNumberToCancel
                         indexOfCancelledJobs += 1
-                        aPrintJob.TheEFASTPrint2008.RaiseProcessStatusEvent(CStr(proc), _
+                        aPrintJob.TheEFASTPrint2008.RaiseProcessStatusEvent(CStr(jobNumberToCancel), _
                                                                             aPrintJob.TheName, _
                                                                             "User cancelled", _
                                                                             Now.ToString(), _
