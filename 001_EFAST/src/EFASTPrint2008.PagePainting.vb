@@ -559,13 +559,13 @@ Partial Public NotInheritable Class EFASTPrint2008
         ' This handler runs before each page is printed. PRINT_PAGEINDEX must already point at
         ' that page, even when a separator page is printing, because the page is read here in
         ' every case.
-        Dim tmpPrinterName As String = _Pages.Item(PRINT_PAGEINDEX).PrinterTray
+        Dim tmpPrinterTray As String = _Pages.Item(PRINT_PAGEINDEX).PrinterTray
 
         If myIsUsePageByPagePaperSource = True Then
             ' Tray names are compared case-insensitively and trimmed. If no paper source matches,
             ' the page's current source is left unchanged.
             For Each currentpapersources As PaperSource In myPD.PrinterSettings.PaperSources
-                If UCase(Trim(tmpPrinterName)) = UCase(Trim(currentpapersources.SourceName)) Then
+                If UCase(Trim(tmpPrinterTray)) = UCase(Trim(currentpapersources.SourceName)) Then
                     e.PageSettings.PaperSource = currentpapersources
                     Exit For
                 End If
