@@ -276,18 +276,18 @@ Partial Public NotInheritable Class EFASTPrint2008
     Private Sub LogThis(ByVal sData As String)
 
         'write the data to the pre-defined log file
-        Dim FF As Integer
+        Dim iFileNumber As Integer
         Try
             If (Not m_EnableLogging) Then GoTo cleanexit
 
             If (Not System.IO.Directory.Exists(myLoggingPath)) Then System.IO.Directory.CreateDirectory(myLoggingPath)
 
             ' FreeFile supplies an unused file number for the Open, Print and Close calls.
-            FF = FreeFile()
-            FileOpen(FF, (myLoggingPath & "\EFAST.Log"), OpenMode.Append)
+            iFileNumber = FreeFile()
+            FileOpen(iFileNumber, (myLoggingPath & "\EFAST.Log"), OpenMode.Append)
 
-            PrintLine(FF, sData)
-            FileClose(FF)
+            PrintLine(iFileNumber, sData)
+            FileClose(iFileNumber)
 
         Catch ex As Exception
             RaiseMessage(Err.Number, Err.Description)
