@@ -443,7 +443,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 
         ' Form 32 passes the check but gets no template image. Its page number and template index
         ' are still returned.
-        If iFormID <> 32 Then
+        If iFormID <> Pages.FormTypes.SystemForms Then
             ' Key format: form 5, page 2 gives "F5P2".
             iForm_PageKey = "F" & iFormID.ToString() & "P" & iPageNum.ToString()
             If TraceWrapper.DoTrace(TraceLevel.Verbose) Then

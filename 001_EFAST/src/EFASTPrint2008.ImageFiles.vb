@@ -335,7 +335,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 
             ' Form 32 page 2 is the only landscape page. At the 300 dpi set on NewPage, 2550 x
             ' 3300 pixels is 8.5 x 11 inches.
-            If _Pages(PRINT_PAGEINDEX).FormID = 32 And _Pages(PRINT_PAGEINDEX).PageNumber = 2 Then
+            If _Pages(PRINT_PAGEINDEX).FormID = Pages.FormTypes.SystemForms And _Pages(PRINT_PAGEINDEX).PageNumber = 2 Then
                 myIsLandscapeOrientation = True
             Else
                 myIsLandscapeOrientation = False

@@ -329,7 +329,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 
                     ' Form 32 values can hold several CrLf-separated lines, so they are drawn one
                     ' line at a time.
-                    If Me.Pages.Item(PageIndex).FormID <> 32 Then
+                    If Me.Pages.Item(PageIndex).FormID <> Pages.FormTypes.SystemForms Then
                         e.DrawString(sTemp, myFont, Brushes.Black, myRectf, myFormat)
                     Else
                         Me.DrawstringSystemSystemForm(e, sTemp, myFont, myRectf, myFormat)
@@ -367,7 +367,7 @@ Partial Public NotInheritable Class EFASTPrint2008
 
             ' Page 2 of form 32 is landscape and gets a 3260-wide header and footer instead of
             ' 2510. This matches the orientation chosen in SetPrintPageSettings.
-            If _Pages.Item(PageIndex).FormID = 32 And _Pages.Item(PageIndex).PageNumber = 2 Then
+            If _Pages.Item(PageIndex).FormID = Pages.FormTypes.SystemForms And _Pages.Item(PageIndex).PageNumber = 2 Then
                 myIsLandscapeOrientation = True
                 tmpfooterwidth = 3260
             Else
@@ -597,7 +597,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                 e.PageSettings.Landscape = False
             End If
         Else
-            If _Pages.Item(PRINT_PAGEINDEX).FormID = 32 Then
+            If _Pages.Item(PRINT_PAGEINDEX).FormID = Pages.FormTypes.SystemForms Then
                 If _Pages.Item(PRINT_PAGEINDEX).PageNumber = 2 Then
                     myIsLandscapeOrientation = True
                     e.PageSettings.Landscape = True

@@ -62,7 +62,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             ' Only page 2 of form 32 is landscape, with a 3300 x 2550 blank. The same test in
             ' RLECompressImageAndPerhapsPrint picks the orientation flag, so the two must change
             ' together.
-            If _Pages(PRINT_PAGEINDEX).FormID = 32 And _Pages(PRINT_PAGEINDEX).PageNumber = 2 Then ' Landscape page
+            If _Pages(PRINT_PAGEINDEX).FormID = Pages.FormTypes.SystemForms And _Pages(PRINT_PAGEINDEX).PageNumber = 2 Then ' Landscape page
                 myIsLandscapeOrientation = True
                 Dim LScreen As New Rectangle(0, 0, 3300, 2550)  ' width 11 x height 8-1/2
                 preloadedimage = New Bitmap(3300, 2550)
@@ -535,7 +535,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             Else
                 ' The second argument is 1 for landscape and 0 for portrait. This test has to stay
                 ' in step with the landscape test in PrintPageWithCompression.
-                If _Pages(PRINT_PAGEINDEX).FormID = 32 And _Pages(PRINT_PAGEINDEX).PageNumber = 2 Then ' Landscape orientation (Safe Harbor)
+                If _Pages(PRINT_PAGEINDEX).FormID = Pages.FormTypes.SystemForms And _Pages(PRINT_PAGEINDEX).PageNumber = 2 Then ' Landscape orientation (Safe Harbor)
                     myRLECompress.RLECompressAndPrint(bmphandle, 1, GetTrayType(_Pages(PRINT_PAGEINDEX).PrinterTray))
                 Else
                     myRLECompress.RLECompressAndPrint(bmphandle, 0, GetTrayType(_Pages(PRINT_PAGEINDEX).PrinterTray))

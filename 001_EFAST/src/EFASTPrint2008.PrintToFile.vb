@@ -78,7 +78,7 @@ Partial Public NotInheritable Class EFASTPrint2008
         If myImgPreLoad Is Nothing Then
             ' With no stored image, a white 2550 x 3300 page (3300 x 2550 for the landscape form
             ' 32 page 2) stands in, so the offscreen bitmap still gets a full-page background.
-            If _Pages(PRINT_PAGEINDEX).FormID = 32 And _Pages(PRINT_PAGEINDEX).PageNumber = 2 Then
+            If _Pages(PRINT_PAGEINDEX).FormID = Pages.FormTypes.SystemForms And _Pages(PRINT_PAGEINDEX).PageNumber = 2 Then
                 myImgPreLoad = New Bitmap(3300, 2550)
             Else
                 myImgPreLoad = New Bitmap(2550, 3300)

@@ -58,7 +58,7 @@ Partial Public NotInheritable Class EFASTPrint2008
         If myFormBitmap Is Nothing Then
             ' Form 32 page 2 is the only landscape page. Its 3300 x 2550 size is 11 x 8.5 inches
             ' at 300 dpi.
-            If (_Pages.Item(PRINT_PAGEINDEX).FormID = 32 And _Pages.Item(PRINT_PAGEINDEX).PageNumber = 2) Then
+            If (_Pages.Item(PRINT_PAGEINDEX).FormID = Pages.FormTypes.SystemForms And _Pages.Item(PRINT_PAGEINDEX).PageNumber = 2) Then
                 myIsLandscapeOrientation = True
             Else
                 myIsLandscapeOrientation = False
