@@ -128,7 +128,7 @@ ErrorHandler:
         TmpStr = "****[" & "FIL" & "       "
 
         'Get ELF form page tag
-        If MyPage.FormID = 2 Then
+        If MyPage.FormID = Pages.FormTypes.Form5500 Then
             ' Header example: FormID 2, page 3 gives "****[FIL       55    PG003 ]". Any other
             ' FormID uses "55Z   " in the same six positions.
             TmpStr = TmpStr & "55    " & "PG" & Format(MyPage.PageNumber, "000") & " ]"

@@ -225,7 +225,7 @@ Partial Public NotInheritable Class EFASTPrint2008
                         myFormat.Alignment = StringAlignment.Near
                     End If
 
-                    If Me.Pages.Item(PageIndex).FormID = 6 Then
+                    If Me.Pages.Item(PageIndex).FormID = Pages.FormTypes.ScheduleA Then
                         ' A zero NAIC value on form 6 prints as "00000", right-aligned, and
                         ' bypasses EPFormat. GetVal keeps CDbl working on values with trailing
                         ' non-numeric text.
