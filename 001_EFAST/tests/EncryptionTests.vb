@@ -31,7 +31,7 @@ Public Class EncryptionTests
         Return h
     End Function
 
-    ' Encryption job 1: a modem DOL with TheDOLEncrypt is written encrypted with its attachment,
+    ' A modem DOL with TheDOLEncrypt is written encrypted with its attachment,
     ' the .RDY file beside it, EncryptionComplete raised, and no plain copy left in Temp.
     <Fact>
     Public Sub ModemDolEncrypted()
@@ -51,7 +51,7 @@ Public Class EncryptionTests
         Assert.Empty(Directory.GetFiles(Path.Combine(h.Dir, "Temp")))
     End Sub
 
-    ' Encryption job 2: EncryptDOL encrypts a written modem DOL with its attachment.
+    ' EncryptDOL encrypts a written modem DOL with its attachment.
     <Fact>
     Public Sub EncryptDol()
         Dim h = WrittenDol("M")
@@ -82,7 +82,7 @@ Public Class EncryptionTests
         Assert.Empty(h.Encrypted)
     End Sub
 
-    ' Encryption job 3: a filing is not appended to an encrypted DOL.
+    ' A filing is not appended to an encrypted DOL.
     <Fact>
     Public Sub AppendToEncryptedDolRefused()
         Dim first As New Host()

@@ -6,7 +6,7 @@ Imports Outcome = EFAST.EFASTPrint2008.ePrintJobOutcome
 
 Public Class JobTests
 
-    ' Job 1: pages per form and page, field values cleaned as they are set, attachments to the
+    ' Pages per form and page, field values cleaned as they are set, attachments to the
     ' filing, a schedule, a page and a field (their UAI records locate them), and the refusal of a
     ' page the form does not have.
     <Fact>
@@ -49,7 +49,7 @@ Public Class JobTests
         Next
     End Sub
 
-    ' Job 2: the spooler runs a queued ELF job once the host releases it; a job still waiting is
+    ' The spooler runs a queued ELF job once the host releases it; a job still waiting is
     ' cancelled; status events wait for the host's acknowledgement; the host reads the job's end.
     <Fact>
     Public Sub QueueCancelAndRelease()
@@ -94,7 +94,7 @@ Public Class JobTests
         Assert.False(File.Exists(Path.Combine(b.Dir, "JOBB.FIL")))
     End Sub
 
-    ' Job 3: CreateELF writes FilingName.FIL, or with CreateDOL the DOL wrapped in its TRANS and
+    ' CreateELF writes FilingName.FIL, or with CreateDOL the DOL wrapped in its TRANS and
     ' RECAP records, copies the attachment as FilingName.001 and names the file it wrote.
     <Theory>
     <InlineData(False, ".FIL")>
@@ -135,7 +135,7 @@ Public Class JobTests
         Return first
     End Function
 
-    ' Job 4: a second filing of the same filer is appended to the DOL; the recap then counts both.
+    ' A second filing of the same filer is appended to the DOL; the recap then counts both.
     <Fact>
     Public Sub AppendToDol()
         Dim first = WriteDol()
@@ -185,7 +185,7 @@ Public Class JobTests
         Assert.Equal(written, File.ReadAllText(dolFile))
     End Sub
 
-    ' Job 3: a choice group after a repeating group at the end of a page is written in that
+    ' A choice group after a repeating group at the end of a page is written in that
     ' page's record, after the group: on a schedule page and on a Form 5500 page.
     <Theory>
     <InlineData(1, "INS", 105, 6, "[0105]NOTE[0106]2#")>
@@ -206,7 +206,7 @@ Public Class JobTests
         Assert.Contains(expected, h.ReadElf(".FIL"))
     End Sub
 
-    ' Job 5: the barcode text of a page: the system lines, then one line per field or group.
+    ' The barcode text of a page: the system lines, then one line per field or group.
     <Fact>
     Public Sub BarcodeString()
         Dim h As New Host()
@@ -221,7 +221,7 @@ Public Class JobTests
         Assert.Contains("MUTUAL CO" & vbCrLf, h.Filing.GetBarcodeString(1))
     End Sub
 
-    ' Job 6: the text-file listener writes the library's trace lines from the level set on until
+    ' The text-file listener writes the library's trace lines from the level set on until
     ' it is set back to 0; levels are clamped to Off..Verbose.
     <Fact>
     Public Sub Tracing()
@@ -253,7 +253,7 @@ Public Class JobTests
         Assert.DoesNotContain("Ready To Load Field", text)
     End Sub
 
-    ' Job 7: saving a filing's images loads the form images; DisposeAllFormImages frees them and
+    ' Saving a filing's images loads the form images; DisposeAllFormImages frees them and
     ' reports whether any were held.
     <Fact>
     Public Sub DisposeFormImages()

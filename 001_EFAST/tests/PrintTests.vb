@@ -9,7 +9,7 @@ Imports Outcome = EFAST.EFASTPrint2008.ePrintJobOutcome
 ' found in the PDF printer's output by the plan name their 2D barcodes carry.
 Public Class PrintTests
 
-    ' Print job 1: a PrintOnly job prints each page on the default printer with the NOT CERTIFIED
+    ' A PrintOnly job prints each page on the default printer with the NOT CERTIFIED
     ' marks (no vendor key here), a PDF417 symbol of the page's barcode text and a Code 39 symbol
     ' of its form, year and page; PagePrinted for each page before the last.
     <Fact>
@@ -31,7 +31,7 @@ Public Class PrintTests
         Assert.Matches("^0608.*010.$", pages(1)(1))
     End Sub
 
-    ' Print job 2: with OutputFilename a folder, the job goes to <job name>.PRN there (PostScript
+    ' With OutputFilename a folder, the job goes to <job name>.PRN there (PostScript
     ' here), each page with its barcodes.
     <Fact>
     Public Sub PrintToFile()
@@ -50,7 +50,7 @@ Public Class PrintTests
         h.Printout(plan)
     End Sub
 
-    ' Print job 3: a compressed job goes to the printer through Compress, each page with its
+    ' A compressed job goes to the printer through Compress, each page with its
     ' barcodes, also when an image save of the filing came before (it draws its barcodes into a
     ' file, and the printed pages must still get theirs).
     <Fact>
@@ -73,7 +73,7 @@ Public Class PrintTests
         Assert.Matches("^0608.*010.$", pages(1)(1))
     End Sub
 
-    ' Print job 4: PrintWithOptions with SaveImages writes the filing as one multi-page TIFF named
+    ' PrintWithOptions with SaveImages writes the filing as one multi-page TIFF named
     ' by the job in ImageLocation, each page with its barcodes.
     <Fact>
     Public Sub SaveTiff()
@@ -93,7 +93,7 @@ Public Class PrintTests
         Assert.Equal(h.Barcode2D(1), pages(1)(0))
     End Sub
 
-    ' Print job 5: PrintWithOptions prints, saves the images, then writes the ELF, its outcomes in
+    ' PrintWithOptions prints, saves the images, then writes the ELF, its outcomes in
     ' that order.
     <Fact>
     Public Sub ProcessWithOptions()
@@ -114,7 +114,7 @@ Public Class PrintTests
         Assert.Equal(2, h.Printout(plan).Count)
     End Sub
 
-    ' Print job 6: Schedule MB and SB pages go into the ELF as one-page PDF attachments of their
+    ' Schedule MB and SB pages go into the ELF as one-page PDF attachments of their
     ' page images.
     <Fact>
     Public Sub MbAndSbPagesAsPdf()
