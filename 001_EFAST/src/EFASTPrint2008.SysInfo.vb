@@ -1,8 +1,8 @@
 Option Strict Off
 Option Explicit On
 
-' Members of EFASTPrint2008 that its other files use and that EFASTPrint2005 holds
-' (SysInfo, _Attachments), and the message numbers of eError.
+' The attachments field, the message numbers of eError and SysInfo, the system information
+' that heads each page's 2D barcode.
 Partial Public NotInheritable Class EFASTPrint2008
 
     Private _Attachments As Attachments
