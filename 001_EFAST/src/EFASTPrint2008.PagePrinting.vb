@@ -26,7 +26,7 @@ Partial Public NotInheritable Class EFASTPrint2008
     ''' compression fails, and both failures are also raised as status events.
     ''' </summary>
     Private Function PrintPageWithCompression(ByRef MyGraphics As System.Drawing.Graphics, ByVal theJobNumber As Integer, ByRef _Barcode As clsTalBarClass) As Boolean
-        Dim FirstPrint As Boolean = False
+        Dim BlankCreatedHere As Boolean = False
 
         ' Put correct margins
         Dim HMargin As System.Int16 = -(PRINTER_LeftMargin * 3)
@@ -76,9 +76,9 @@ Partial Public NotInheritable Class EFASTPrint2008
                 MyusecGraphics.FillRectangle(Brushes.White, PScreen)
                 MyusecGraphics.Dispose()
             End If
-            ' FirstPrint marks the blank as created here rather than taken from the cache, and
+            ' BlankCreatedHere marks the blank as created here rather than taken from the cache, and
             ' only then is it disposed below.
-            FirstPrint = True
+            BlankCreatedHere = True
         Else
             myIsLandscapeOrientation = False
         End If
@@ -145,7 +145,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             myImgGraphicPrintFast.DrawString(m_strDraftMessage, drawfont, Brushes.Black, drawbox, usesf)
             'Draw page here, then compress
             If Not RLECompressImageAndPerhapsPrint(MyBitmap, theJobNumber) Then
-                If FirstPrint Then
+                If BlankCreatedHere Then
                     preloadedimage.Dispose()
                 End If
                 Return False
@@ -159,7 +159,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             ' Compress and print the page if it is not a draft page.
             System.Windows.Forms.Application.DoEvents()
             If Not RLECompressImageAndPerhapsPrint(MyBitmap, theJobNumber) Then
-                If FirstPrint Then
+                If BlankCreatedHere Then
                     preloadedimage.Dispose()
                 End If
                 Return False
@@ -239,7 +239,7 @@ Partial Public NotInheritable Class EFASTPrint2008
         MyBitmapPrintFast.Dispose()
         MyBitmap.Dispose()
         myImgGraphicPrintFast.Dispose()
-        If FirstPrint Then
+        If BlankCreatedHere Then
             preloadedimage.Dispose()
         End If
         Return True
@@ -340,10 +340,10 @@ Partial Public NotInheritable Class EFASTPrint2008
         Dim barcodeMsg As String
         Dim errormessage As String
         Dim preloadedimage As Bitmap
-        Dim BoolNeedToDraw As Boolean
+        Dim BoolBlankCreatedHere As Boolean
 
         gblnSaveImages = False
-        BoolNeedToDraw = False
+        BoolBlankCreatedHere = False
 
         ' Put correct margins
         Dim HMargin As System.Int16 = -(PRINTER_LeftMargin * 3)
@@ -371,7 +371,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             Dim myusecgraphics As Graphics = Graphics.FromImage(preloadedimage)
             myusecgraphics.FillRectangle(Brushes.White, LScreen)
             myusecgraphics.Dispose()
-            BoolNeedToDraw = True
+            BoolBlankCreatedHere = True
             Debug.Print("Form " & _Pages(PRINT_PAGEINDEX).FormID.ToString & " " & _Pages(PRINT_PAGEINDEX).PageNumber)
 
         End If
@@ -471,7 +471,7 @@ Partial Public NotInheritable Class EFASTPrint2008
             End If
         End If
 
-        If BoolNeedToDraw Then
+        If BoolBlankCreatedHere Then
             preloadedimage.Dispose()
         End If
     End Function
