@@ -101,15 +101,11 @@ Partial Public NotInheritable Class EFASTPrint2008
     End Sub
 
     Private Function GetTmpFileName() As String
-        Dim strFileName As String
-
-        strFileName = ""
 
         If m_strImageLocation Is Nothing OrElse m_strImageLocation.Length = 0 Then SetDefaultImageLocation()
 
         ' The name has no extension. An empty job name gives "\_tmp".
-        strFileName = m_strImageLocation & "\" & myPrintJobName & "_tmp"
-        GetTmpFileName = strFileName
+        Return m_strImageLocation & "\" & myPrintJobName & "_tmp"
 
     End Function
 
