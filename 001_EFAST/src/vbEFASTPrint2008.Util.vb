@@ -100,8 +100,8 @@ Partial Public NotInheritable Class EFASTPrint2008
 
         mintFilings_Count = 0
 
-        Dim sDOL_INITIAL_VARIABLE As String
-        Dim sUAI_Variable As String
+        Dim sPrevTransRecord As String
+        Dim sPrevRecapRecord As String
         Dim sELF_Data As String
         Dim strSCHData As String
         Dim strFILData As String
@@ -118,8 +118,8 @@ Partial Public NotInheritable Class EFASTPrint2008
         If gblnAppend Then
             If ReadfromFile(theJobNumber, ELFCreateLocation & FilingName + ".DOL", rblnFilingError, sPrevDOL) Then
                 If Len(sPrevDOL) > 0 Then
-                    sDOL_INITIAL_VARIABLE = Left(sPrevDOL, 64)
-                    sUAI_Variable = Right(sPrevDOL, 64)
+                    sPrevTransRecord = Left(sPrevDOL, 64)
+                    sPrevRecapRecord = Right(sPrevDOL, 64)
                     ' Keeps only the body between the previous transmitter record (first 64
                     ' characters) and the previous recap (last 64). For example, a 1000-character
                     ' file leaves characters 65 to 936, which is 872 characters. The file must
@@ -130,32 +130,32 @@ Partial Public NotInheritable Class EFASTPrint2008
                     ' Compares, zero-padded as the transmitter record writes them, against the
                     ' fields of the previous transmitter record. The EFIN, EIN, transaction type
                     ' and record type must all match before an append is allowed.
-                    If Format(CInt(mstrEFIN), "000000") <> Mid(sDOL_INITIAL_VARIABLE, 19, 6) Then
+                    If Format(CInt(mstrEFIN), "000000") <> Mid(sPrevTransRecord, 19, 6) Then
                         ' you can not append to this ELF because the data belongs to another EFIN
                         RaiseMessage(CONST_ERROR_20002)
 						RaiseProcessStatusEvent(theJobNumber.ToString, Me.ThePrintJobName, CONST_ERROR_20002(1), Now.ToString, ePrintJobOutcome.UnableToCreateOrAppendELF)
 						Return CONST_ERROR_20002(0)
 					End If
-					If Format(CInt(mstrEIN), "000000000") <> Mid(sDOL_INITIAL_VARIABLE, 25, 9) Then
+					If Format(CInt(mstrEIN), "000000000") <> Mid(sPrevTransRecord, 25, 9) Then
 						RaiseMessage(CONST_ERROR_20003)
 						RaiseProcessStatusEvent(theJobNumber.ToString, Me.ThePrintJobName, CONST_ERROR_20003(1), Now.ToString, ePrintJobOutcome.UnableToCreateOrAppendELF)
 						Return CONST_ERROR_20003(0)
 					End If
-                    If msTransTypes(mintTransType) <> Mid(sDOL_INITIAL_VARIABLE, 35, 1) Then
+                    If msTransTypes(mintTransType) <> Mid(sPrevTransRecord, 35, 1) Then
                         RaiseMessage(CONST_ERROR_20004)
 						RaiseProcessStatusEvent(theJobNumber.ToString, Me.ThePrintJobName, CONST_ERROR_20004(1), Now.ToString, ePrintJobOutcome.UnableToCreateOrAppendELF)
 						Return CONST_ERROR_20004(0)
 					End If
-					If msRecordTypes(mintRecordTypeIND) <> Mid(sDOL_INITIAL_VARIABLE, 14, 5) Then
+					If msRecordTypes(mintRecordTypeIND) <> Mid(sPrevTransRecord, 14, 5) Then
 						RaiseMessage(CONST_ERROR_20005)
 						RaiseProcessStatusEvent(theJobNumber.ToString, Me.ThePrintJobName, CONST_ERROR_20005(1), Now.ToString, ePrintJobOutcome.UnableToCreateOrAppendELF)
 						Return CONST_ERROR_20005(0)
 					End If
                     ' Inventory how many attachments have been previously processed for the impending DOLs
-                    myPreviousUAICount = CInt(Mid(sUAI_Variable, 46, 4))
+                    myPreviousUAICount = CInt(Mid(sPrevRecapRecord, 46, 4))
                     ' Sums the previous recap's 5500 (34-39) and 5500-EZ (40-45) filing counts.
                     ' For example, 400 + 600 = 1000 exceeds 999, so the append is refused.
-                    mintFilings_Count = CInt(Mid(sUAI_Variable, 34, 6)) + CInt(Mid(sUAI_Variable, 40, 6))
+                    mintFilings_Count = CInt(Mid(sPrevRecapRecord, 34, 6)) + CInt(Mid(sPrevRecapRecord, 40, 6))
                     ' Determine how many filings can be accumulated into one ELF before we must create a new DOL
                     If mintFilings_Count > 999 Then
                         RaiseMessage(CONST_ERROR_20006)
@@ -313,13 +313,13 @@ Partial Public NotInheritable Class EFASTPrint2008
             'Create the Transmitter Record
             strTransRecord = Create_Trans_Record()
             'Determine the record count in the replacement DOL
-            If sUAI_Variable <> "" Then
+            If sPrevRecapRecord <> "" Then
                 ' Adds the previous recap's totals so the new recap covers the whole file. For
                 ' example, 3 earlier 5500 filings plus the 1 here gives 6... 3 + 1 = 4.
-                mint5500FilingCount = mint5500FilingCount + CInt(Mid(sUAI_Variable, 34, 6))
-                mint5500EZFilingCount = mint5500EZFilingCount + CInt(Mid(sUAI_Variable, 40, 6))
-				mintCount_UAI = mintCount_UAI + CInt(Mid(sUAI_Variable, 46, 4))
-				mintRecordCount = mintRecordCount + CInt(Mid(sUAI_Variable, 50, 12))
+                mint5500FilingCount = mint5500FilingCount + CInt(Mid(sPrevRecapRecord, 34, 6))
+                mint5500EZFilingCount = mint5500EZFilingCount + CInt(Mid(sPrevRecapRecord, 40, 6))
+				mintCount_UAI = mintCount_UAI + CInt(Mid(sPrevRecapRecord, 46, 4))
+				mintRecordCount = mintRecordCount + CInt(Mid(sPrevRecapRecord, 50, 12))
 			End If
 
 			'Create the recap record
