@@ -57,7 +57,6 @@ namespace Common.UI
             }
             
             nCount = 0;
-            nCount = 0;
             foreach (DataRow dr in dtClientsList.Rows)
             {
                 if ("1".Equals((string)dr[2]))
